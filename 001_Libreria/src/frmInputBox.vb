@@ -1,0 +1,100 @@
+Public Class frmInputBox
+    Public bPermiteBlanco As Boolean
+    Public minimo As Integer
+    Public valorMaximo As Integer
+    Dim bOK As Boolean
+    Dim sTipo As String
+    Public WriteOnly Property tipo() As String
+        Set(ByVal value As String)
+            sTipo = value
+        End Set
+    End Property
+
+    Public ReadOnly Property ok() As Boolean
+        Get
+            Return bOK
+        End Get
+    End Property
+    ''' <summary>
+    ''' Hiding instead of closing keeps the instance alive, so the caller can still read ok after
+    ''' the dialog returns.
+    ''' </summary>
+    Private Sub botCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botCancelar.Click
+        bOK = False
+        Me.Hide()
+    End Sub
+
+    ''' <summary>
+    ''' Checks run in order: blank, minimum length, maximum value. Only the first failure is
+    ''' reported and the dialog stays open. A zero minimo or valorMaximo turns that check off.
+    ''' </summary>
+    Private Sub botOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botOk.Click
+        txt.BackColor = System.Drawing.Color.White
+        If txt.Text = "" And bPermiteBlanco = False Then
+            MsgBox("No se permite dejar en blanco el campo", MsgBoxStyle.Critical)
+            txt.BackColor = Color.Salmon
+            txt.Focus()
+        ElseIf minimo > 0 And Len(txt.Text) < minimo Then
+
+            MsgBox("Ingresar como mínimo " & minimo & " caracteres", MsgBoxStyle.Critical)
+            txt.BackColor = Color.Salmon
+            txt.Focus()
+        ElseIf valorMaximo > 0 And mb.Valor(txt.Text) > valorMaximo Then
+
+            MsgBox("El valor máximo para este campo es de " & valorMaximo, MsgBoxStyle.Critical)
+            txt.BackColor = Color.Salmon
+            txt.Focus()
+        Else
+            bOK = True
+            Me.Hide()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' tipo must be set before the first show, since Load runs once. "N", "C" and "D" each show one
+    ''' input; any other value leaves all three visible at the same spot.
+    ''' </summary>
+    Private Sub frmInputBox_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If sTipo = "N" Then
+            fec.Visible = False
+            num.Visible = True
+            txt.Visible = False
+        ElseIf sTipo = "C" Then
+            fec.Visible = False
+            num.Visible = False
+            txt.Visible = True
+        ElseIf sTipo = "D" Then
+            fec.Visible = True
+            num.Visible = False
+            txt.Visible = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Applies the same rules as botOk_Click but only recolours the box; keep both in step.
+    ''' </summary>
+    Private Sub txt_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txt.TextChanged
+        txt.BackColor = System.Drawing.Color.White
+        If txt.Text = "" And bPermiteBlanco = False Then
+            txt.BackColor = Color.Salmon
+        ElseIf minimo > 0 And Len(txt.Text) < minimo Then
+            txt.BackColor = Color.Salmon
+        ElseIf valorMaximo > 0 And mb.Valor(txt.Text) > valorMaximo Then
+            txt.BackColor = Color.Salmon
+        Else
+        End If
+    End Sub
+
+    Private Sub num_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles num.TextChanged
+        num.BackColor = System.Drawing.Color.White
+        If num.Text = "" And bPermiteBlanco = False Then
+            num.BackColor = Color.Salmon
+        ElseIf minimo > 0 And Len(num.Text) < minimo Then
+            num.BackColor = Color.Salmon
+        ElseIf valorMaximo > 0 And mb.Valor(num.Text) > valorMaximo Then
+            num.BackColor = Color.Salmon
+        Else
+        End If
+
+    End Sub
+End Class

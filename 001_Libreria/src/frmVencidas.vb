@@ -1,0 +1,6 @@
+''' <summary>
+''' No code here; the form is defined entirely by its designer partial.
+''' </summary>
+Public Class frmVencidas
+
+End Class
