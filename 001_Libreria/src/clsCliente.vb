@@ -132,9 +132,9 @@ Public Class clsCliente
                         ' The candidate rows are copied into a table suffixed with the user's
                         ' code, so the combo can list them and users on other stations get their
                         ' own table.
-                        If cnx.get_executeNonQuery("drop table if exists tmpcliente" & cnx.usr.codigo) Then
+                        If cnx.executeNonQuery("drop table if exists tmpcliente" & cnx.usr.codigo) Then
                         End If
-                        If cnx.get_executeNonQuery("create table tmpcliente" & cnx.usr.codigo & " " & adoCTE.source) Then
+                        If cnx.executeNonQuery("create table tmpcliente" & cnx.usr.codigo & " " & adoCTE.source) Then
                         End If
                         idCliente = cnx.getCombo("Se encontraron varios clientes con el mismo NIT. Escoja uno", "Cliente", "select idcliente,nombre from tmpcliente" & cnx.usr.codigo, "Cliente", "C")
                         ' On cancel idCliente is "", so the reload finds no row and eof() reports
@@ -215,13 +215,13 @@ Public Class clsCliente
             If cnx.glb.esDistribuidora Then
                 ' The return value of Add is overwritten by each insert. In accounting mode it
                 ' ends up reflecting only the classification insert.
-                Add = cnx.get_executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorio set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",nombredirectorio='',razonsocial='',direccion='',telefonooficina='',nit=" & mb.texto(sNIT) & ",email='',observa='',dias_cr_cxc=0")
-                Add = cnx.get_executeNonQuery("insert into " & cnx.glb.getContaBase & ".rdvd_venta_distribucion set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",limite_cr_cxc=" & cnx.caj.cxc_limite)
+                Add = cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorio set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",nombredirectorio='',razonsocial='',direccion='',telefonooficina='',nit=" & mb.texto(sNIT) & ",email='',observa='',dias_cr_cxc=0")
+                Add = cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".rdvd_venta_distribucion set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",limite_cr_cxc=" & cnx.caj.cxc_limite)
             Else
                 ' Outside distributor mode an existing directory row is reused rather than
                 ' inserted again.
-                If cnx.get_executeScalar("select count(*) from  " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente)) = 0 Then
-                    Add = cnx.get_executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorio set observa='',codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",nombredirectorio='',razonsocial='',direccion='',telefonooficina='',nit=" & mb.texto(sNIT) & ",email='',limite_cr_cxc=" & cnx.caj.cxc_limite & ",dias_cr_cxc=0")
+                If cnx.executeScalar("select count(*) from  " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente)) = 0 Then
+                    Add = cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorio set observa='',codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",nombredirectorio='',razonsocial='',direccion='',telefonooficina='',nit=" & mb.texto(sNIT) & ",email='',limite_cr_cxc=" & cnx.caj.cxc_limite & ",dias_cr_cxc=0")
                 End If
             End If
             ' The loop only ends when a classification is chosen; the user cannot skip it.
@@ -229,9 +229,9 @@ Public Class clsCliente
                 sClasifica = cnx.getCombo("Ingrese la clasificación del cliente", "Clientes", "select codclasifica,descripcion from vgruclasificaciones where escliente=1 and codgrupo=" & mb.texto(cnx.glb.codgrupo), "Clasificaciones", "C")
                 If sClasifica <> "" Then Exit Do
             Loop
-            Add = cnx.get_executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorioclasifica set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",codclasifica=" & mb.texto(sClasifica))
+            Add = cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorioclasifica set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",codclasifica=" & mb.texto(sClasifica))
         Else
-            Add = cnx.get_executeNonQuery("insert into maecli set tarjeta=" & mb.texto(idCliente) & ",nombre='',direccion='',telefono='',nit=" & mb.texto(sNIT) & ",email='',comercial='',limite=" & cnx.caj.cxc_limite & ",disponible=0")
+            Add = cnx.executeNonQuery("insert into maecli set tarjeta=" & mb.texto(idCliente) & ",nombre='',direccion='',telefono='',nit=" & mb.texto(sNIT) & ",email='',comercial='',limite=" & cnx.caj.cxc_limite & ",disponible=0")
         End If
         cnx.msg.evento("cliente nuevo", cnx.caj.tienda, CInt(cnx.caj.caja), mb.htmlFont("Cliente Nuevo " & idCliente, "Courier New", "1", "black"), cnx.usr.codigo)
         ' Reloads the new client so all accessors, the salesperson and the route reflect it.
@@ -355,11 +355,11 @@ Public Class clsCliente
                     End If
                 End If
             Else
-                If cnx.get_executeScalar("select count(*) from " & cnx.glb.getContaBase & ".transacciones where usactacorriente='C' and codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente)) = 0 Then
+                If cnx.executeScalar("select count(*) from " & cnx.glb.getContaBase & ".transacciones where usactacorriente='C' and codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente)) = 0 Then
                     If cnx.glb.esDistribuidora Then
-                        disponible = cnx.get_executeScalar("select limite_cr_cxc from " & cnx.glb.getContaBase & ".rdvd_venta_distribucion where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente))
+                        disponible = cnx.executeScalar("select limite_cr_cxc from " & cnx.glb.getContaBase & ".rdvd_venta_distribucion where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente))
                     Else
-                        disponible = cnx.get_executeScalar("select limite_cr_cxc from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente))
+                        disponible = cnx.executeScalar("select limite_cr_cxc from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente))
                     End If
                 Else
                     If cnx.glb.esDistribuidora Then
@@ -378,7 +378,7 @@ Public Class clsCliente
                         sql.Add("where (usactacorriente is null or usactacorriente='C') and codgrupo=" & mb.texto(cnx.glb.codgrupo) & " And coddirectorio=" & mb.texto(idCliente) & " ")
                         sql.Add("group by grudirectorio.codgrupo,grudirectorio.coddirectorio")
                     End If
-                    disponible = cnx.get_executeScalar(sql.Texto)
+                    disponible = cnx.executeScalar(sql.Texto)
                 End If
             End If
         Else
@@ -386,7 +386,7 @@ Public Class clsCliente
             ' and client since disponible_fecha_inicial. Example: limit 5000 and 1800 paid gives
             ' 3200. A zero limit leaves the result at 0.
             If mb.Valor(adoCTE("limite")) <> 0 Then
-                sMonto = cnx.get_executeScalar("select sum(monto) from hmaetra inner join hdetmed using(tienda,caja,tipo,serie,transac) inner join formas_pago using(media) where formas_pago.aplicacxc=1 and hmaetra.tienda=" & cnx.caj.tienda & " and hmaetra.tarjeta=" & mb.texto(idCliente) & " and hmaetra.fecha>=" & mb.fecha(cnx.caj.disponible_fecha_inicial))
+                sMonto = cnx.executeScalar("select sum(monto) from hmaetra inner join hdetmed using(tienda,caja,tipo,serie,transac) inner join formas_pago using(media) where formas_pago.aplicacxc=1 and hmaetra.tienda=" & cnx.caj.tienda & " and hmaetra.tarjeta=" & mb.texto(idCliente) & " and hmaetra.fecha>=" & mb.fecha(cnx.caj.disponible_fecha_inicial))
                 disponible = mb.Valor(adoCTE("limite")) - sMonto
             End If
         End If
@@ -778,16 +778,16 @@ Public Class clsCliente
             ' The max read and the insert run under one table lock, so two stations cannot compute
             ' the same next code. Under MySQL LOCK TABLES a session can only touch tables it has
             ' locked, so bitacora and bitErr are locked too.
-            If cnx.get_executeNonQuery("LOCK TABLES " & cnx.glb.getContaBase & ".grudirectorio WRITE," & cnx.glb.bitacora & " WRITE," & cnx.glb.bitErr & " WRITE") Then
+            If cnx.executeNonQuery("LOCK TABLES " & cnx.glb.getContaBase & ".grudirectorio WRITE," & cnx.glb.bitacora & " WRITE," & cnx.glb.bitErr & " WRITE") Then
             End If
             ' Only 10-character, hyphen-free codes that start with this store's two-digit prefix
             ' count. NIT-like codes and other stores' codes do not move the sequence. A string max
             ' works because every counted code has the same zero-padded length.
-            newCliente = cnx.get_executeString("select max(coddirectorio) from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and length(trim(coddirectorio))=10 And InStr(coddirectorio,'-') = 0 And left(coddirectorio,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
+            newCliente = cnx.executeString("select max(coddirectorio) from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and length(trim(coddirectorio))=10 And InStr(coddirectorio,'-') = 0 And left(coddirectorio,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
         Else
-            If cnx.get_executeNonQuery("LOCK TABLES maecli WRITE," & cnx.glb.bitacora & " WRITE," & cnx.glb.bitErr & " WRITE") Then
+            If cnx.executeNonQuery("LOCK TABLES maecli WRITE," & cnx.glb.bitacora & " WRITE," & cnx.glb.bitErr & " WRITE") Then
             End If
-            newCliente = cnx.get_executeString("select max(tarjeta) from maecli where length(trim(tarjeta))=10 And InStr(tarjeta,'-') = 0 And left(tarjeta,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
+            newCliente = cnx.executeString("select max(tarjeta) from maecli where length(trim(tarjeta))=10 And InStr(tarjeta,'-') = 0 And left(tarjeta,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
         End If
         ' Worked example: store 3, max "0300000041". Mid from position 3 gives "00000041", which
         ' is 41. Adding 1 gives 42, and the new code is "0300000042".
@@ -797,23 +797,23 @@ Public Class clsCliente
         newCliente = Format(cnx.caj.tienda, "00") & Format(NumeroNuevo, "00000000")
         Me.idCliente = newCliente
         If cnx.glb.activarcontabilidad Then
-            If cnx.get_executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorio set observa='',codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",nombredirectorio='',razonsocial='',direccion='',telefonooficina='',nit=" & mb.texto(newClienteNIT) & ",email='',limite_cr_cxc=" & cnx.caj.cxc_limite & ",dias_cr_cxc=0") Then
+            If cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorio set observa='',codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",nombredirectorio='',razonsocial='',direccion='',telefonooficina='',nit=" & mb.texto(newClienteNIT) & ",email='',limite_cr_cxc=" & cnx.caj.cxc_limite & ",dias_cr_cxc=0") Then
             End If
         Else
-            If cnx.get_executeNonQuery("insert into maecli set tarjeta=" & mb.texto(idCliente) & ",nombre='',direccion='',telefono='',nit=" & mb.texto(newClienteNIT) & ",email='',comercial='',limite=" & cnx.caj.cxc_limite & ",disponible=0") Then
+            If cnx.executeNonQuery("insert into maecli set tarjeta=" & mb.texto(idCliente) & ",nombre='',direccion='',telefono='',nit=" & mb.texto(newClienteNIT) & ",email='',comercial='',limite=" & cnx.caj.cxc_limite & ",disponible=0") Then
             End If
         End If
         ' The rdvd_venta_distribucion and grudirectorioclasifica inserts come after UNLOCK TABLES
         ' because those tables are not in the lock list and could not be written while the lock is
         ' held.
-        If cnx.get_executeNonQuery("UNLOCK TABLES") Then
+        If cnx.executeNonQuery("UNLOCK TABLES") Then
         End If
         If cnx.glb.activarcontabilidad Then
             If cnx.glb.esDistribuidora Then
-                If cnx.get_executeNonQuery("insert into " & cnx.glb.getContaBase & ".rdvd_venta_distribucion set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",limite_cr_cxc=" & cnx.caj.cxc_limite) Then
+                If cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".rdvd_venta_distribucion set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",limite_cr_cxc=" & cnx.caj.cxc_limite) Then
                 End If
             End If
-            If cnx.get_executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorioclasifica set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",codclasifica=" & mb.texto(newClasificacion)) Then
+            If cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".grudirectorioclasifica set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",codclasifica=" & mb.texto(newClasificacion)) Then
             End If
         End If
         nuevoAdd = idCliente
@@ -828,9 +828,9 @@ Public Class clsCliente
         Dim NumeroNuevo As Long
         Dim newCliente As String
         If cnx.glb.activarcontabilidad Then
-            newCliente = cnx.get_executeString("select max(coddirectorio) from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and length(trim(coddirectorio))=10 And InStr(coddirectorio,'-') = 0 And left(coddirectorio,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
+            newCliente = cnx.executeString("select max(coddirectorio) from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and length(trim(coddirectorio))=10 And InStr(coddirectorio,'-') = 0 And left(coddirectorio,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
         Else
-            newCliente = cnx.get_executeString("select max(tarjeta) from maecli where length(trim(tarjeta))=10 And InStr(tarjeta,'-') = 0 And left(tarjeta,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
+            newCliente = cnx.executeString("select max(tarjeta) from maecli where length(trim(tarjeta))=10 And InStr(tarjeta,'-') = 0 And left(tarjeta,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
         End If
         NumeroNuevo = mb.Valor(Mid(newCliente, 3))
 
@@ -1234,28 +1234,28 @@ Public Class clsCliente
         End If
         ' abs() turns the part after the "1." or "2." prefix into a number, so "1.10" sorts above
         ' "1.9". Example: max 57 gives the new code "1.58".
-        newNumero = cnx.get_executeScalar("select max(abs(mid(coddirectorio,3)))  from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio like '" & iDistribuidora & ".%'")
+        newNumero = cnx.executeScalar("select max(abs(mid(coddirectorio,3)))  from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio like '" & iDistribuidora & ".%'")
         newCodigo = iDistribuidora & "." & (newNumero + 1)
-        If cnx.get_executeScalar("select count(*) from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
+        If cnx.executeScalar("select count(*) from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
             MsgBox("Cliente " & newCodigo & " ya existe en grudirectorio", vbCritical)
             newCodigo = "" : GoTo salir
         End If
         ' Leftover ficha, visit and distribution rows for the new code are deleted so Add starts
         ' without them. An existing directory or classification row aborts instead.
-        If cnx.get_executeScalar("select count(*) from clientes_ficha where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
-            If cnx.get_executeNonQuery("delete  from clientes_ficha where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
+        If cnx.executeScalar("select count(*) from clientes_ficha where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
+            If cnx.executeNonQuery("delete  from clientes_ficha where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
             End If
         End If
-        If cnx.get_executeScalar("select count(*) from " & cnx.glb.getContaBase & ".grudirectorioclasifica where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
+        If cnx.executeScalar("select count(*) from " & cnx.glb.getContaBase & ".grudirectorioclasifica where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
             MsgBox("Cliente " & newCodigo & " ya existe en grudirectorioclasifica", vbCritical)
             newCodigo = "" : GoTo salir
         End If
-        If cnx.get_executeScalar("select count(*) from " & cnx.glb.getContaBase & ".rdvd_control_de_visitas where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
-            If cnx.get_executeNonQuery("delete from " & cnx.glb.getContaBase & ".rdvd_control_de_visitas where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
+        If cnx.executeScalar("select count(*) from " & cnx.glb.getContaBase & ".rdvd_control_de_visitas where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
+            If cnx.executeNonQuery("delete from " & cnx.glb.getContaBase & ".rdvd_control_de_visitas where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
             End If
         End If
-        If cnx.get_executeScalar("select count(*) from " & cnx.glb.getContaBase & ".rdvd_venta_distribucion where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
-            If cnx.get_executeNonQuery("delete from " & cnx.glb.getContaBase & ".rdvd_venta_distribucion where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
+        If cnx.executeScalar("select count(*) from " & cnx.glb.getContaBase & ".rdvd_venta_distribucion where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) <> 0 Then
+            If cnx.executeNonQuery("delete from " & cnx.glb.getContaBase & ".rdvd_venta_distribucion where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
             End If
         End If
         If newCodigo <> "" Then
@@ -1263,9 +1263,9 @@ Public Class clsCliente
             ' limit. The two updates then set the fixed list, limit and days in both tables,
             ' because which table buscar reads depends on esDistribuidora.
             Add(newCodigo)
-            If cnx.get_executeNonQuery("update " & cnx.glb.getContaBase & ".grudirectorio           set lista_precios=" & lista & ",limite_cr_cxc=" & limite & ",dias_cr_cxc=" & dias & " where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
+            If cnx.executeNonQuery("update " & cnx.glb.getContaBase & ".grudirectorio           set lista_precios=" & lista & ",limite_cr_cxc=" & limite & ",dias_cr_cxc=" & dias & " where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
             End If
-            If cnx.get_executeNonQuery("update " & cnx.glb.getContaBase & ".rdvd_venta_distribucion set lista_precios=" & lista & ",limite_cr_cxc=" & limite & "                           where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
+            If cnx.executeNonQuery("update " & cnx.glb.getContaBase & ".rdvd_venta_distribucion set lista_precios=" & lista & ",limite_cr_cxc=" & limite & "                           where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
             End If
         End If
 salir:

@@ -57,6 +57,14 @@ Public Class clsDataTable
 
         End Get
     End Property
+    ''' <summary>
+    ''' The current row's field as texto reads it, for callers that use Item.
+    ''' </summary>
+    Public ReadOnly Property Item(ByVal sCampo As String) As String
+        Get
+            Return texto(sCampo)
+        End Get
+    End Property
     Public ReadOnly Property valor(ByVal sCampo As String) As Double
         Get
             If Not recordCount = 0 Then r = Me.Rows.Item(iPosicion) Else Return 0

@@ -98,7 +98,7 @@ Public Class clsDetMov
 	''' </summary>
 	Public ReadOnly Property costobon() As Double
 		Get
-			Return cnx.get_executeScalar("select costobon from detuni where plu=" & _
+			Return cnx.executeScalar("select costobon from detuni where plu=" & _
 			mb.texto(Me.plu) & _
 			" and unidad=" & _
 			Me.unidad)
@@ -107,7 +107,7 @@ Public Class clsDetMov
 
 	Public ReadOnly Property moneda() As String
 		Get
-			Return cnx.get_executeString("select moneda from detuni where plu=" & _
+			Return cnx.executeString("select moneda from detuni where plu=" & _
 			mb.texto(Me.plu) & _
 			" and unidad=" & _
 			Me.unidad)
@@ -116,7 +116,7 @@ Public Class clsDetMov
 
 	Public ReadOnly Property margennominal() As String
 		Get
-			Return cnx.get_executeScalar("select margennominal from detuni where plu=" & _
+			Return cnx.executeScalar("select margennominal from detuni where plu=" & _
 			mb.texto(Me.plu) & _
 			" and unidad=" & _
 			Me.unidad)
@@ -228,7 +228,7 @@ Public Class clsDetMov
 	End Function
 
 	Public Function getCuenta() As Long
-		Return cnx.get_executeScalar("select count(*) from detmov" & _
+		Return cnx.executeScalar("select count(*) from detmov" & _
 			" where tienda=" & _
 			mb.texto(Me.tienda) & _
 			" and tipodoc=" & _
@@ -242,7 +242,7 @@ Public Class clsDetMov
 	''' the key, because one product can appear once per lot.
 	''' </summary>
 	Public Function getdocumento() As String
-		If cnx.get_executeString("select trazabilidad from maeplu where plu=" & mb.texto(plu)) <> "S" Then
+		If cnx.executeString("select trazabilidad from maeplu where plu=" & mb.texto(plu)) <> "S" Then
 			Return "tienda=" & _
 			mb.texto(Me.tienda) & _
 			" and tipodoc=" & _
@@ -256,7 +256,7 @@ Public Class clsDetMov
 			' still matches it.
 			If Me.id <> 0 Then
 				If Me.codtrazabilidad = "" Then
-					Me.codtrazabilidad = cnx.get_executeString("select codtrazabilidad from detmov where " & getPRIMARY())
+					Me.codtrazabilidad = cnx.executeString("select codtrazabilidad from detmov where " & getPRIMARY())
 				End If
 			End If
 			' The message does not stop the method. The clause is still returned, with an empty
@@ -444,7 +444,7 @@ Public Class clsDetMov
 				End If
 			End If
 		Else
-			existe = (IIf(cnx.get_executeScalar("select count(*) from detmov where " & getPRIMARY) = 0, False, True))
+			existe = (IIf(cnx.executeScalar("select count(*) from detmov where " & getPRIMARY) = 0, False, True))
 		End If
 	End Function
 
@@ -455,7 +455,7 @@ Public Class clsDetMov
 		If contenido = 0 Then
 			contenido = cantidad / cantidadue
 		End If
-		Return cnx.get_executeNonQuery("update detmov" & _
+		Return cnx.executeNonQuery("update detmov" & _
 		getString & " where " & getPRIMARY)
 	End Function
 
@@ -463,7 +463,7 @@ Public Class clsDetMov
 		' A zero correl becomes the next position in the document. With 3 lines already stored,
 		' the new line gets 4.
 		If Me.correl = 0 Then
-			Me.correl = cnx.get_executeScalar("select count(*) from detmov" & _
+			Me.correl = cnx.executeScalar("select count(*) from detmov" & _
 				" where tienda=" & _
 				Me.tienda & _
 				" and tipodoc=" & _
@@ -474,7 +474,7 @@ Public Class clsDetMov
 		If contenido = 0 Then
 			contenido = cantidad / cantidadue
 		End If
-		Return cnx.get_executeNonQuery("insert into detmov" & _
+		Return cnx.executeNonQuery("insert into detmov" & _
 		getString)
 	End Function
 

@@ -140,7 +140,7 @@ Public Class clsDetUni
     Public Function leer() As Boolean
         Dim tbl As New clsDataTable
         Dim r As clsDataRow
-        tbl = cnx.getDataTable("select * from detuni where " & getPRIMARY())
+        tbl = cnx.tabla("select * from detuni where " & getPRIMARY())
         eof = tbl.eof
         If eof Then
             limpiar()

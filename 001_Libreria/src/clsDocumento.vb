@@ -762,7 +762,7 @@ Public Class clsDocumento
             bTrazabilidad = True
         End If
         If (cnx.executeString("select count(*) from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=" & mb.texto(detORI.plu) & " and maeplu.trazabilidad='S'") = 0) = False Then
-            Dim frm2 As New frmLotes
+            Dim frm2 As New frmLotes(cnx)
 
             With frm2
                 .tienda = maeORI.tienda
@@ -1621,7 +1621,7 @@ Public Class clsDocumento
                 bTrazabilidad = True
             End If
             If bTrazabilidad = True Then
-                Dim frm2 As New frmLotes
+                Dim frm2 As New frmLotes(cnx)
 
                 With frm2
                     .tienda = maeORI.tienda
@@ -1757,7 +1757,7 @@ Public Class clsDocumento
                 bTrazabilidad = True
             End If
             If (cnx.executeString("select count(*) from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=" & mb.texto(detORI.plu) & " and maeplu.trazabilidad='S'") = 0) = False Then
-                Dim frm2 As New frmLotes
+                Dim frm2 As New frmLotes(cnx)
 
                 With frm2
                     .tienda = maeORI.tienda

@@ -298,6 +298,12 @@ Public Class clsMB
             Return Dir(sFileName) <> ""
         End If
     End Function
+    ''' <summary>
+    ''' A value kept by the program's settings (GetSetting) under section and key.
+    ''' </summary>
+    Function sINI(ByVal sSeccion As String, ByVal sClave As String) As String
+        Return GetSetting(Application.ProductName, sSeccion, sClave, "")
+    End Function
     Function SoloIVA(ByVal nValor As Double, ByVal nIVA As Double) As Double
         Return (nValor / (1 + nIVA / 100)) * (nIVA / 100)
     End Function

@@ -323,7 +323,7 @@ Public Class clsMaeDoc
         origenBck = origen
         destinoBck = destino
 
-        data = cnx.exec("select * from maedoc where " & getPRIMARY())
+        data = cnx.tabla("select * from maedoc where " & getPRIMARY())
         ' No row was found, so every field goes back to its default. The key fields, plus fecha,
         ' origen and destino, are then restored from the values saved above, so the caller keeps
         ' its lookup values and can fill in the rest before calling insertar.

@@ -34,11 +34,11 @@ Public Class clsParametrosAplicacion
             ' Example: for C:\Pos\caja.exe this is the index of the last backslash. Substring
             ' gives "\caja.exe" and the split gives {"", "caja.exe"}, so element 1 is the file
             ' name with its extension.
-            len = Application.ExecutablePath.LastIndexOf("\")
+            len = Application.ExecutablePath.LastIndexOf(IO.Path.DirectorySeparatorChar)
 
             strDestinoFullName = Application.ExecutablePath.Substring(len)
 
-            Ch = CChar("\")
+            Ch = IO.Path.DirectorySeparatorChar
             strArr = strDestinoFullName.Split(Ch)
 
             elem = strArr(1)
@@ -58,7 +58,7 @@ Public Class clsParametrosAplicacion
             Dim strArr() As String = Nothing, elem As String = Nothing
             Dim Ch As Char
 
-            len = Application.ExecutablePath.LastIndexOf("\")
+            len = Application.ExecutablePath.LastIndexOf(IO.Path.DirectorySeparatorChar)
 
             ' This is the same cut, keeping the left side: C:\Pos\caja.exe gives C:\Pos, with no
             ' trailing backslash.

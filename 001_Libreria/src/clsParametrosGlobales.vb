@@ -111,13 +111,13 @@ Public Class clsParametrosGlobales
     ''' </summary>
     Default Public ReadOnly Property tiquete_empresa(ByVal iTienda As Integer) As String
         Get
-            Return cnx.get_executeString("select empresa from maetie where tienda=" & iTienda)
+            Return cnx.executeString("select empresa from maetie where tienda=" & iTienda)
         End Get
     End Property
 
     Public ReadOnly Property tiquete_comercial(ByVal iTienda As Integer) As String
         Get
-            Return cnx.get_executeString("select nombre from maetie where tienda=" & iTienda)
+            Return cnx.executeString("select nombre from maetie where tienda=" & iTienda)
         End Get
     End Property
 

@@ -130,10 +130,10 @@ Public Class clsReporte
                             ' Numeric values are added as integers through CInt. Date fields add
                             ' no values.
                             If cnx.getTipo(.Columns(sCampo).DataType) = "Numérico" Then
-                                pfl.DefaultValues.Add(CInt(.fields(sCampo).Value))
+                                pfl.DefaultValues.Add(CInt(.fields(sCampo)))
                             ElseIf cnx.getTipo(.Columns(sCampo).DataType) = "Fecha" Then
                             Else
-                                pfl.DefaultValues.Add("" & .fields(sCampo).Value)
+                                pfl.DefaultValues.Add("" & .fields(sCampo))
                             End If
                             .moveNext()
                         End While
@@ -157,7 +157,7 @@ Public Class clsReporte
                             .reporte(printDoc)
                             .Show()
                         End With
-                    Case frmImpresionPrevia.opciones.excel
+                    Case frmImpresionPrevia.opciones.exportarExcel
                         'Export the file. Using default options - so no parameters are set.
                         'Create the export options object to hold formatting and destination 
                         'options to be used in the export.
@@ -184,7 +184,7 @@ Public Class clsReporte
                         System.Diagnostics.Process.Start(fileOpts.DiskFileName)
                     ' Unlike the excel case, this uses the record (data-only) layout, yet it still
                     ' writes a ".xls" file.
-                    Case frmImpresionPrevia.opciones.xls
+                    Case frmImpresionPrevia.opciones.exportarExcelDatos
 
                         Dim fileOpts As DiskFileDestinationOptions
                         Dim exportOpts As ExportOptions = New ExportOptions
@@ -205,7 +205,7 @@ Public Class clsReporte
                         .Export(exportOpts)
                         System.Diagnostics.Process.Start(fileOpts.DiskFileName)
 
-                    Case frmImpresionPrevia.opciones.html
+                    Case frmImpresionPrevia.opciones.exportarHTML
 
                         Dim fileOpts As DiskFileDestinationOptions
                         Dim exportOpts As ExportOptions = New ExportOptions
@@ -235,7 +235,7 @@ Public Class clsReporte
                         If mb.File(htmlf.HTMLBaseFolderName & "\" & htmlf.HTMLFileName & "\" & htmlf.HTMLFileName & ".htm", False) Then
                             System.Diagnostics.Process.Start(htmlf.HTMLBaseFolderName & "\" & htmlf.HTMLFileName & "\" & htmlf.HTMLFileName & ".htm")
                         End If
-                    Case frmImpresionPrevia.opciones.pdf
+                    Case frmImpresionPrevia.opciones.exportarPDF
                         Dim fileOpts As DiskFileDestinationOptions
                         Dim exportOpts As ExportOptions = New ExportOptions
                         'Set the export format to PDF.
@@ -254,7 +254,7 @@ Public Class clsReporte
                         exportOpts.ExportDestinationOptions = fileOpts
                         .Export(exportOpts)
                         System.Diagnostics.Process.Start(fileOpts.DiskFileName)
-                    Case frmImpresionPrevia.opciones.txt
+                    Case frmImpresionPrevia.opciones.exportarTexto
                         Dim fileOpts As DiskFileDestinationOptions
                         Dim exportOpts As ExportOptions = New ExportOptions
                         exportOpts.ExportFormatType = ExportFormatType.Text
@@ -275,7 +275,7 @@ Public Class clsReporte
                         exportOpts.ExportDestinationOptions = fileOpts
                         .Export(exportOpts)
                         System.Diagnostics.Process.Start(fileOpts.DiskFileName)
-                    Case frmImpresionPrevia.opciones.word
+                    Case frmImpresionPrevia.opciones.exportarWord
                         'Export the file. Using default options - so no parameters are set.
                         'Create the export options object to hold formatting and destination 
                         'options to be used in the export.

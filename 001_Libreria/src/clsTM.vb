@@ -107,7 +107,7 @@ Public Class clsTM
         Dim param As String = Replace(sTexto, "'", """")
         param = Replace(param, "chr", "char")
         param = Replace(param, "+", ",")
-        Dim sValor As String = cnx.get_executeByte("select concat(" & param & ") as x")
+        Dim sValor As String = cnx.executeByte("select concat(" & param & ") as x")
         Return sValor
     End Function
     Public Sub wait()
@@ -154,7 +154,7 @@ Public Class clsTM
     ''' on the next write without restarting.
     ''' </summary>
     Private Function archivoImpresion() As String
-        Return cnx.get_executeString("select tiquete_impresora from parametros_tienda where tienda=" & cnx.caj.tienda & " and caja=" & cnx.caj.caja)
+        Return cnx.executeString("select tiquete_impresora from parametros_tienda where tienda=" & cnx.caj.tienda & " and caja=" & cnx.caj.caja)
     End Function
 
     ''' <summary>
@@ -307,10 +307,10 @@ Public Class clsTM
                 ' With status checking on, later writes are one character each, and each waits
                 ' for DSR. Polls are tiquete_delay seconds apart, and the message repeats
                 ' every 5 polls.
-                If cnx.get_executeString("select tiquete_status_impresora from parametros_tienda where tienda=" & cnx.caj.tienda & " and caja=" & cnx.caj.caja) = "S" Then
+                If cnx.executeString("select tiquete_status_impresora from parametros_tienda where tienda=" & cnx.caj.tienda & " and caja=" & cnx.caj.caja) = "S" Then
                     Do While sTemp <> ""
                         Dim contador As Integer = 0
-                        If cnx.get_executeString("select tiquete_status_impresora from parametros_tienda where tienda=" & cnx.caj.tienda & " and caja=" & cnx.caj.caja) = "S" Then
+                        If cnx.executeString("select tiquete_status_impresora from parametros_tienda where tienda=" & cnx.caj.tienda & " and caja=" & cnx.caj.caja) = "S" Then
                             Do While Not com.DsrHolding
                                 contador += 1
                                 If contador = 5 Then

@@ -44,7 +44,7 @@ Public Class clsUsuario
 
     Public Function trasladosAutorizado() As Boolean
         'Tiene el permiso para transferir
-        If Not cnx.get_executeNonQuery("select * from detusr where funcion='mnutra' and usuario=" & cnx.usr.codigo) Then
+        If Not cnx.executeNonQuery("select * from detusr where funcion='mnutra' and usuario=" & cnx.usr.codigo) Then
             Return False
         Else
             Return True
@@ -84,6 +84,7 @@ Public Class clsUsuario
         End If
     End Function
     Public Function codigo() As Integer
+        If Not valido Then Return 0
         If iSistema = sistema.reparaciones Then
             Return cajero.cajero
         Else
@@ -112,7 +113,7 @@ Public Class clsUsuario
         cnx = con
 
         ' Gives users without a status A, so they read as active.
-        If Not cnx.get_executeNonQuery("update maeusr set status='A' where status is null") Then
+        If Not cnx.executeNonQuery("update maeusr set status='A' where status is null") Then
             Return
         End If
 

@@ -241,7 +241,7 @@ Public Class mbGrid
     End Sub
     Sub refrescar()
         Dim iLimite As Integer = 0
-        iLimite = Valor(numLimite.Text)
+        iLimite = mb.Valor(numLimite.Text)
         If sSQL = "" Then
             Exit Sub
         Else
@@ -285,7 +285,7 @@ Public Class mbGrid
     Private Function campoGet(ByVal iCol As Integer) As String
         Dim s As String = grd.Columns(iCol).HeaderText
         If Not InStr(s, " ") = 0 And InStr(s, "'") = 0 Then
-            Return grd.Columns(iCol).Name & " as " & texto(grd.Columns(iCol).HeaderText)
+            Return grd.Columns(iCol).Name & " as " & mb.texto(grd.Columns(iCol).HeaderText)
         Else
             Return grd.Columns(iCol).Name & " as " & grd.Columns(iCol).HeaderText
         End If
@@ -701,7 +701,7 @@ Public Class mbGrid
             .estructuraBorrar()
             .modoAsignar(m_modo)
             .clase = cla
-            grdmaestro = cnx("select * from grd_maestro where catalogo=" & texto(cla.grid_catalogo))
+            grdmaestro = cnx("select * from grd_maestro where catalogo=" & mb.texto(cla.grid_catalogo))
             If grdmaestro.recordCount = 0 Then
                 MsgBox("No existe la definición del catálogo " & cla.grid_tabla, MsgBoxStyle.Critical, Nothing)
                 Return
@@ -709,23 +709,23 @@ Public Class mbGrid
             Me.Text = grdmaestro("descripcion")
             Dim retval As Integer
             retval = 0
-            Dim SQL As String = "select d.*,(select count(*) from grd_usuario where catalogo=d.catalogo and base=d.base and tabla=d.tabla and campo=d.campo and usuario=" & cnx.usr.codigo & ") as existe from grd_detalle as d where catalogo=" & texto(cla.grid_catalogo) & " having(existe = 0)"
+            Dim SQL As String = "select d.*,(select count(*) from grd_usuario where catalogo=d.catalogo and base=d.base and tabla=d.tabla and campo=d.campo and usuario=" & cnx.usr.codigo & ") as existe from grd_detalle as d where catalogo=" & mb.texto(cla.grid_catalogo) & " having(existe = 0)"
             dtDetalle = cnx(SQL)
             While Not dtDetalle.eof
-                If Not cnx.executeNonQuery("insert into grd_usuario set usuario=" & cnx.usr.codigo & ",catalogo=" & texto(clase.grid_catalogo) & ",base=" & texto(dtDetalle("Base")) & ",tabla=" & texto(dtDetalle("Tabla")) & ",campo=" & texto(dtDetalle("Campo")) & ",orden=" & dtDetalle("orden") & ",visible=" & texto(dtDetalle("visible"))) Then
+                If Not cnx.executeNonQuery("insert into grd_usuario set usuario=" & cnx.usr.codigo & ",catalogo=" & mb.texto(clase.grid_catalogo) & ",base=" & mb.texto(dtDetalle("Base")) & ",tabla=" & mb.texto(dtDetalle("Tabla")) & ",campo=" & mb.texto(dtDetalle("Campo")) & ",orden=" & dtDetalle("orden") & ",visible=" & mb.texto(dtDetalle("visible"))) Then
                 End If
                 dtDetalle.moveNext()
             End While
             Dim tituloDet As clsDataTable
             Dim dt As New clsDataTable
-            dt = cnx("select titulo,count(*) as cuenta from grd_detalle where catalogo=" & texto(cla.grid_catalogo) & " group by titulo having cuenta>1")
+            dt = cnx("select titulo,count(*) as cuenta from grd_detalle where catalogo=" & mb.texto(cla.grid_catalogo) & " group by titulo having cuenta>1")
             retval = 0
             While Not dt.eof
-                tituloDet = cnx("select id,titulo from grd_detalle where catalogo=" & texto(cla.grid_catalogo) & " and titulo=" & texto(dt("titulo")))
+                tituloDet = cnx("select id,titulo from grd_detalle where catalogo=" & mb.texto(cla.grid_catalogo) & " and titulo=" & mb.texto(dt("titulo")))
                 retval = 0
                 While Not tituloDet.eof
                     If retval > 0 Then
-                        If Not cnx.executeNonQuery("update grd_detalle set titulo=" & texto(tituloDet("titulo") & retval) & " where id=" & tituloDet("id")) Then
+                        If Not cnx.executeNonQuery("update grd_detalle set titulo=" & mb.texto(tituloDet("titulo") & retval) & " where id=" & tituloDet("id")) Then
                         End If
                     End If
                     retval += 1
@@ -733,7 +733,7 @@ Public Class mbGrid
                 End While
                 dt.moveNext()
             End While
-            dt = cnx("select grd_usuario.*,titulo,tipo,formato,sololectura,formula from grd_usuario inner join grd_detalle using(catalogo,base,tabla,campo) where grd_usuario.catalogo=" & texto(cla.grid_catalogo) & " and grd_usuario.usuario=" & cnx.usr.codigo & " order by grd_usuario.orden")
+            dt = cnx("select grd_usuario.*,titulo,tipo,formato,sololectura,formula from grd_usuario inner join grd_detalle using(catalogo,base,tabla,campo) where grd_usuario.catalogo=" & mb.texto(cla.grid_catalogo) & " and grd_usuario.usuario=" & cnx.usr.codigo & " order by grd_usuario.orden")
             If dt.recordCount = 0 Then
                 MsgBox("El catálogo " & cla.grid_catalogo & ",no tiene definición de campos", MsgBoxStyle.Critical, Nothing)
                 Return
@@ -769,13 +769,13 @@ Public Class mbGrid
             Dim grd_usuario_id As Integer
             grd_usuario_id = 0
             'Si ya existe el campo en la tabla grd_usuario, cambiar su orden y visibilidad
-            If cnx.executeScalar("select count(*) from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & texto(clase.grid_catalogo) & " and base=" & texto(sBase) & " and tabla=" & texto(sTabla) & " and campo=" & texto(sCampo)) = 0 Then
-                If Not cnx.executeNonQuery("insert into grd_usuario set usuario=" & cnx.usr.codigo & ",catalogo=" & texto(clase.grid_catalogo) & ",base=" & texto(sBase) & ",tabla=" & texto(sTabla) & ",campo=" & texto(sCampo) & ",orden=" & I & ",visible=" & texto(IIf(grd.Columns(I).Visible, "S", "N"))) Then
+            If cnx.executeScalar("select count(*) from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & mb.texto(clase.grid_catalogo) & " and base=" & mb.texto(sBase) & " and tabla=" & mb.texto(sTabla) & " and campo=" & mb.texto(sCampo)) = 0 Then
+                If Not cnx.executeNonQuery("insert into grd_usuario set usuario=" & cnx.usr.codigo & ",catalogo=" & mb.texto(clase.grid_catalogo) & ",base=" & mb.texto(sBase) & ",tabla=" & mb.texto(sTabla) & ",campo=" & mb.texto(sCampo) & ",orden=" & I & ",visible=" & mb.texto(IIf(grd.Columns(I).Visible, "S", "N"))) Then
                 End If
             Else
                 'update 
-                grd_usuario_id = cnx.executeScalar("select id from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & texto(clase.grid_catalogo) & " and base=" & texto(sBase) & " and tabla=" & texto(sTabla) & " and campo=" & texto(sCampo))
-                If Not cnx.executeNonQuery("update grd_usuario set orden=" & grd.Columns(I).DisplayIndex & ",visible=" & texto(IIf(grd.Columns(I).Visible, "S", "N")) & " where id=" & grd_usuario_id) Then
+                grd_usuario_id = cnx.executeScalar("select id from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & mb.texto(clase.grid_catalogo) & " and base=" & mb.texto(sBase) & " and tabla=" & mb.texto(sTabla) & " and campo=" & mb.texto(sCampo))
+                If Not cnx.executeNonQuery("update grd_usuario set orden=" & grd.Columns(I).DisplayIndex & ",visible=" & mb.texto(IIf(grd.Columns(I).Visible, "S", "N")) & " where id=" & grd_usuario_id) Then
                 End If
             End If
         Next
@@ -791,13 +791,13 @@ Public Class mbGrid
             Dim grd_usuario_id As Integer
             grd_usuario_id = 0
             'Si ya existe el campo en la tabla grd_usuario, cambiar su orden y visibilidad
-            If cnx.executeScalar("select count(*) from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & texto(clase.grid_catalogo) & " and base=" & texto(sBase) & " and tabla=" & texto(sTabla) & " and campo=" & texto(sCampo)) = 0 Then
-                If Not cnx.executeNonQuery("insert into grd_usuario set usuario=" & cnx.usr.codigo & ",catalogo=" & texto(clase.grid_catalogo) & ",base=" & texto(sBase) & ",tabla=" & texto(sTabla) & ",campo=" & texto(sCampo) & ",orden=" & I & ",visible=" & texto(IIf(grd.Columns(I).Visible, "S", "N"))) Then
+            If cnx.executeScalar("select count(*) from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & mb.texto(clase.grid_catalogo) & " and base=" & mb.texto(sBase) & " and tabla=" & mb.texto(sTabla) & " and campo=" & mb.texto(sCampo)) = 0 Then
+                If Not cnx.executeNonQuery("insert into grd_usuario set usuario=" & cnx.usr.codigo & ",catalogo=" & mb.texto(clase.grid_catalogo) & ",base=" & mb.texto(sBase) & ",tabla=" & mb.texto(sTabla) & ",campo=" & mb.texto(sCampo) & ",orden=" & I & ",visible=" & mb.texto(IIf(grd.Columns(I).Visible, "S", "N"))) Then
                 End If
             Else
                 'update 
-                grd_usuario_id = cnx.executeScalar("select id from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & texto(clase.grid_catalogo) & " and base=" & texto(sBase) & " and tabla=" & texto(sTabla) & " and campo=" & texto(sCampo))
-                If Not cnx.executeNonQuery("update grd_usuario set orden=" & grd.Columns(I).DisplayIndex & ",visible=" & texto(IIf(grd.Columns(I).Visible, "S", "N")) & " where id=" & grd_usuario_id) Then
+                grd_usuario_id = cnx.executeScalar("select id from grd_usuario where usuario=" & cnx.usr.codigo & " and catalogo=" & mb.texto(clase.grid_catalogo) & " and base=" & mb.texto(sBase) & " and tabla=" & mb.texto(sTabla) & " and campo=" & mb.texto(sCampo))
+                If Not cnx.executeNonQuery("update grd_usuario set orden=" & grd.Columns(I).DisplayIndex & ",visible=" & mb.texto(IIf(grd.Columns(I).Visible, "S", "N")) & " where id=" & grd_usuario_id) Then
                 End If
 
             End If

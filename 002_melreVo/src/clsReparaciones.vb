@@ -38,7 +38,7 @@ Public Class clsReparaciones
     ''' </summary>
     Public ReadOnly Property vendedor() As String
         Get
-            vendedor = cnx.executeString("select nombre from vvendedores where codvendedor=" & texto(codvendedor))
+            vendedor = cnx.executeString("select nombre from vvendedores where codvendedor=" & mb.texto(codvendedor))
         End Get
     End Property
 
@@ -56,9 +56,9 @@ Public Class clsReparaciones
 
         ' The grid's column titles come from grd_detalle. actualizarLote reads the grid rows by
         ' these titles and not by field names, so limpiar must run before any row is read.
-        itmID = cnx.executeString("select titulo from grd_detalle where catalogo=" & texto("reparaciones_maestro") & " and tabla=" & texto("reparaciones_maestro") & " and campo=" & texto("id"))
-        itmCodigo = cnx.executeString("select titulo from grd_detalle where catalogo=" & texto("reparaciones_maestro") & " and tabla=" & texto("reparaciones_maestro") & " and campo=" & texto(campoCodigo))
-        itmDescripcion = cnx.executeString("select titulo from grd_detalle where catalogo=" & texto("reparaciones_maestro") & " and tabla=" & texto("reparaciones_maestro") & " and campo=" & texto(campoDescripcion))
+        itmID = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto("reparaciones_maestro") & " and tabla=" & mb.texto("reparaciones_maestro") & " and campo=" & mb.texto("id"))
+        itmCodigo = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto("reparaciones_maestro") & " and tabla=" & mb.texto("reparaciones_maestro") & " and campo=" & mb.texto(campoCodigo))
+        itmDescripcion = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto("reparaciones_maestro") & " and tabla=" & mb.texto("reparaciones_maestro") & " and campo=" & mb.texto(campoDescripcion))
 
     End Sub
     Public Sub New(ByVal con As conexion)
@@ -77,14 +77,14 @@ Public Class clsReparaciones
         End If
         With dtmReg.Rows(0)
             id = CInt(.Item("id"))
-            reparacion_numero = CInt(Valor(.Item(campoCodigo)))
+            reparacion_numero = CInt(mb.Valor(.Item(campoCodigo)))
             cliente = .Item(campoDescripcion).ToString
             nombre = .Item("nombre").ToString
             telefono = .Item("telefono").ToString
             codvendedor = .Item("codvendedor").ToString
             anulada = .Item("anulada").ToString
             ' The date is kept as text here. getString turns it back with string2Date.
-            fecha = date2String(CDate(.Item("fecha").ToString))
+            fecha = mb.date2String(CDate(.Item("fecha").ToString))
         End With
         Return True
     End Function
@@ -99,7 +99,7 @@ Public Class clsReparaciones
         cad.addCampo("nombre", nombre, ",")
         cad.addCampo("telefono", telefono, ",")
         cad.addCampo("codvendedor", codvendedor, ",")
-        cad.addCampo("fecha", string2Date(fecha), ",")
+        cad.addCampo("fecha", mb.string2Date(fecha), ",")
         ' The last field ends with a space instead of a comma, so a where clause can follow
         ' directly.
         cad.addCampo("anulada", anulada, " ")
@@ -125,14 +125,14 @@ Public Class clsReparaciones
             ' The "CF" check ignores case. For CF the name is typed by hand, while other customers
             ' take their name from maecli.
             If cliente.ToLower = "cf" Then
-                nombre = CStr(InputBox("Ingrese el Nombre del Cleinte", grid_descripcion, "", "C", "", 255, False, 20, 0))
+                nombre = CStr(mb.InputBox("Ingrese el Nombre del Cleinte", grid_descripcion, "", "C", "", 255, False, 20, 0))
             Else
-                nombre = cnx.executeString("select nombre from maecli where tarjeta=" & texto(cliente))
+                nombre = cnx.executeString("select nombre from maecli where tarjeta=" & mb.texto(cliente))
             End If
             ' The phone is prefilled from maecli for the entered code, and the user can then
             ' change it.
-            telefono = cnx.executeString("select telefono from maecli where tarjeta=" & texto(cliente))
-            telefono = CStr(InputBox("Ingrese el Teléfono", grid_descripcion, telefono, "C", "", 50, False, 8, 0))
+            telefono = cnx.executeString("select telefono from maecli where tarjeta=" & mb.texto(cliente))
+            telefono = CStr(mb.InputBox("Ingrese el Teléfono", grid_descripcion, telefono, "C", "", 50, False, 8, 0))
             codvendedor = cnx.getCombo("Ingrese el Vendedor", grid_descripcion, "select codvendedor,nombre from vvendedores", "Vendedor", "C")
             If codvendedor = "" Then
                 MsgBox("Cancelado por el usuario", MsgBoxStyle.Critical)
@@ -233,8 +233,8 @@ Public Class clsReparaciones
                         ' Clearing before each row keeps one row's values from carrying into the
                         ' next. It also reruns the three title lookups for every row.
                         limpiar()
-                        id = CInt(Valor(vTb.Rows(fila).Item(itmID).ToString))
-                        reparacion_numero = CInt(Valor(vTb.Rows(fila).Item(itmCodigo).ToString))
+                        id = CInt(mb.Valor(vTb.Rows(fila).Item(itmID).ToString))
+                        reparacion_numero = CInt(mb.Valor(vTb.Rows(fila).Item(itmCodigo).ToString))
                         cliente = vTb.Rows(fila).Item(itmDescripcion).ToString
                         nombre = vTb.Rows(fila).Item("nombre").ToString
                         telefono = vTb.Rows(fila).Item("telefono").ToString
@@ -252,8 +252,8 @@ Public Class clsReparaciones
                 If Not vTb Is Nothing Then
                     For fila = 0 To vTb.Rows.Count - 1
                         limpiar()
-                        id = CInt(Valor(vTb.Rows(fila).Item(itmID).ToString))
-                        reparacion_numero = CInt(Valor(vTb.Rows(fila).Item(itmCodigo).ToString))
+                        id = CInt(mb.Valor(vTb.Rows(fila).Item(itmID).ToString))
+                        reparacion_numero = CInt(mb.Valor(vTb.Rows(fila).Item(itmCodigo).ToString))
                         cliente = vTb.Rows(fila).Item(itmDescripcion).ToString
                         nombre = vTb.Rows(fila).Item("nombre").ToString
                         telefono = vTb.Rows(fila).Item("telefono").ToString
@@ -319,7 +319,7 @@ Public Class clsReparaciones
                     MsgBox("Valor(" & sValor & ") ya existe", MsgBoxStyle.Critical)
                     Return False
                 End If
-                If cnx.executeScalar("select count(*) from reparaciones_maestro where reparacion_numero=" & texto(sValor)) <> 0 Then
+                If cnx.executeScalar("select count(*) from reparaciones_maestro where reparacion_numero=" & mb.texto(sValor)) <> 0 Then
                     MsgBox("El código ya existe", MsgBoxStyle.Critical)
                     Return False
                 End If
@@ -332,12 +332,12 @@ Public Class clsReparaciones
                     MsgBox("Valor(" & sValor & ") ya existe", MsgBoxStyle.Critical)
                     Return False
                 End If
-                If cnx.executeScalar("select count(*) from reparaciones_maestro where descripcion=" & texto(sValor)) <> 0 Then
+                If cnx.executeScalar("select count(*) from reparaciones_maestro where descripcion=" & mb.texto(sValor)) <> 0 Then
                     MsgBox("El descripcion ya existe", MsgBoxStyle.Critical)
                     Return False
                 End If
             Case 3
-                If Valor(sValor) <= 0 Then
+                If mb.Valor(sValor) <= 0 Then
                     MsgBox("El valor debe ser mayor que cero", MsgBoxStyle.Critical)
                     Return False
                 End If

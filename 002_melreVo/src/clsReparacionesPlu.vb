@@ -1,6 +1,5 @@
 Imports Libreria
 Imports Libreria.modLibreria
-Imports Libreria.varGlobals
 Public Class clsReparacionesPlu
 
     Private cnx As Libreria.conexion
@@ -54,10 +53,10 @@ Public Class clsReparacionesPlu
 
         ' These four lookups fetch the grid column titles for the key fields. They run on every
         ' limpiar, so each reset costs four queries.
-        itmID = cnx.executeString("select titulo from grd_detalle where catalogo=" & texto(grid_catalogo) & " and tabla=" & texto(grid_tabla) & " and campo=" & texto("id"))
-        itmCodigo = cnx.executeString("select titulo from grd_detalle where catalogo=" & texto(grid_catalogo) & " and tabla=" & texto(grid_tabla) & " and campo=" & texto(campoCodigo))
-        itmDescripcion = cnx.executeString("select titulo from grd_detalle where catalogo=" & texto(grid_catalogo) & " and tabla=" & texto(grid_tabla) & " and campo=" & texto(campoDescripcion))
-        itmCorrelativo = cnx.executeString("select titulo from grd_detalle where catalogo=" & texto(grid_catalogo) & " and tabla=" & texto(grid_tabla) & " and campo=" & texto(campoCorrelativo))
+        itmID = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto("id"))
+        itmCodigo = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoCodigo))
+        itmDescripcion = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoDescripcion))
+        itmCorrelativo = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoCorrelativo))
     End Sub
 
     Public Sub New(ByVal con As Libreria.conexion, ByVal Anulada As String)
@@ -78,18 +77,18 @@ Public Class clsReparacionesPlu
         End If
         With tbl.Rows(0)
             id = CInt(.Item("id"))
-            reparacion_numero = CInt(Valor(.Item(campoCodigo)))
+            reparacion_numero = CInt(mb.Valor(.Item(campoCodigo)))
             plu = .Item(campoDescripcion).ToString
             desclarga = .Item("desclarga").ToString
-            entrega_fecha = date2String(CDate(.Item("entrega_fecha")))
+            entrega_fecha = mb.date2String(CDate(.Item("entrega_fecha")))
             reparador = CInt(.Item("reparador").ToString)
-            recibido_fecha = date2String(CDate(.Item("recibido_fecha").ToString))
-            asignada_fecha = date2String(CDate(.Item("asignada_fecha").ToString))
-            reparada_fecha = date2String(CDate(.Item("reparada_fecha").ToString))
-            avisada_fecha = date2String(CDate(.Item("avisada_fecha").ToString))
-            recogida_fecha = date2String(CDate(.Item("recogida_fecha").ToString))
-            reparacion_estado = CInt(Valor(.Item("reparacion_estado").ToString))
-            correlativo = CInt(Valor(.Item(campoCorrelativo).ToString))
+            recibido_fecha = mb.date2String(CDate(.Item("recibido_fecha").ToString))
+            asignada_fecha = mb.date2String(CDate(.Item("asignada_fecha").ToString))
+            reparada_fecha = mb.date2String(CDate(.Item("reparada_fecha").ToString))
+            avisada_fecha = mb.date2String(CDate(.Item("avisada_fecha").ToString))
+            recogida_fecha = mb.date2String(CDate(.Item("recogida_fecha").ToString))
+            reparacion_estado = CInt(mb.Valor(.Item("reparacion_estado").ToString))
+            correlativo = CInt(mb.Valor(.Item(campoCorrelativo).ToString))
         End With
         Return True
     End Function
@@ -106,13 +105,13 @@ Public Class clsReparacionesPlu
         tmp.addCampo(campoCodigo, CStr(reparacion_numero), ",")
         tmp.addCampo(campoDescripcion, plu, ",")
         tmp.addCampo("desclarga", desclarga, ",")
-        tmp.addCampo("entrega_fecha", string2Date(entrega_fecha), ",")
+        tmp.addCampo("entrega_fecha", mb.string2Date(entrega_fecha), ",")
         tmp.addCampo("reparador", CStr(reparador), ",")
-        tmp.addCampo("recibido_fecha", string2Date(recibido_fecha), ",")
-        tmp.addCampo("asignada_fecha", string2Date(asignada_fecha), ",")
-        tmp.addCampo("reparada_fecha", string2Date(reparada_fecha), ",")
-        tmp.addCampo("avisada_fecha", string2Date(avisada_fecha), ",")
-        tmp.addCampo("recogida_fecha", string2Date(recogida_fecha), ",")
+        tmp.addCampo("recibido_fecha", mb.string2Date(recibido_fecha), ",")
+        tmp.addCampo("asignada_fecha", mb.string2Date(asignada_fecha), ",")
+        tmp.addCampo("reparada_fecha", mb.string2Date(reparada_fecha), ",")
+        tmp.addCampo("avisada_fecha", mb.string2Date(avisada_fecha), ",")
+        tmp.addCampo("recogida_fecha", mb.string2Date(recogida_fecha), ",")
         tmp.addCampo("reparacion_estado", CStr(reparacion_estado), ",")
         tmp.addCampo(campoCorrelativo, CStr(correlativo), "")
         Return tmp.Texto
@@ -146,7 +145,7 @@ Public Class clsReparacionesPlu
                 If plu.ToLower = "abierto" Then
                     desclarga = CStr(mb.InputBox("Ingrese la Descripción del Producto", "Reparaciones", "", "C", "", 255, False, 20, 0))
                 Else
-                    desclarga = cnx.executeString("select desclarga from maeplu where plu=" & texto(plu))
+                    desclarga = cnx.executeString("select desclarga from maeplu where plu=" & mb.texto(plu))
                 End If
                 entrega_fecha = CStr(mb.InputBox("Ingrese la Fecha de Entrega", "Reparaciones", CStr(cnx.fecha()), "F", "", 0, True, 0, 0))
                 ' A date of 1900-01-01 from the input box is taken as a cancel. It returns False
@@ -225,19 +224,19 @@ Public Class clsReparacionesPlu
                         limpiar()
                         ' The id and number columns are found by their grid titles from limpiar,
                         ' not by field name, so those titles must match the grid's column names.
-                        id = CInt(Valor(tbl.Rows(i).Item(itmID).ToString))
-                        reparacion_numero = CInt(Valor(tbl.Rows(i).Item(itmCodigo).ToString))
+                        id = CInt(mb.Valor(tbl.Rows(i).Item(itmID).ToString))
+                        reparacion_numero = CInt(mb.Valor(tbl.Rows(i).Item(itmCodigo).ToString))
                         plu = tbl.Rows(i).Item(campoDescripcion).ToString
                         desclarga = tbl.Rows(i).Item("desclarga").ToString
-                        entrega_fecha = string2Date(tbl.Rows(i).Item("entrega_fecha").ToString)
-                        reparador = CInt(Valor(tbl.Rows(i).Item("reparador").ToString))
-                        recibido_fecha = string2Date(tbl.Rows(i).Item("recibido_fecha").ToString)
-                        asignada_fecha = string2Date(tbl.Rows(i).Item("asignada_fecha").ToString)
-                        reparada_fecha = string2Date(tbl.Rows(i).Item("reparada_fecha").ToString)
-                        avisada_fecha = string2Date(tbl.Rows(i).Item("avisada_fecha").ToString)
-                        recogida_fecha = string2Date(tbl.Rows(i).Item("recogida_fecha").ToString)
-                        reparacion_estado = CInt(Valor(tbl.Rows(i).Item("reparacion_estado").ToString))
-                        correlativo = CInt(Valor(tbl.Rows(i).Item(campoCorrelativo).ToString))
+                        entrega_fecha = mb.string2Date(tbl.Rows(i).Item("entrega_fecha").ToString)
+                        reparador = CInt(mb.Valor(tbl.Rows(i).Item("reparador").ToString))
+                        recibido_fecha = mb.string2Date(tbl.Rows(i).Item("recibido_fecha").ToString)
+                        asignada_fecha = mb.string2Date(tbl.Rows(i).Item("asignada_fecha").ToString)
+                        reparada_fecha = mb.string2Date(tbl.Rows(i).Item("reparada_fecha").ToString)
+                        avisada_fecha = mb.string2Date(tbl.Rows(i).Item("avisada_fecha").ToString)
+                        recogida_fecha = mb.string2Date(tbl.Rows(i).Item("recogida_fecha").ToString)
+                        reparacion_estado = CInt(mb.Valor(tbl.Rows(i).Item("reparacion_estado").ToString))
+                        correlativo = CInt(mb.Valor(tbl.Rows(i).Item(campoCorrelativo).ToString))
 
                         If Not cnx.executeNonQuery("update reparaciones_plu" & getString() & getWhere()) Then Return False
                     Next
@@ -249,19 +248,19 @@ Public Class clsReparacionesPlu
                 If Not tbl Is Nothing Then
                     For i = 0 To tbl.Rows.Count - 1
                         limpiar()
-                        id = CInt(Valor(tbl.Rows(i).Item(itmID).ToString))
-                        reparacion_numero = CInt(Valor(tbl.Rows(i).Item(itmCodigo).ToString))
+                        id = CInt(mb.Valor(tbl.Rows(i).Item(itmID).ToString))
+                        reparacion_numero = CInt(mb.Valor(tbl.Rows(i).Item(itmCodigo).ToString))
                         plu = tbl.Rows(i).Item(campoDescripcion).ToString
                         desclarga = tbl.Rows(i).Item("desclarga").ToString
-                        entrega_fecha = string2Date(tbl.Rows(i).Item("entrega_fecha").ToString)
-                        reparador = CInt(Valor(tbl.Rows(i).Item("reparador").ToString))
-                        recibido_fecha = string2Date(tbl.Rows(i).Item("recibido_fecha").ToString)
-                        asignada_fecha = string2Date(tbl.Rows(i).Item("asignada_fecha").ToString)
-                        reparada_fecha = string2Date(tbl.Rows(i).Item("reparada_fecha").ToString)
-                        avisada_fecha = string2Date(tbl.Rows(i).Item("avisada_fecha").ToString)
-                        recogida_fecha = string2Date(tbl.Rows(i).Item("recogida_fecha").ToString)
-                        reparacion_estado = CInt(Valor(tbl.Rows(i).Item("reparacion_estado").ToString))
-                        correlativo = CInt(Valor(tbl.Rows(i).Item(campoCorrelativo).ToString))
+                        entrega_fecha = mb.string2Date(tbl.Rows(i).Item("entrega_fecha").ToString)
+                        reparador = CInt(mb.Valor(tbl.Rows(i).Item("reparador").ToString))
+                        recibido_fecha = mb.string2Date(tbl.Rows(i).Item("recibido_fecha").ToString)
+                        asignada_fecha = mb.string2Date(tbl.Rows(i).Item("asignada_fecha").ToString)
+                        reparada_fecha = mb.string2Date(tbl.Rows(i).Item("reparada_fecha").ToString)
+                        avisada_fecha = mb.string2Date(tbl.Rows(i).Item("avisada_fecha").ToString)
+                        recogida_fecha = mb.string2Date(tbl.Rows(i).Item("recogida_fecha").ToString)
+                        reparacion_estado = CInt(mb.Valor(tbl.Rows(i).Item("reparacion_estado").ToString))
+                        correlativo = CInt(mb.Valor(tbl.Rows(i).Item(campoCorrelativo).ToString))
 
                         If Not cnx.executeNonQuery("insert into reparaciones_plu" & getString()) Then Return False
                     Next
@@ -368,7 +367,7 @@ Public Class clsReparacionesPlu
     ''' </summary>
     Public Function arreglos() As Boolean
         Do
-            Dim miarreglo As Integer = CInt(Valor(cnx.getCombo("Ingrese el Tipo de Arreglo", "Arreglos", "select reparacion_tipo,descripcion from reparaciones_tipos", "Arreglos", "N")))
+            Dim miarreglo As Integer = CInt(mb.Valor(cnx.getCombo("Ingrese el Tipo de Arreglo", "Arreglos", "select reparacion_tipo,descripcion from reparaciones_tipos", "Arreglos", "N")))
             If miarreglo = 0 Then Exit Do
             If cnx.executeScalar("select count(*) from reparaciones_arreglos where reparacion_numero=" & reparacion_numero & " and correlativo=" & correlativo & " and reparacion_tipo=" & miarreglo) <> 0 Then
                 If MsgBox("Arreglo ya ha sido asignado. ¿Desea eliminarlo?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2) = MsgBoxResult.No Then Return False

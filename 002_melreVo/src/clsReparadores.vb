@@ -33,9 +33,9 @@ Public Class clsReparadores
         nombre = ""
 
 
-        itmID = cnx.get_executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto("id"))
-        itmCodigo = cnx.get_executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoCodigo))
-        itmDescripcion = cnx.get_executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoDescripcion))
+        itmID = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto("id"))
+        itmCodigo = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoCodigo))
+        itmDescripcion = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoDescripcion))
     End Sub
 
     ''' <summary>
@@ -54,11 +54,11 @@ Public Class clsReparadores
     ''' </summary>
     Public Function buscar(iReparador As Integer) As Boolean
         Dim rs As New Libreria.clsDataTable
-        Dim reg As Libreria.clsDataRow
+        Dim reg As DataRow
 
         reparador = iReparador
 
-        rs = cnx.get_tabla("select * from reparadores where reparador=" & reparador)
+        rs = cnx.tabla("select * from reparadores where reparador=" & reparador)
 
         If rs.eof Then
             limpiar()
@@ -118,7 +118,7 @@ Public Class clsReparadores
 
             reparador = cnx.proximaLlave(grid_tabla, campoCodigo, True, 0, 9999, "")
             nombre = campoCodigo & reparador
-            If cnx.get_executeNonQuery("insert into reparadores" & getString()) = False Then Return (False)
+            If cnx.executeNonQuery("insert into reparadores" & getString()) = False Then Return (False)
 
             Return (True)
         Catch ex As Exception
@@ -128,7 +128,7 @@ Public Class clsReparadores
     End Function
     Public Function actualizar() As Boolean
         Try
-            If cnx.get_executeNonQuery("update reparadores" & getString() & getWhere()) = False Then Return (False)
+            If cnx.executeNonQuery("update reparadores" & getString() & getWhere()) = False Then Return (False)
 
             Return (True)
         Catch ex As Exception
@@ -145,7 +145,7 @@ Public Class clsReparadores
         If existe Then Return (False)
 
         Try
-            existe = (cnx.get_executeNonQuery("delete from reparadores" & getWhere()) = False)
+            existe = (cnx.executeNonQuery("delete from reparadores" & getWhere()) = False)
             If existe Then Return (False)
 
             Return (True)
@@ -181,7 +181,7 @@ Public Class clsReparadores
                         reparador = mb.Valor(miDT.Rows(fila).Item(itmCodigo).ToString())
                         nombre = miDT.Rows(fila).Item(itmDescripcion).ToString()
 
-                        If cnx.get_executeNonQuery("update reparadores" & getString() & getWhere()) = False Then Return (False)
+                        If cnx.executeNonQuery("update reparadores" & getString() & getWhere()) = False Then Return (False)
                     Next
                 End If
             End If
@@ -198,7 +198,7 @@ Public Class clsReparadores
                         reparador = mb.Valor(miDT.Rows(fila).Item(itmCodigo).ToString())
                         nombre = miDT.Rows(fila).Item(itmDescripcion).ToString()
 
-                        If cnx.get_executeNonQuery("insert into reparadores" & getString()) = False Then Return (False)
+                        If cnx.executeNonQuery("insert into reparadores" & getString()) = False Then Return (False)
                     Next
                 End If
             End If
@@ -220,7 +220,7 @@ Public Class clsReparadores
                         reparador = miReg.Item(itmCodigo, DataRowVersion.Original).ToString()
                         nombre = miReg.Item(itmDescripcion, DataRowVersion.Original).ToString()
 
-                        If cnx.get_executeNonQuery("delete from reparadores" & getWhere()) = False Then Return (False)
+                        If cnx.executeNonQuery("delete from reparadores" & getWhere()) = False Then Return (False)
                     Next
                 End If
             End If
@@ -263,7 +263,7 @@ Public Class clsReparadores
                     Return (False)
                 End If
 
-                If cnx.get_executeScalar("select count(*) from reparadores where reparador=" & mb.texto(sValor)) Then
+                If cnx.executeScalar("select count(*) from reparadores where reparador=" & mb.texto(sValor)) Then
                     MsgBox("El código ya existe", MsgBoxStyle.Critical)
                     Return (False)
                 End If
@@ -280,7 +280,7 @@ Public Class clsReparadores
 
                 ' Rows with this row's own code are excluded, so keeping the current name does not
                 ' count as a duplicate.
-                If cnx.get_executeScalar("select count(*) from reparadores where reparador<>" & mb.texto(miDataSet.Tables(0).Rows(iFila).Item(1).ToString()) & " and " & campoDescripcion & "=" & mb.texto(sValor)) Then
+                If cnx.executeScalar("select count(*) from reparadores where reparador<>" & mb.texto(miDataSet.Tables(0).Rows(iFila).Item(1).ToString()) & " and " & campoDescripcion & "=" & mb.texto(sValor)) Then
                     MsgBox("El nombre ya existe", MsgBoxStyle.Critical)
                     Return (False)
                 End If
@@ -308,6 +308,7 @@ Public Class clsReparadores
         sql.Add(") ENGINE=MyISAM DEFAULT CHARSET=latin1 ")
 
         cnx.tablaCrear(sql.Texto)
+        cnx.gridCrear(grid_catalogo, grid_catalogo, grid_tabla)
     End Sub
 
     ''' <summary>

@@ -34,9 +34,9 @@ Public Class clsTipos
         descripcion = ""
         puntos = 0
 
-        itmID = cnx.get_executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto("id"))
-        itmCodigo = cnx.get_executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoCodigo))
-        itmDescripcion = cnx.get_executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoDescripcion))
+        itmID = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto("id"))
+        itmCodigo = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoCodigo))
+        itmDescripcion = cnx.executeString("select titulo from grd_detalle where catalogo=" & mb.texto(grid_catalogo) & " and tabla=" & mb.texto(grid_tabla) & " and campo=" & mb.texto(campoDescripcion))
     End Sub
 
     ''' <summary>
@@ -55,11 +55,11 @@ Public Class clsTipos
     ''' </summary>
     Public Function buscar(iTipo As Integer) As Boolean
         Dim rs As New Libreria.clsDataTable
-        Dim reg As Libreria.clsDataRow
+        Dim reg As DataRow
 
         reparacion_tipo = iTipo
 
-        rs = cnx.get_tabla("select * from reparaciones_tipos where reparacion_tipo=" & reparacion_tipo)
+        rs = cnx.tabla("select * from reparaciones_tipos where reparacion_tipo=" & reparacion_tipo)
 
         If rs.eof Then
             limpiar()
@@ -119,7 +119,7 @@ Public Class clsTipos
 
             reparacion_tipo = cnx.proximaLlave(grid_tabla, campoCodigo, True, 0, 9999, "")
             descripcion = campoCodigo & reparacion_tipo
-            If cnx.get_executeNonQuery("insert into reparaciones_tipos" & getString()) = False Then Return (False)
+            If cnx.executeNonQuery("insert into reparaciones_tipos" & getString()) = False Then Return (False)
 
             Return (True)
         Catch ex As Exception
@@ -129,7 +129,7 @@ Public Class clsTipos
     End Function
     Public Function actualizar() As Boolean
         Try
-            If cnx.get_executeNonQuery("update reparaciones_tipos" & getString() & getWhere()) = False Then Return (False)
+            If cnx.executeNonQuery("update reparaciones_tipos" & getString() & getWhere()) = False Then Return (False)
 
             Return (True)
         Catch ex As Exception
@@ -146,7 +146,7 @@ Public Class clsTipos
         If existe Then Return (False)
 
         Try
-            existe = (cnx.get_executeNonQuery("delete from reparaciones_tipos" & getWhere()) = False)
+            existe = (cnx.executeNonQuery("delete from reparaciones_tipos" & getWhere()) = False)
             If existe Then Return (False)
 
             Return (True)
@@ -182,7 +182,7 @@ Public Class clsTipos
                         descripcion = miDT.Rows(fila).Item(itmDescripcion).ToString()
                         puntos = mb.Valor(miDT.Rows(fila).Item("puntos").ToString())
 
-                        If cnx.get_executeNonQuery("update reparaciones_tipos" & getString() & getWhere()) = False Then Return (False)
+                        If cnx.executeNonQuery("update reparaciones_tipos" & getString() & getWhere()) = False Then Return (False)
                     Next
                 End If
             End If
@@ -201,7 +201,7 @@ Public Class clsTipos
                         descripcion = miDT.Rows(fila).Item(itmDescripcion).ToString()
                         puntos = mb.Valor(miDT.Rows(fila).Item("puntos").ToString())
 
-                        If cnx.get_executeNonQuery("insert into reparaciones_tipos" & getString()) = False Then Return (False)
+                        If cnx.executeNonQuery("insert into reparaciones_tipos" & getString()) = False Then Return (False)
                     Next
                 End If
             End If
@@ -223,7 +223,7 @@ Public Class clsTipos
                         reparacion_tipo = miReg.Item(itmCodigo, DataRowVersion.Original).ToString()
                         descripcion = miReg.Item(itmDescripcion, DataRowVersion.Original).ToString()
 
-                        If cnx.get_executeNonQuery("delete from reparaciones_tipos" & getWhere()) = False Then Return (False)
+                        If cnx.executeNonQuery("delete from reparaciones_tipos" & getWhere()) = False Then Return (False)
                     Next
                 End If
             End If
@@ -265,7 +265,7 @@ Public Class clsTipos
                     Return (False)
                 End If
 
-                If cnx.get_executeScalar("select count(*) from reparaciones_tipos where reparacion_tipo=" & mb.texto(sValor)) Then
+                If cnx.executeScalar("select count(*) from reparaciones_tipos where reparacion_tipo=" & mb.texto(sValor)) Then
                     MsgBox("El código ya existe", MsgBoxStyle.Critical)
                     Return (False)
                 End If
@@ -280,7 +280,7 @@ Public Class clsTipos
                     Return (False)
                 End If
 
-                If cnx.get_executeScalar("select count(*) from reparaciones_tipos where descripcion=" & mb.texto(sValor)) Then
+                If cnx.executeScalar("select count(*) from reparaciones_tipos where descripcion=" & mb.texto(sValor)) Then
                     MsgBox("El descripcion ya existe", MsgBoxStyle.Critical)
                     Return (False)
                 End If
@@ -316,6 +316,7 @@ Public Class clsTipos
         sql.Add(") ENGINE=MyISAM DEFAULT CHARSET=latin1 ")
 
         cnx.tablaCrear(sql.Texto)
+        cnx.gridCrear(grid_catalogo, grid_catalogo, grid_tabla)
     End Sub
 
     ''' <summary>

@@ -9,7 +9,7 @@ Public Class frmArreglos
         With grd
             .estructuraBorrar()
             .conexion = cnx
-            .modoAsignar(Libreria.mbGrid.modo.seleccion)
+            .modoAsignar(Libreria.mbGrid.modo.esConsulta)
 
             .colNumeroAdd(cnx.base, "reparaciones_arreglos", "id", "ID", "N0", True, True)
             .colNumeroAdd(cnx.base, "reparaciones_arreglos", "reparacion_numero", "Reparacion_Numero", "N0", True, False)

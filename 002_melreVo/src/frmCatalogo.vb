@@ -12,7 +12,7 @@ Public Class frmCatalogo
         Me.Text = CStr(clase.grid_catalogo)
 
         grd.conexion = con
-        grd.catalogo(clase, Libreria.mbGrid.modo.mantenimiento, "", "", "")
+        grd.catalogo(clase, Libreria.mbGrid.modo.esCatalogo, "", "", "")
     End Sub
 
     Private Sub frmCatalogo_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed

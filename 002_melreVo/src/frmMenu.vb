@@ -66,7 +66,7 @@ Public Class frmMenu
         With reporte
             ' The path is plain concatenation, so dirrep must end with a separator. No formulas
             ' are passed.
-            .impresionConFormulas(con.glb.dirrep & "reparaciones\", "Reparaciones.rpt", clsReporte.enumVistaPrevia.Normal, New String() {})
+            .impresionConFormulas(con.glb.dirrep & "reparaciones\", "Reparaciones.rpt", clsReporte.enumVistaPrevia.Preguntar, New String() {})
         End With
     End Sub
 #End Region

@@ -36,7 +36,7 @@ Public Class frmReparaciones
     ElseIf opcTodas.Checked = True Then
     End If
 
-    grd.catalogo(Me.cla, grd.modo.catalogo, cWhere, cWhereInterno, "")
+    grd.catalogo(Me.cla, grd.modo.esConsulta, cWhere, cWhereInterno, "")
     bDataBindingComplete = True
     botones()
   End Sub
@@ -115,15 +115,15 @@ Public Class frmReparaciones
   Private Function tiqueteEncabezado(ByVal bConEmpresa As Boolean) As String
     Dim ls As New clsString
     Dim rs As New clsDataTable
-    rs = cnx.get_tabla("select * from maetie where tienda=" & cnx.caj.tienda)
+    rs = cnx.tabla("select * from maetie where tienda=" & cnx.caj.tienda)
     ls.Clear()
     ls.linea(mb.centra("COMPROBANTE DE REPARACION", cnx.caj.tiquete_ancho))
     If bConEmpresa = True Then
-      ls.linea(mb.centra(rs.get_texto("empresa"), cnx.caj.tiquete_ancho))
-      ls.linea(mb.centra(rs.get_texto("nombre"), cnx.caj.tiquete_ancho))
-      ls.linea(mb.centra(rs.get_texto("direccion"), cnx.caj.tiquete_ancho))
+      ls.linea(mb.centra(rs.texto("empresa"), cnx.caj.tiquete_ancho))
+      ls.linea(mb.centra(rs.texto("nombre"), cnx.caj.tiquete_ancho))
+      ls.linea(mb.centra(rs.texto("direccion"), cnx.caj.tiquete_ancho))
       ' The phone line is skipped when the value is empty or ".".
-      If rs.get_texto("telefono") <> "" And rs.get_texto("telefono") <> "." Then ls.linea(mb.centra("Telefono: " & rs.get_texto("telefono"), cnx.caj.tiquete_ancho))
+      If rs.texto("telefono") <> "" And rs.texto("telefono") <> "." Then ls.linea(mb.centra("Telefono: " & rs.texto("telefono"), cnx.caj.tiquete_ancho))
     End If
     ls.linea(mb.repeat(cnx.caj.tiquete_ancho, "-"))
     ls.linea("NUMERO..: " & Me.cla.reparacion_numero)
@@ -139,7 +139,7 @@ Public Class frmReparaciones
     If Me.cla.buscar(Me.grd.columnaValor(grd.columnaTituloPos("reparacion_numero"))) = False Then Return
     ' Printing stops before anything is sent if any item of this order has no repair assigned. The
     ' left join leaves reparaciones_arreglos.id null for such items.
-    If cnx.get_executeScalar("select count(*) from reparaciones_plu left join reparaciones_arreglos using(reparacion_numero,correlativo) where reparaciones_plu.reparacion_numero=" & Me.cla.reparacion_numero & " and reparaciones_arreglos.id is null") <> 0 Then
+    If cnx.executeScalar("select count(*) from reparaciones_plu left join reparaciones_arreglos using(reparacion_numero,correlativo) where reparaciones_plu.reparacion_numero=" & Me.cla.reparacion_numero & " and reparaciones_arreglos.id is null") <> 0 Then
       MsgBox("Existen productos que no tienen asignado que arreglo se le va a hacer. Asignelos", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly)
       Return
     End If
@@ -148,25 +148,25 @@ Public Class frmReparaciones
     Dim cText As New clsString
     cText.Clear()
     cText.Add(cTiquete)
-    Dim rd As clsDataTable = Me.cnx.get_tabla("select * from reparaciones_plu where reparacion_numero=" & Me.cla.reparacion_numero & " order by correlativo")
+    Dim rd As clsDataTable = Me.cnx.tabla("select * from reparaciones_plu where reparacion_numero=" & Me.cla.reparacion_numero & " order by correlativo")
     Dim clsTem As New clsString
     Dim rdTem As clsDataTable
     Dim cTempLinea As String
     While rd.eof = False
-      cText.linea("No: " & rd.get_texto("correlativo") & " " & rd.get_texto("desclarga"))
+      cText.linea("No: " & rd.texto("correlativo") & " " & rd.texto("desclarga"))
       clsTem.Clear()
       clsTem.Add("ENTREGAR: " & Format(rd.fields("entrega_fecha"), "dd/MM/yyyy"))
-      rdTem = Me.cnx.get_tabla("select reparaciones_tipos.descripcion from reparaciones_arreglos inner join reparaciones_tipos using(reparacion_tipo) where reparacion_numero=" & Me.cla.reparacion_numero & " and correlativo=" & rd.get_texto("correlativo"))
+      rdTem = Me.cnx.tabla("select reparaciones_tipos.descripcion from reparaciones_arreglos inner join reparaciones_tipos using(reparacion_tipo) where reparacion_numero=" & Me.cla.reparacion_numero & " and correlativo=" & rd.texto("correlativo"))
       clsTem.Add(" REPARAR:")
       Do While rdTem.eof = False
         ' Joins the repairs into one phrase. Three rows A, B, C give " REPARAR: A,B y C". With a
         ' single row, position 0 is also the last, and the first branch wins, so no " y " appears.
         If rdTem.absoluteposition = 0 Then
-          clsTem.Add(" " & rdTem.get_texto("descripcion"))
+          clsTem.Add(" " & rdTem.texto("descripcion"))
         ElseIf rdTem.absoluteposition = (rdTem.recordCount - 1) Then
-          clsTem.Add(" y " & rdTem.get_texto("descripcion"))
+          clsTem.Add(" y " & rdTem.texto("descripcion"))
         Else
-          clsTem.Add("," & rdTem.get_texto("descripcion"))
+          clsTem.Add("," & rdTem.texto("descripcion"))
         End If
         rdTem.moveNext()
       Loop
@@ -186,24 +186,24 @@ Public Class frmReparaciones
     tm.imprime(cText.Texto)
     'Ahora todo de nuevo
     cTiquete = tiqueteEncabezado(False)
-    rd = Me.cnx.get_tabla("select * from reparaciones_plu where reparacion_numero=" & Me.cla.reparacion_numero & " order by correlativo")
+    rd = Me.cnx.tabla("select * from reparaciones_plu where reparacion_numero=" & Me.cla.reparacion_numero & " order by correlativo")
     Do While rd.eof = False
       cText.Clear()
       cText.Add(cTiquete)
-      cText.linea("No: " & rd.get_texto("correlativo") & " " & rd.get_texto("desclarga"))
+      cText.linea("No: " & rd.texto("correlativo") & " " & rd.texto("desclarga"))
       clsTem.Clear()
       clsTem.Add("ENTREGAR: " & Format(rd.fields("entrega_fecha"), "dd/MM/yyyy"))
       ' Unlike the summary pass, this query also reads puntos, which is printed in parentheses
       ' after each repair.
-      rdTem = Me.cnx.get_tabla("select reparaciones_tipos.descripcion,puntos from reparaciones_arreglos inner join reparaciones_tipos using(reparacion_tipo) where reparacion_numero=" & Me.cla.reparacion_numero & " and correlativo=" & rd.get_texto("correlativo"))
+      rdTem = Me.cnx.tabla("select reparaciones_tipos.descripcion,puntos from reparaciones_arreglos inner join reparaciones_tipos using(reparacion_tipo) where reparacion_numero=" & Me.cla.reparacion_numero & " and correlativo=" & rd.texto("correlativo"))
       clsTem.Add(" REPARAR:")
       Do While rdTem.eof = False
         If rdTem.absoluteposition = 0 Then
-          clsTem.Add(" " & rdTem.get_texto("descripcion") & "(" & rdTem.get_texto("puntos") & ")")
+          clsTem.Add(" " & rdTem.texto("descripcion") & "(" & rdTem.texto("puntos") & ")")
         ElseIf rdTem.absoluteposition = (rdTem.recordCount - 1) Then
-          clsTem.Add(" y " & rdTem.get_texto("descripcion") & "(" & rdTem.get_texto("puntos") & ")")
+          clsTem.Add(" y " & rdTem.texto("descripcion") & "(" & rdTem.texto("puntos") & ")")
         Else
-          clsTem.Add("," & rdTem.get_texto("descripcion") & "(" & rdTem.get_texto("puntos") & ")")
+          clsTem.Add("," & rdTem.texto("descripcion") & "(" & rdTem.texto("puntos") & ")")
         End If
         rdTem.moveNext()
       Loop

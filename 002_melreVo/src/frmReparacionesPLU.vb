@@ -17,7 +17,7 @@ Public Class frmReparacionesPLU
         cla = clase
         grd.conexion = con
         ' The grid shows only the items of this repair order.
-        grd.catalogo(cla, Libreria.mbGrid.modo.seleccionar, "reparacion_numero=" & cla.reparacion_numero, "", "")
+        grd.catalogo(cla, Libreria.mbGrid.modo.esConsulta, "reparacion_numero=" & cla.reparacion_numero, "", "")
 
     End Sub
 
@@ -269,7 +269,7 @@ Public Class frmReparacionesPLU
             ' every cell change.
             .estructuraBorrar()
             .conexion = cnx
-            .modoAsignar(mbGrid.modo.seleccionar)
+            .modoAsignar(mbGrid.modo.esConsulta)
             .colTextoAdd(cnx.base, "reparaciones_tipos", "descripcion", "Arreglo", True, True)
             .mostrar("reparaciones_arreglos inner join reparaciones_tipos using(reparacion_tipo)", "reparacion_numero=" & cla.reparacion_numero & " and correlativo=" & cla.correlativo, "", "")
         End With

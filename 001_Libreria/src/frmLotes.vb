@@ -1,0 +1,52 @@
+''' <summary>
+''' Pide lote y cantidad de cada ingrediente con trazabilidad de la receta de plu, y los deja en
+''' formula_lote para el usuario y el documento.
+''' </summary>
+Public Class frmLotes
+    Inherits System.Windows.Forms.Form
+    Public tienda As Integer
+    Public tipodoc As Integer
+    Public documento As String
+    Public plu As String
+    Public cantidad As Double
+    Private bOK As Boolean
+    Private grd As New DataGridView
+    Private WithEvents botOk As New Button
+    Private cnx As conexion
+    Public ReadOnly Property Ok() As Boolean
+        Get
+            Return bOK
+        End Get
+    End Property
+    Public Sub New(ByVal con As conexion)
+        cnx = con
+        Me.Text = "Lotes"
+        Me.ClientSize = New Size(420, 260)
+        grd.SetBounds(5, 5, 410, 220)
+        botOk.SetBounds(340, 230, 75, 25)
+        botOk.Text = "Ok"
+        Me.Controls.AddRange(New Control() {grd, botOk})
+    End Sub
+    Private Sub frmLotes_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Me.Text = "Lotes de " & plu & " (" & cantidad & ")"
+        grd.DataSource = cnx.tabla("select detfor.envplu, '' as lote, detfor.cantidad*" & mb.Valor(cantidad).ToString(System.Globalization.CultureInfo.InvariantCulture) & " as lote_cantidad from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=" & mb.texto(plu) & " and maeplu.trazabilidad='S'")
+    End Sub
+    Private Sub botOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles botOk.Click
+        Dim r As New clsRegistro
+        If Not cnx.executeNonQuery("delete from formula_lote where usuario=" & cnx.usr.codigo & " and tienda=" & tienda & " and tipodoc=" & tipodoc & " and documento=" & mb.texto(documento) & " and plu=" & mb.texto(plu)) Then Exit Sub
+        For Each f As DataRow In CType(grd.DataSource, DataTable).Rows
+            r.limpiar()
+            r.Add("usuario", cnx.usr.codigo)
+            r.Add("tienda", tienda)
+            r.Add("tipodoc", tipodoc)
+            r.Add("documento", documento)
+            r.Add("plu", plu)
+            r.Add("envplu", f("envplu").ToString)
+            r.Add("lote", f("lote").ToString)
+            r.Add("lote_cantidad", mb.Valor(f("lote_cantidad")))
+            If Not cnx.executeNonQuery("insert into formula_lote " & r.getString) Then Exit Sub
+        Next
+        bOK = True
+        Me.Hide()
+    End Sub
+End Class
