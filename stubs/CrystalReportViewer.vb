@@ -10,12 +10,19 @@ Namespace CrystalDecisions.Windows.Forms
     Public Class CrystalReportViewer
         Inherits Control
 
-        Private ReadOnly caja As New TextBox With {.Multiline = True, .ReadOnly = True, .WordWrap = False,
-            .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .Font = New Font(FontFamily.GenericMonospace, 9.0F)}
+        Private ReadOnly caja As New TextBox With {.Font = New Font(FontFamily.GenericMonospace, 9.0F), .Multiline = True,
+            .ReadOnly = True, .WordWrap = False, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill}
         Private fuente As ReportDocument
 
         Public Sub New()
             Controls.Add(caja)
+        End Sub
+
+        ' Under Mono the text box takes a one-line height when its handle is made, after the
+        ' layout: lay it out again once the control and its children exist.
+        Protected Overrides Sub OnCreateControl()
+            MyBase.OnCreateControl()
+            PerformLayout()
         End Sub
 
         ' Only a ReportDocument (or Nothing) is taken.
