@@ -1,0 +1,22 @@
+''' <summary>
+''' One connection for all tests, built the way frmMenu_Load builds it: New conexion reads the
+''' settings file beside the running exe, here a copy of the shipped one pointed at melrevo_test.
+''' </summary>
+Public Module Comun
+    Private cnx As conexion
+    Public Function con() As conexion
+        If cnx Is Nothing Then
+            Dim sPlano As String = IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Comun).Assembly.Location), "../../../002_melreVo/melreVoodbc.txt"))
+            ' Under the test runner Application.ProductName is that of the calling assembly.
+            IO.File.WriteAllText(Application.StartupPath & "\Libreriaodbc.txt", sPlano.Replace("DATABASE=melrevo;", "DATABASE=melrevo_test;"))
+            cnx = New conexion
+        End If
+        Return cnx
+    End Function
+    ''' <summary>The seeded active cashier, signed in through the members frmLogin uses.</summary>
+    Public Function conFirmado() As conexion
+        con().usr.iSistema = clsUsuario.sistema.reparaciones
+        cnx.usr.buscar("1")
+        Return cnx
+    End Function
+End Module

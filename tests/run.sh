@@ -1,0 +1,14 @@
+#!/usr/bin/env bash
+# Builds every project and runs the tests under Mono against the local MariaDB (database
+# melrevo_test, made from the program's schema). Needs MariaDB running and an X display.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+dotnet build tests/Tests.vbproj -nologo -v q -clp:NoSummary
+sed 's/`melrevo`/`melrevo_test`/g' 002_melreVo/sql/schema.sql | mysql -uroot
+export MONO_IOMAP=all DISPLAY="${DISPLAY:-:99}" STUBS_SPOOL="$PWD/tests/bin/spool"
+set +e
+mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" tests/bin/Debug/Tests.dll -noshadow -parallel none | tee tests/bin/result.txt
+rc=${PIPESTATUS[0]}
+set -e
+awk '/Total:/ {gsub(",",""); for (i=1;i<=NF;i++) {if ($i=="Total:") t=$(i+1); if ($i=="Failed:") f=$(i+1); if ($i=="Errors:") e=$(i+1)}} END {if (t == "") {print "0 passed, 1 failed"; exit 1} print t-f-e " passed, " f+e " failed"}' tests/bin/result.txt
+exit $rc
