@@ -5,6 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 dotnet build tests/Tests.vbproj -nologo -v q -clp:NoSummary
 sed 's/`melrevo`/`melrevo_test`/g' 002_melreVo/sql/schema.sql | mysql -uroot
+mysql -uroot melrevo_test < 001_Libreria/sql/schema.sql
 export MONO_IOMAP=all DISPLAY="${DISPLAY:-:99}" STUBS_SPOOL="$PWD/tests/bin/spool"
 set +e
 mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" tests/bin/Debug/Tests.dll -noshadow -parallel none | tee tests/bin/result.txt

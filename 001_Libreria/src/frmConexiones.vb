@@ -171,8 +171,8 @@ Public Class frmConexiones
     Private Sub botConectar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles botConectar.Click
         conectar()
         Ok = True
-        ' Hidden, not closed, so the caller can still read Ok and cnx.
-        Me.Hide()
+        ' DialogResult ends the dialog without disposing it (Hide left the owner disabled under Mono), so the caller can still read Ok and cnx.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botEliminar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botEliminar.Click
@@ -358,7 +358,7 @@ Public Class frmConexiones
     End Sub
     Private Sub botSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botSalir.Click
         Ok = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botNueva_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botNueva.Click

@@ -71,46 +71,46 @@ Public Class frmImpresionPrevia
         iOpcion = opciones.imprimir
         ' Hide rather than Close keeps the form alive, so the caller can still read Opcion and
         ' impresora once the dialog returns.
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botVistaPrevia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botVistaPrevia.Click
         iOpcion = opciones.vistaprevia
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botExcel.Click
         iOpcion = opciones.exportarExcel
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botSalir.Click
         iOpcion = opciones.salir
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botExcelDatos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botExcelDatos.Click
         iOpcion = opciones.exportarExcelDatos
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botHTML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botHTML.Click
         iOpcion = opciones.exportarHTML
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botPDF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botPDF.Click
         iOpcion = opciones.exportarPDF
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botTexto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botTexto.Click
         iOpcion = opciones.exportarTexto
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub botWord_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botWord.Click
         iOpcion = opciones.exportarWord
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 End Class

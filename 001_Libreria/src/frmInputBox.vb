@@ -16,12 +16,12 @@ Public Class frmInputBox
         End Get
     End Property
     ''' <summary>
-    ''' Hiding instead of closing keeps the instance alive, so the caller can still read ok after
+    ''' Ending through DialogResult (not Hide, which left the owner disabled under Mono) keeps the instance alive, so the caller can still read ok after
     ''' the dialog returns.
     ''' </summary>
     Private Sub botCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botCancelar.Click
         bOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     ''' <summary>
@@ -46,7 +46,7 @@ Public Class frmInputBox
             txt.Focus()
         Else
             bOK = True
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
         End If
     End Sub
 

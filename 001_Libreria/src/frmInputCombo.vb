@@ -35,7 +35,7 @@ Public Class frmInputCombo
     Private Sub botCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botCancelar.Click
         sCod = ""
         bOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     ''' <summary>
@@ -45,7 +45,7 @@ Public Class frmInputCombo
         sCod = cbo.codigoTexto
         sDes = cbo.descripcion
         bOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cbo_Seleccion(ByVal sCodigo As String, ByVal sDescripcion As String) Handles cbo.Seleccion

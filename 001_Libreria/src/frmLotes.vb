@@ -47,6 +47,6 @@ Public Class frmLotes
             If Not cnx.executeNonQuery("insert into formula_lote " & r.getString) Then Exit Sub
         Next
         bOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 End Class

@@ -22,6 +22,6 @@ Public Class frmResultados
     Private Sub grd_Seleccion(ByVal sCodigo As String, ByVal sDescripcion As String) Handles grd.Seleccion
         sCodigoValor = sCodigo
         sDescripcionValor = sDescripcion
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 End Class
