@@ -29,7 +29,7 @@ Public Class FirmaTests
     Public Sub BitacoraAntesDeFirmarYConRegistro()
         Dim c As conexion = con()
         c.usr = New clsUsuario(c)
-        Dim sSQL As String = "insert into vvendedores set codvendedor='T1',nombre='PRUEBA BITACORA'"
+        Dim sSQL As String = "insert into vvendedores set codvendedor='T1',nombre='PRUEBA " & Now.Ticks & "'"
         Assert.True(c.executeNonQuery(sSQL))
         Dim t As clsDataTable = c.tabla("select * from " & c.glb.bitacora & " where `sql`=" & mb.texto(sSQL))
         Assert.Equal(1, t.recordCount)
