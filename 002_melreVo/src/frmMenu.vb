@@ -31,11 +31,11 @@ Public Class frmMenu
         setBackGroundColorOfMDIForm()
         con = New conexion
         ' Sign-in is only offered when the connection succeeded; otherwise this window closes
-        ' without prompting.
+        ' without prompting, once Load has returned (Mono cannot close a main form inside Load).
         If con.conexionOk Then
             Login()
         Else
-            Me.Close()
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
         End If
     End Sub
     Private Sub mnuFirmar_Click(sender As System.Object, e As System.EventArgs) Handles mnuFirmar.Click
