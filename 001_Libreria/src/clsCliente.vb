@@ -169,9 +169,9 @@ Public Class clsCliente
             End If
         Else
             If InStr(idCliente, "-") = 0 Then
-                adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales from `maecli` where tarjeta=" & mb.texto(idCliente))
+                adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales,0 as dias_credito from `maecli` where tarjeta=" & mb.texto(idCliente))
             Else
-                adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales from `maecli` where tarjeta=" & mb.texto(idCliente) & " or nit=" & mb.texto(idCliente))
+                adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales,0 as dias_credito from `maecli` where tarjeta=" & mb.texto(idCliente) & " or nit=" & mb.texto(idCliente))
                 If adoCTE.recordCount > 1 Then
                     ' Here the user must pick a client; unlike the accounting path, there is no
                     ' cancel.
@@ -180,7 +180,7 @@ Public Class clsCliente
                         If idCliente <> "" Then Exit Do
                         MsgBox("Debe escoger un cliente", vbCritical)
                     Loop
-                    adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales from `maecli` where tarjeta=" & mb.texto(idCliente))
+                    adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales,0 as dias_credito from `maecli` where tarjeta=" & mb.texto(idCliente))
                 End If
             End If
             If adoCTE.eof Then
@@ -457,10 +457,10 @@ Public Class clsCliente
                     If adoCTE.eof Then
                         .Dato = ""
                     Else
-                        If IsDBNull(adoCTE.Fields(Campo).Value) Then
+                        If IsDBNull(adoCTE.Fields(Campo)) Then
                             .Dato = ""
                         Else
-                            .Dato = adoCTE.Fields(Campo).Value
+                            .Dato = adoCTE.Fields(Campo)
                         End If
                     End If
                 End If
@@ -486,10 +486,10 @@ Public Class clsCliente
                 If adoCTE.eof Then
                     .Dato = ""
                 Else
-                    If IsDBNull(adoCTE.Fields(.nombre).Value) Then
+                    If IsDBNull(adoCTE.Fields(.nombre)) Then
                         .Dato = ""
                     Else
-                        .Dato = adoCTE.Fields(.nombre).Value
+                        .Dato = adoCTE.Fields(.nombre)
                     End If
                 End If
             End If
@@ -513,10 +513,10 @@ Public Class clsCliente
                 If adoCTE.eof Then
                     .Dato = ""
                 Else
-                    If IsDBNull(adoCTE.Fields(.nombre).Value) Then
+                    If IsDBNull(adoCTE.Fields(.nombre)) Then
                         .Dato = ""
                     Else
-                        .Dato = adoCTE.Fields(.nombre).Value
+                        .Dato = adoCTE.Fields(.nombre)
                     End If
                 End If
             End If
@@ -774,19 +774,17 @@ Public Class clsCliente
             If newClasificacion = "" Then Exit Function
         End If
 
+        ' The max read and the insert run under one named lock, held on its own connection until
+        ' the insert is done, so two stations cannot compute the same next code.
+        Dim cBloqueo As MySqlConnection = cnx.c
+        Dim cmdBloqueo As New MySqlCommand("select get_lock('clsCliente.nuevoAdd', 30)", cBloqueo)
+        cmdBloqueo.ExecuteScalar()
         If cnx.glb.activarcontabilidad Then
-            ' The max read and the insert run under one table lock, so two stations cannot compute
-            ' the same next code. Under MySQL LOCK TABLES a session can only touch tables it has
-            ' locked, so bitacora and bitErr are locked too.
-            If cnx.executeNonQuery("LOCK TABLES " & cnx.glb.getContaBase & ".grudirectorio WRITE," & cnx.glb.bitacora & " WRITE," & cnx.glb.bitErr & " WRITE") Then
-            End If
             ' Only 10-character, hyphen-free codes that start with this store's two-digit prefix
             ' count. NIT-like codes and other stores' codes do not move the sequence. A string max
             ' works because every counted code has the same zero-padded length.
             newCliente = cnx.executeString("select max(coddirectorio) from " & cnx.glb.getContaBase & ".grudirectorio where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and length(trim(coddirectorio))=10 And InStr(coddirectorio,'-') = 0 And left(coddirectorio,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
         Else
-            If cnx.executeNonQuery("LOCK TABLES maecli WRITE," & cnx.glb.bitacora & " WRITE," & cnx.glb.bitErr & " WRITE") Then
-            End If
             newCliente = cnx.executeString("select max(tarjeta) from maecli where length(trim(tarjeta))=10 And InStr(tarjeta,'-') = 0 And left(tarjeta,2)=" & mb.texto(Format(cnx.caj.tienda, "00")))
         End If
         ' Worked example: store 3, max "0300000041". Mid from position 3 gives "00000041", which
@@ -803,11 +801,7 @@ Public Class clsCliente
             If cnx.executeNonQuery("insert into maecli set tarjeta=" & mb.texto(idCliente) & ",nombre='',direccion='',telefono='',nit=" & mb.texto(newClienteNIT) & ",email='',comercial='',limite=" & cnx.caj.cxc_limite & ",disponible=0") Then
             End If
         End If
-        ' The rdvd_venta_distribucion and grudirectorioclasifica inserts come after UNLOCK TABLES
-        ' because those tables are not in the lock list and could not be written while the lock is
-        ' held.
-        If cnx.executeNonQuery("UNLOCK TABLES") Then
-        End If
+        cBloqueo.Close()
         If cnx.glb.activarcontabilidad Then
             If cnx.glb.esDistribuidora Then
                 If cnx.executeNonQuery("insert into " & cnx.glb.getContaBase & ".rdvd_venta_distribucion set codgrupo=" & mb.texto(cnx.glb.codgrupo) & ",coddirectorio=" & mb.texto(idCliente) & ",limite_cr_cxc=" & cnx.caj.cxc_limite) Then
@@ -1178,7 +1172,7 @@ Public Class clsCliente
     Public visitaSecuencia As String
     ''' <summary>
     ''' visitaDia counts Monday as 1 through Sunday as 7; when several days are flagged the first
-    ''' one wins. With no schedule row, the day and the week are 0.
+    ''' one wins. With no schedule row, the day and the week are 0; with no day flagged, the day is 0.
     ''' </summary>
     Public Sub visitasLeer()
         Dim rs As New clsDataTable
@@ -1188,6 +1182,7 @@ Public Class clsCliente
             visitaSemana = 0
         Else
             visitaSemana = rs("semana_visita")
+            visitaDia = 0
             If rs("lunes") = 1 Then
                 visitaDia = 1
             ElseIf rs("martes") = 1 Then
@@ -1293,9 +1288,9 @@ salir:
         rs = cnx("select depto,muni,zona,escapital from clientes_ficha where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(idCliente))
         If rs.eof Then Exit Function
         If rs("escapital") = "S" Then
-            direccionCodigoPostalActual = Format(rs("depto"), "00") & Format(rs("zona"), "000")
+            direccionCodigoPostalActual = Format(rs.valor("depto"), "00") & Format(rs.valor("zona"), "000")
         Else
-            direccionCodigoPostalActual = Format(rs("depto"), "00") & Format(rs("muni"), "000")
+            direccionCodigoPostalActual = Format(rs.valor("depto"), "00") & Format(rs.valor("muni"), "000")
         End If
     End Function
     ''' <summary>

@@ -526,8 +526,7 @@ Public Class clsDetMov
 	Public Function calcCostoBruto() As Double
 		Dim Monto As Double
 		If Me.moneda = "E" Then
-			Monto = Me.euros * (1 - Me.eurosdescuento) * Me.tasaeuros
-			Monto = Me.dolares * (1 - Me.dolaresdescuento) * Me.tasadolar * (1 + Me.gastospor)
+			Monto = Me.euros * (1 - Me.eurosdescuento) * Me.tasaeuros * (1 + Me.gastospor)
 			Return Monto * (1 + Me.cnx.getPLUIVA(Me.plu) / 100)
 		ElseIf Me.moneda = "D" Then
 			Monto = Me.dolares * (1 - Me.dolaresdescuento) * Me.tasadolar * (1 + Me.gastospor)
@@ -546,11 +545,7 @@ Public Class clsDetMov
 	Public Function calcSiCosto() As Double
 		Dim Monto As Double
 		If Me.moneda = "E" Then
-			Monto = Me.euros * (1 - Me.eurosdescuento) * Me.tasaeuros
-			' For "E", the converted euro amount is written into Me.dolares. A later insert or
-			' update stores that value instead of the original.
-			Me.dolares = Monto
-			Monto = Me.dolares * (1 - Me.dolaresdescuento) * Me.tasadolar * (1 + Me.gastospor)
+			Monto = Me.euros * (1 - Me.eurosdescuento) * Me.tasaeuros * (1 + Me.gastospor)
 		ElseIf Me.moneda = "D" Then
 			Monto = Me.dolares * (1 - Me.dolaresdescuento) * Me.tasadolar * (1 + Me.gastospor)
 		Else

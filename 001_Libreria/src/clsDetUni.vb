@@ -139,7 +139,7 @@ Public Class clsDetUni
     End Function
     Public Function leer() As Boolean
         Dim tbl As New clsDataTable
-        Dim r As clsDataRow
+        Dim r As DataRow
         tbl = cnx.tabla("select * from detuni where " & getPRIMARY())
         eof = tbl.eof
         If eof Then

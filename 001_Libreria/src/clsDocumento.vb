@@ -394,7 +394,7 @@ Public Class clsDocumento
             ' Stock is checked only when the line being saved is an exit, only when stock control
             ' is on globally, and only when it is not switched off for this object.
             If det.movimiento = "S" Then
-                If cnx.glb.activarexistencias = 1 And noValidarExistencias = False Then
+                If cnx.glb.activarexistencias And noValidarExistencias = False Then
                     nExistencia = cnx.getExistencia(mb.Valor(iTienda), r2("ENVPLU"), cnx.fecha, False)
                     ' For an exit line already saved, the sum for its id is negative, which lowers
                     ' the requirement by what that line already took. A new line has id 0, which
@@ -445,7 +445,7 @@ Public Class clsDocumento
 
         ' Only entries are checked here, since reducing or removing an entry lowers stock.
         If det.movimiento = "E" Then
-            If cnx.glb.activarexistencias = 1 Then
+            If cnx.glb.activarexistencias Then
                 Dim nCantimov As Double
                 If det.id = 0 Then
                     ' Without an id, the saved quantity is taken from the first row matching the
@@ -967,11 +967,17 @@ Public Class clsDocumento
         maePos.liquidacion_numero = mae.liquidacion_numero
         maePos.origen = mae.origen
         maePos.destino = mae.destino
+        If maePos.existe Then
+            maePos.actualizar()
+        Else
+            maePos.insertar()
+        End If
 
-        cnx.abrir(r, "SELECT hdettra.* frmo hdettra inner join maeplu using(plu) WHERE maeplu.usainventario<>'N' and tienda=" & rt("Tienda") & " and CORTE = " & rt("corte") & " AND CAJA = " & rt("Caja") & " AND TIPO = " & rt("tipo") & " and serie=" & mb.texto(rt("Serie")) & " AND TRANSAC = " & rt("Transac"), False, False)
+        cnx.abrir(r, "SELECT hdettra.* from hdettra inner join maeplu using(plu) WHERE maeplu.usainventario<>'N' and tienda=" & rt("Tienda") & " and CORTE = " & rt("corte") & " AND CAJA = " & rt("Caja") & " AND TIPO = " & rt("tipo") & " and serie=" & mb.texto(rt("Serie")) & " AND TRANSAC = " & rt("Transac"), False, False)
 
         If r.eof = False Then
-
+            nBodega = r("Bodega")
+            If nBodega = Nothing Then nBodega = r("Tienda")
         End If
 
         cnx.detmovEliminar("select * from detmov where tienda=" & rt("Tienda") & " and tipodoc=" & nTipoPOS & " and documento=" & mb.texto(makeDocumento(rt("Caja"), rt("tipo"), "" & rt("Serie"), rt("Transac"))))
@@ -995,9 +1001,13 @@ Public Class clsDocumento
             End If
 
             mov.tienda = nBodega
+            mov.tipodoc = maePos.tipodoc
+            mov.documento = maePos.documento
+            mov.fecha = maePos.fecha
+            mov.movimiento = "S"
             mov.plu = r("PLU")
-            ' A POS quantity of 24 with content 12 is posted as 2 in cantidad.
-            mov.cantidad = (r("cantidad") / r("contenido"))
+            ' A POS quantity of 2 with content 12 is posted as 24 in cantidad.
+            mov.cantidad = (r("cantidad") * r("contenido"))
             mov.cantidadue = r("cantidad")
             mov.contenido = r("contenido")
             mov.precioue = nPrecio
@@ -1614,6 +1624,7 @@ Public Class clsDocumento
 
         Dim bRes As Boolean = False
         If cnx.esFormula(detORI.plu) = False Then
+            nFactorFormula = cnx.factorFormula(detORI.plu)
 
             If (cnx.executeString("select count(*) from maeplu where plu=" & mb.texto(detORI.plu) & " and trazabilidad='S'") = 0) = True Then
                 bTrazabilidad = False
@@ -1822,7 +1833,7 @@ Public Class clsDocumento
                 det1.plu = r("ENVPLU")
                 det1.movimiento = IIf(detORI.movimiento = "E", "S", "E")
                 det1.unidad = r("unidad")
-                det1.contenido = r("contenido")
+                det1.contenido = cnx.getUnidadContenido(r("unidad"))
                 det1.cantidad = (detORI.cantidad * r("cantidad"))
                 det1.cantidadue = (detORI.cantidadue * r("cantidad"))
                 det1.precio = 0
@@ -1871,7 +1882,7 @@ Public Class clsDocumento
                 det2.plu = r("ENVPLU")
                 det2.movimiento = detORI.movimiento
                 det2.unidad = r("unidad")
-                det2.contenido = mb.Valor(r("contenido"))
+                det2.contenido = cnx.getUnidadContenido(r("unidad"))
                 If bTrazabilidad = True Then
                     det2.codtrazabilidad = "" & r("Lote")
                     det2.cantidad = (r("lote_Cantidad") * det2.contenido)
@@ -1939,7 +1950,7 @@ Public Class clsDocumento
         cte = New clsCliente(cnx)
     End Sub
     Public Function getCantidadAnterior(ByVal lID As Long) As Double
-        Return cnx.executeScalar("select tienda,plu,cantidad as anterior from detmov where id=" & lID)
+        Return cnx.executeScalar("select cantidad as anterior from detmov where id=" & lID)
     End Function
     ''' <summary>
     ''' Deletes each detmov row returned by sSQL one by one, together with its serials and the rows
@@ -2002,17 +2013,17 @@ Public Class clsDocumento
     Public Function trasladoRecibir(ByVal iDestino As Integer, ByVal iTipoDoc As Integer, ByVal sDocumento As String) As Boolean
         Dim r As New clsDataTable, bRes As Boolean = False
 
-        If cnx.executeScalar("select count(*) from detmov where destino=" & iDestino & " and tipodoc=" & iTipoDoc & " and documento=" & mb.texto(sDocumento)) <> 0 Then
+        If cnx.executeScalar("select count(*) from detmov where tienda=" & iDestino & " and tipodoc=" & iTipoDoc & " and documento=" & mb.texto(sDocumento)) <> 0 Then
             MsgBox("El traslado ya ha sido recibido", MsgBoxStyle.Critical)
             Return False
         End If
 
-        r = cnx("select tienda,tipodoc,documento,fecha,movimiento,cantidad,cantidadue,correl,plu,destino from detmov where  destino=" & iDestino & " and tipodoc=" & iTipoDoc & " and documento=" & mb.texto(sDocumento))
-        ' Store, type, number and date come from the first row and are shared by all lines.
-        det.tienda = r("destino")
-        det.tipodoc = r("tipodoc")
-        det.documento = r("documento")
-        det.fecha = r("fecha")
+        r = cnx("select tienda,tipodoc,documento,fecha,movimiento,cantidad,cantidadue,correl,plu,destino from detmov where  destino=" & iDestino & " and tienda<>" & iDestino & " and tipodoc=" & iTipoDoc & " and documento=" & mb.texto(sDocumento))
+        ' Store, type, number and date come from the first row and are shared by header and lines.
+        tienda = r("destino")
+        tipoDoc = r("tipodoc")
+        documento = r("documento")
+        fecha = r("fecha")
         While r.eof = False
             det.plu = r("plu")
             det.movimiento = "E"

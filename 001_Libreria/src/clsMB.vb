@@ -242,9 +242,9 @@ Public Class clsMB
     End Function
     Function correoEnviar(ByVal sEmisorNombre As String, ByVal sEmisorCorreo As String, _
                           ByVal sDestinatarioNombre As String, ByVal sDestinatarioCorreo As String, ByVal sAsunto As String, ByVal sMensaje As String) As String
-        Dim sURI As String = "http://www.mensajeria.example/mensajitos/enviar_correo.php?emisor=" & sEmisorNombre & "<" & sEmisorCorreo & ">" & _
-                            "&destinatario=" & sDestinatarioNombre & "<" & sDestinatarioCorreo & ">" & _
-                            "&asunto=" & sAsunto & "&" & sMensaje
+        Dim sURI As String = "http://www.mensajeria.example/mensajitos/enviar_correo.php?emisor=" & Uri.EscapeDataString(sEmisorNombre & "<" & sEmisorCorreo & ">") & _
+                            "&destinatario=" & Uri.EscapeDataString(sDestinatarioNombre & "<" & sDestinatarioCorreo & ">") & _
+                            "&asunto=" & Uri.EscapeDataString(sAsunto) & "&" & Uri.EscapeDataString(sMensaje)
 
         Dim http_request As Net.WebRequest = Net.HttpWebRequest.Create(sURI)
         http_request.Credentials = Net.CredentialCache.DefaultCredentials
@@ -336,7 +336,7 @@ Public Class clsMB
         s = addSlashes(sSQL)
         Return "'" & s & "'"
     End Function
-    Sub SetVariable(ByVal sNombre As String, ByVal vValor As Object, ByVal sTipo As String, ByVal sCampos As String, ByVal sValores As String)
+    Sub SetVariable(ByVal sNombre As String, ByVal vValor As Object, ByVal sTipo As String, ByRef sCampos As String, ByRef sValores As String)
         If Not sCampos = "" Then
             sCampos = sCampos & ","
             sValores = sValores & ","
@@ -361,7 +361,7 @@ Public Class clsMB
                 sValores = sValores & fecha(vValor)
             End If
         ElseIf sTipo = "T" Or sTipo = "H" Then
-            sValores = sValores & texto(Format(vValor, "HH:MM:SS"))
+            sValores = sValores & texto(Format(vValor, "HH:mm:ss"))
         Else
             MsgBox("El campo(" & sNombre & "), tiene un tipo(" & sTipo & ") desconocido", MsgBoxStyle.Critical)
         End If
@@ -372,16 +372,25 @@ Public Class clsMB
         If System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count = 0 Then
             MsgBox("No existen impresoras en esta computadora", MsgBoxStyle.Critical)
         Else
-            For Each PrinterSettings In System.Drawing.Printing.PrinterSettings.InstalledPrinters
-                If UCase(PrinterSettings.PrinterName) = UCase(sDeviceName) Then
-                    PrinterSettings.PrinterName = sDeviceName
+            For Each sImpresora As String In System.Drawing.Printing.PrinterSettings.InstalledPrinters
+                If UCase(sImpresora) = UCase(sDeviceName) Then
+                    PrinterSettings = New System.Drawing.Printing.PrinterSettings
+                    PrinterSettings.PrinterName = sImpresora
                     Exit For
                 End If
             Next
         End If
     End Sub
+    ''' <summary>
+    ''' Lists each option with its text ("P = Perfecta") under the message and returns the option
+    ''' typed, sOmision offered; "" on cancel.
+    ''' </summary>
     Function winOpt(ByVal sMensaje As String, ByVal sTextos As String, ByVal sOpciones As String, ByVal sOmision As String) As String
-        Return ""
+        Dim aTextos() As String = Split(sTextos, ","), aOpciones() As String = Split(sOpciones, ",")
+        For i As Integer = 0 To UBound(aOpciones)
+            sMensaje = sMensaje & vbCrLf & aOpciones(i) & " = " & aTextos(i)
+        Next
+        Return UCase(InputBox(sMensaje, "", sOmision, "C"))
     End Function
     Function getActiveForm() As Form
         Dim frmActivo As Form = Form.ActiveForm
@@ -563,7 +572,7 @@ Public Class clsMB
         Dim x, i, j, Temp As Integer
 
         If iFrom = -1 Then iFrom = 0
-        If iTo = -1 Then iTo = UBound(Value) - 1
+        If iTo = -1 Then iTo = UBound(Value)
         i = iFrom
         j = iTo
         If (Math.Abs(i - j) < 1) Or i >= j Then Exit Sub
@@ -672,7 +681,7 @@ Public Class clsMB
         If Not iPos = 0 Then
             sFrom = sFrom.Substring(iPos + 4)
             Return getToken(sFrom, " ")
-        ElseIf Not (sFrom.ToLower.Substring(0, 4) = "left" Or sFrom.ToLower.Substring(0, 5) = "rigth" Or sFrom.ToLower.Substring(0, 5) = "inner") Then
+        ElseIf Not (left(sFrom.ToLower, 4) = "left" Or left(sFrom.ToLower, 5) = "right" Or left(sFrom.ToLower, 5) = "inner") Then
             getNextTabla = getToken(sFrom, " ")
             iPos = InStr(sFrom.ToLower, "join")
             If iPos = 0 Then
@@ -817,7 +826,6 @@ Public Class clsMB
         For Each b As Byte In bytes
             sb.Append(Chr(b))
         Next
-        sb.Length -= 1
         Return sb.ToString()
     End Function
     Function getInicioMes(ByVal dFecha As Date) As Date

@@ -22,7 +22,7 @@ Public Class clsPrinter
             obSettings = MyDoc.PrinterSettings
 
             ''Buscar si no hay impresora que tenga como r. m., predeter.
-            Dim sMiImpresora As String = obSettings.PrinterName
+            sImpresora = obSettings.PrinterName
 
         Else
             sImpresora = impresoraNombre
@@ -49,7 +49,7 @@ Public Class clsPrinter
     End Sub
 
     Private Sub PrintPageHandler(ByVal sender As Object, ByVal args As PrintPageEventArgs)
-        Dim printFont As Drawing.Font = New Drawing.Font(sFont, 10)
+        Dim printFont As Drawing.Font = New Drawing.Font(sFont, iSize)
         ' The printer Graphics defaults to hundredths of an inch, so 50, 50 places the text half
         ' an inch from the top-left corner.
         args.Graphics.DrawString(sTexto, New Drawing.Font(printFont, FontStyle.Regular), Brushes.Black, 50, 50)

@@ -53,7 +53,7 @@ Public Class clsProducto
                 If Not adoDETUNI.eof Then
                     Exit Do
                 End If
-                cnx.ReplaceRegistro("detuni", "PLU=" & mb.texto(sPLU), False, "", _
+                cnx.ReplaceRegistro("detuni", "PLU=" & mb.texto(sPLU) & " AND UNIDAD = " & unidad, False, "", _
                                     "Plu", sPLU, _
                                     "Tipo", CStr(3), _
                                     "Unidad", unidad, _
@@ -202,8 +202,8 @@ Public Class clsProducto
     Public Function sicosto() As Double
         Return adoDETUNI.valor("sicosto")
     End Function
-    Public Function moneda() As Double
-        Return adoDETUNI.valor("moneda")
+    Public Function moneda() As String
+        Return adoDETUNI("moneda")
     End Function
     Public Function margennominal(ByVal moneda As String) As Double
         ' http://localhost/bugtrac/view.php?id=134
@@ -369,7 +369,7 @@ Public Class clsProducto
             Return clsT.Texto
         End Get
     End Property
-    Public Function eliminar(ByVal sPLU As String, ByVal bPreguntar As Boolean, ByVal sErrores As String) As Boolean
+    Public Function eliminar(ByVal sPLU As String, ByVal bPreguntar As Boolean, ByRef sErrores As String) As Boolean
         eliminar = False
         Dim clsT As New clsString
         clsT.Clear()
@@ -403,30 +403,30 @@ Public Class clsProducto
             sErrores = clsT.Texto
             Exit Function
         End If
-        ' maeplu is deleted first. A True result from any delete ends the function with False and
-        ' leaves the later tables untouched.
-        If cnx.executeNonQuery("DELETE from maeplu WHERE PLU = " & mb.texto(sPLU)) Then
+        ' maeplu is deleted first. A failed delete ends the function with False and leaves the
+        ' later tables untouched.
+        If Not cnx.executeNonQuery("DELETE from maeplu WHERE PLU = " & mb.texto(sPLU)) Then
             Exit Function
         End If
-        If cnx.executeNonQuery("DELETE from detplu WHERE PLU = " & mb.texto(sPLU)) Then
+        If Not cnx.executeNonQuery("DELETE from detplu WHERE PLU = " & mb.texto(sPLU)) Then
             Exit Function
         End If
-        If cnx.executeNonQuery("DELETE from detuni WHERE PLU = " & mb.texto(sPLU)) Then
+        If Not cnx.executeNonQuery("DELETE from detuni WHERE PLU = " & mb.texto(sPLU)) Then
             Exit Function
         End If
-        If cnx.executeNonQuery("DELETE from detpro WHERE PLU = " & mb.texto(sPLU)) Then
+        If Not cnx.executeNonQuery("DELETE from detpro WHERE PLU = " & mb.texto(sPLU)) Then
             Exit Function
         End If
-        If cnx.executeNonQuery("DELETE from detloc WHERE PLU = " & mb.texto(sPLU)) Then
+        If Not cnx.executeNonQuery("DELETE from detloc WHERE PLU = " & mb.texto(sPLU)) Then
             Exit Function
         End If
-        If cnx.executeNonQuery("DELETE from detfor WHERE PLU = " & mb.texto(sPLU)) Then
+        If Not cnx.executeNonQuery("DELETE from detfor WHERE PLU = " & mb.texto(sPLU)) Then
             Exit Function
         End If
-        If cnx.executeNonQuery("DELETE from maeexi WHERE PLU = " & mb.texto(sPLU)) Then
+        If Not cnx.executeNonQuery("DELETE from maeexi WHERE PLU = " & mb.texto(sPLU)) Then
             Exit Function
         End If
-        If cnx.executeNonQuery("DELETE from existencias_tienda WHERE plu=" & mb.texto(sPLU)) Then
+        If Not cnx.executeNonQuery("DELETE from existencias_tienda WHERE plu=" & mb.texto(sPLU)) Then
             Exit Function
         End If
         Return True
@@ -442,7 +442,7 @@ Public Class clsProducto
         Return False
     End Function
 
-    Public Sub getSelectProductos(ByVal sSelect As String, ByVal sFrom As String, ByVal sWhere As String, ByVal sOrder As String, ByVal sTitulo As String, ByVal sFuncion As String, Optional ByVal bUsaDetGrd As Boolean = True)
+    Public Sub getSelectProductos(ByRef sSelect As String, ByRef sFrom As String, ByRef sWhere As String, ByRef sOrder As String, ByRef sTitulo As String, ByVal sFuncion As String, Optional ByVal bUsaDetGrd As Boolean = True)
         Dim adoGrid As New clsDataTable
         Dim adoCAT As New clsDataTable
         Dim iPos As Integer
@@ -459,10 +459,10 @@ Public Class clsProducto
 
         If bUsaDetGrd Then
             adoGrid = cnx("SELECT * from maegrd INNER join detgrd USING(FUNCION,BASE,TABLA,LLAVE,CAMPO) " & _
-                          "WHERE USUARIO = " & cnx.usr.codigo & " AND DETGRD.VISIBLE <> 'N' AND MAEGRD.FUNCION = " & mb.texto(sFuncion) & " " & _
-                          "ORDER BY DETGRD.ORDEN")
+                          "WHERE USUARIO = " & cnx.usr.codigo & " AND detgrd.VISIBLE <> 'N' AND maegrd.FUNCION = " & mb.texto(sFuncion) & " " & _
+                          "ORDER BY detgrd.ORDEN")
         Else
-            adoGrid = cnx("SELECT * from maegrd WHERE MAEGRD.FUNCION = " & mb.texto(sFuncion) & " " & _
+            adoGrid = cnx("SELECT * from maegrd WHERE maegrd.FUNCION = " & mb.texto(sFuncion) & " " & _
                           "ORDER BY maegrd.ORDEN")
 
         End If

@@ -298,11 +298,11 @@ Public Class clsReporte
                         .Export(exportOpts)
                         System.Diagnostics.Process.Start(fileOpts.DiskFileName)
                 End Select
+                bValor = True
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Critical)
             End Try
         End With
-        ' bValor is never set to True, so every path returns False.
         Return bValor
     End Function
 

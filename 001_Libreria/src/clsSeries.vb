@@ -2,10 +2,10 @@ Public Class clsSeries
     Private cnx As conexion
 
     ''' <summary>
-    ''' Returns True only when executeString gives back exactly "S" for this PLU's maeplu query.
+    ''' Returns True only when this PLU's maeplu.usaserie is exactly "S".
     ''' </summary>
     Public Function usaSerie(ByVal sPLU As String) As Boolean
-        If cnx.executeString("SELECT * from maeplu WHERE PLU = " & mb.texto(sPLU)) = "S" Then
+        If cnx.executeString("SELECT usaserie from maeplu WHERE PLU = " & mb.texto(sPLU)) = "S" Then
             Return True
         End If
         Return False
@@ -17,6 +17,7 @@ Public Class clsSeries
     Public Function setSeries(ByVal iTienda As Integer, ByVal iTipoDoc As Integer, ByVal sDocumento As String, ByVal sPLU As String, ByVal iCantidad As Integer) As Collection
         Dim frm As New frmSeries
         With frm
+            .cnx = cnx
             .Text = "Ingreso de Número de Serie PLU: " & sPLU
             .tienda = iTienda
             .tipodoc = iTipoDoc
@@ -36,6 +37,7 @@ Public Class clsSeries
     Public Function getSeries(ByVal iTienda As Integer, ByVal iTipoDoc As Integer, ByVal sDocumento As String, ByVal sPLU As String, ByVal iCantidad As Integer) As Collection
         Dim frm As New frmSeries
         With frm
+            .cnx = cnx
             .Text = "Selección de Número de Serie PLU: " & sPLU
             .tienda = iTienda
             .tipodoc = iTipoDoc

@@ -91,10 +91,11 @@ Public Class clsTM
 
     Public Function getFullCutStr() As String
         ' With no cut command and two rolls, the operator is asked to cut by hand on each
-        ' call. The sequence is still returned.
+        ' call. The sequence is still returned. A cut command set in tiquete_cut_paper is used instead.
         If cnx.caj.tiquete_cut_paper = "" And cnx.caj.tiquete_dos_rollos = "S" Then
             MsgBox("Espere que termine la impresión y luego Corte el tiquete", vbInformation)
         End If
+        If cnx.caj.tiquete_cut_paper <> "" Then Return getValor(cnx.caj.tiquete_cut_paper)
         Return Chr(27) & "c02" & Chr(10) & Chr(27) & "i"
     End Function
     ''' <summary>
@@ -425,8 +426,7 @@ L0:
 
     ''' <summary>
     ''' Windows printing is chosen by usa_impresora_windows = "S". Otherwise a port name
-    ''' starting with COM means serial, anything else parallel. impresora_puerto must have at
-    ''' least three characters.
+    ''' starting with COM means serial, anything else parallel.
     ''' </summary>
     Public Sub New(ByVal con As conexion)
         cnx = con
@@ -436,7 +436,8 @@ L0:
             prt.FontSize = 10
             sDoc.Clear()
         Else
-            If cnx.caj.impresora_puerto.ToUpper.Substring(0, 3) = "COM" Then
+            If Left(cnx.caj.impresora_puerto.ToUpper, 3) = "COM" Then
+                com = New SerialPort(cnx.caj.impresora_puerto)
                 esSerial = True
             Else
                 esSerial = False

@@ -44,7 +44,7 @@ Public Class clsUsuario
 
     Public Function trasladosAutorizado() As Boolean
         'Tiene el permiso para transferir
-        If Not cnx.executeNonQuery("select * from detusr where funcion='mnutra' and usuario=" & cnx.usr.codigo) Then
+        If cnx("select * from detusr where funcion='mnutra' and usuario=" & cnx.usr.codigo).eof Then
             Return False
         Else
             Return True

@@ -225,7 +225,7 @@ Public Class conexion
             If exe("insert into " & glb.bitacora & " " & r.getString) Then
             End If
             If InStr(LCase(sSQL), "detuni") <> 0 And InStr(LCase(sSQL), "bitacora") = 0 And InStr(LCase(sSQL), "prebit") = 0 Then
-                If executeNonQuery("INSERT into prebit set USUARIO=" & usr.codigo & ",FECHA=" & mb.texto(Format(now(), "yyyy-mm-dd hh:mm:ss")) & ",`SQL`=" & mb.texto(sSQL) & ",FORMA=" & mb.texto(sForma)) Then
+                If executeNonQuery("INSERT into prebit set USUARIO=" & usr.codigo & ",FECHA=" & mb.texto(now()) & ",`SQL`=" & mb.texto(sSQL) & ",FORMA=" & mb.texto(sForma)) Then
                 End If
             End If
         End If
@@ -253,7 +253,7 @@ Public Class conexion
                 Dim n As Integer
                 n = c.ExecuteNonQuery()
                 If n > 0 Then
-                    bitacora(sSQL, n, Me.getTabla(sSQL), mb.getActiveForm.Name)
+                    bitacora(sSQL, n, Me.getTabla(sSQL), mb.getActiveForm?.Name)
                 End If
                 Return True
             Catch ex As Exception
@@ -366,7 +366,7 @@ Public Class conexion
                     End If
                     If ttmp.eof Then
                         If .Item("campo") = "" Then
-                            If executeNonQuery("insert into detgr set" & _
+                            If executeNonQuery("insert into detgrd set" & _
                             " usuario=" & nUsuario & _
                             ",funcion=" & mb.texto(.Item("funcion")) & _
                             ",base=" & mb.texto(.Item("base")) & _
@@ -379,7 +379,7 @@ Public Class conexion
                             End If
 
                         Else
-                            If executeNonQuery("insert into detgr set" & _
+                            If executeNonQuery("insert into detgrd set" & _
                             " usuario=" & nUsuario & _
                             ",funcion=" & mb.texto(.Item("funcion")) & _
                             ",base=" & mb.texto(.Item("base")) & _
@@ -413,7 +413,7 @@ Public Class conexion
         Dim sSQL As String
         Dim tmp As conexion
         Dim nDiasGracia As Double
-        If glb.activarcontabilidad And caj.cxc_revisa Then
+        If glb.activarcontabilidad And caj.cxc_revisa = "S" Then
             nDiasGracia = executeScalar("select cxc_dias_gracia from parametros_globales limit 1")
             If executeNonQuery("drop table if exists tmpfacturasvencidas" & usr.codigo) Then
             End If
@@ -460,6 +460,8 @@ Public Class conexion
                 hayFacturasVencidas = True
                 If bMostrar Then
                     Dim f As New frmVencidas
+                    f.grd.grid.AllowUserToAddRows = False
+                    f.grd.grid.DataSource = tabla("select * from tmpfacturasvencidas" & usr.codigo)
                     f.ShowDialog()
                 End If
             End If
@@ -471,7 +473,7 @@ Public Class conexion
         Dim t As New clsDataTable
         Dim N As Integer = 0
 
-        t = tabla("SELECT detuni.*,maeuni.caja from detuni INNER join maeuni USING(UNIDAD) WHERE PLU = " & mb.texto(sPLU) & " AND MAEUNI.CONTENIDO = 1")
+        t = tabla("SELECT detuni.*,maeuni.caja from detuni INNER join maeuni USING(UNIDAD) WHERE PLU = " & mb.texto(sPLU) & " AND maeuni.CONTENIDO = 1")
         If t.eof Then
             MsgBox("Ese producto(" & sPLU & ") no tiene unidad de base con contenido 1", MsgBoxStyle.Critical)
             N = executeScalar("select * from maeuni where contenido=1 limit 1")
@@ -559,6 +561,7 @@ Public Class conexion
         If t.eof Then
             If executeNonQuery("INSERT into existencias_tienda (tienda,PLU,existencia) VALUES(" & nTienda & "," & mb.texto(sPLU) & ",0)") Then
             End If
+            nExis = -nExis
         Else
             nExis = Math.Round(mb.Valor(t.fields("SALDO" & nTienda).ToString) - nExis, 6)
         End If
@@ -646,7 +649,7 @@ Public Class conexion
         If t.eof Then
             ultimoFisicoPLU = DateSerial(1900, 1, 1)
         Else
-            If IsDBNull(t.Item("fecha")) Then
+            If IsDBNull(t.Item("fecha")) Or "" & t.Item("fecha") = "" Then
                 ultimoFisicoPLU = DateSerial(1900, 1, 1)
             Else
                 ultimoFisicoPLU = t.Item("fecha")
@@ -658,8 +661,26 @@ Public Class conexion
     Sub abrir(ByRef t As clsDataTable, ByVal sSQL As String, Optional ByVal bDummy1 As Boolean = False, Optional ByVal bDummy2 As Boolean = False)
         t = tabla(sSQL)
     End Sub
+    ''' <summary>
+    ''' Runs sSQL at the central and leaves its rows here in sTabla, made anew with the columns the
+    ''' same query gives on this server's copy of the tables. False, with the error in conErr, when
+    ''' either side fails.
+    ''' </summary>
     Function bodegaCrearTabla(ByVal sSQL As String, ByVal sTabla As String) As Boolean
-        Return True
+        Try
+            Dim t As New DataTable, da As New MySqlDataAdapter(sSQL, bodega().conexionTexto)
+            da.AcceptChangesDuringFill = False
+            da.Fill(t)
+            Dim cmd As New MySqlCommand("drop table if exists " & sTabla & "; create table " & sTabla & " " & sSQL & " limit 0", c)
+            cmd.ExecuteNonQuery()
+            da = New MySqlDataAdapter("select * from " & sTabla, conexionTexto)
+            Dim cb As New MySqlCommandBuilder(da)
+            da.Update(t)
+            Return True
+        Catch ex As Exception
+            conErr = ex.Message
+            Return False
+        End Try
     End Function
     Function abr(ByRef t As clsDataTable, ByVal sSQL As String) As Boolean
         Dim da As MySql.Data.MySqlClient.MySqlDataAdapter
@@ -686,7 +707,7 @@ Public Class conexion
                 nDoc = proximaLlave("maetdc", "tipodoc", True, 0, 999, "")
                 n = executeScalar("select movimiento from maemov where tipo='S' limit 1")
                 If n = 0 Then
-                    MsgBox("No se encontró movimiento de entrada en maemov. Repórtelo.", MsgBoxStyle.Critical)
+                    MsgBox("No se encontró movimiento de salida en maemov. Repórtelo.", MsgBoxStyle.Critical)
                 Else
                     r.limpiar()
                     r.Add("tipodoc", nDoc)
@@ -715,7 +736,7 @@ Public Class conexion
                 nDoc = proximaLlave("maetdc", "tipodoc", True, 0, 999, "")
                 n = executeScalar("select movimiento from maemov where tipo='E' limit 1")
                 If n = 0 Then
-                    MsgBox("No se encontró movimiento de salida en maemov. Repórtelo.", MsgBoxStyle.Critical)
+                    MsgBox("No se encontró movimiento de entrada en maemov. Repórtelo.", MsgBoxStyle.Critical)
                 Else
                     r.limpiar()
                     r.Add("tipodoc", nDoc)
@@ -773,8 +794,8 @@ Public Class conexion
     Function maeDocEliminar(ByVal Tienda As Integer, ByVal TipoDoc As Integer, ByVal Documento As String) As Boolean
         Dim bOK As Boolean = False
         If executeNonQuery("DELETE from maedoc WHERE TIENDA = " & Tienda & " AND TIPODOC = " & TipoDoc & " AND DOCUMENTO = " & mb.texto(Documento)) Then
+            bOK = True
         End If
-        bOK = True
         maeDocEliminar = bOK
     End Function
     Function autorizarBloqueo() As Boolean
@@ -850,7 +871,7 @@ Public Class conexion
         Else
             abrir(t, "SELECT Max(ABS(" & sCampo & ")) AS Ultimo from " & sTabla & " where " & sWhere)
         End If
-        If IsDBNull(t.Item("Ultimo")) Then
+        If t.Item("Ultimo") = "" Then
             nUltimo = 1
         Else
             nUltimo = t.Item("Ultimo") + 1
@@ -874,7 +895,7 @@ Public Class conexion
             With t
                 nUltimo = nActual + 1
                 Do While Not .eof
-                    If nUltimo <> .fields(sCampo).Value Then
+                    If nUltimo <> .fields(sCampo) Then
                         Return nUltimo
                     End If
                     nUltimo = nUltimo + 1
@@ -912,10 +933,10 @@ Public Class conexion
             ElseIf getTipo(ado.Columns(i).DataType) = "Numérico" Then
                 getRegistro.Add(ado.Columns(i).ColumnName, ado.valor(ado.Columns(i).ColumnName))
             ElseIf getTipo(ado.Columns(i).DataType) = "Fecha" Then
-                If Len(ado.valor(ado.Columns(i).ColumnName)) > 10 Then
-                    getRegistro.Add(ado.Columns(i).ColumnName, Format(ado.valor(ado.Columns(i).ColumnName), "yyyy-mm-dd hh:mm:dd"))
+                If Len(ado.fields(ado.Columns(i).ColumnName).ToString) > 10 Then
+                    getRegistro.Add(ado.Columns(i).ColumnName, Format(ado.fields(ado.Columns(i).ColumnName), "yyyy-MM-dd HH:mm:ss"))
                 Else
-                    getRegistro.Add(ado.Columns(i).ColumnName, Format(ado.valor(ado.Columns(i).ColumnName), "yyyy-mm-dd"))
+                    getRegistro.Add(ado.Columns(i).ColumnName, Format(ado.fields(ado.Columns(i).ColumnName), "yyyy-MM-dd"))
                 End If
             Else
                 getRegistro.Add(ado.Columns(i).ColumnName, ado.valor(ado.Columns(i).ColumnName))
@@ -962,6 +983,7 @@ Public Class conexion
 
 
         If Not glb.costopromedio Then
+            dFecha = mb.getFinalMes(DateSerial(mb.Valor(Left(sPeriodo, 4)), mb.Valor(Mid(sPeriodo, 6, 2)), 1))
             getCostoPromedio = getUltimoCosto(sPLU, dFecha, 0, nValor, nCosto, nContenidoInventario)
             Exit Function
         End If
@@ -1017,7 +1039,7 @@ Public Class conexion
                 nImporteAnt = 0
                 nCantidadInventario = 0
             End If
-            abrir(tPadre, "SELECT detmov.TIPODOC,MAEMOV.PROMEDIO AS PROMEDIO,SUM(IF(detmov.MOVIMIENTO='E',detmov.CANTIDAD,-detmov.CANTIDAD)) AS CANTIDAD,SUM(IF(detmov.MOVIMIENTO='E',detmov.CANTIDAD,-detmov.CANTIDAD)*SICOSTO) AS MONTO from detmov INNER join maetdc USING(TIPODOC) INNER join maemov ON MAETDC.MOVIMIENTO=MAEMOV.MOVIMIENTO WHERE PLU = " & mb.texto(sPLU) & " AND left(FECHA,7) = " & mb.texto(sPeriodo) & " GROUP BY TIPODOC,MAEMOV.PROMEDIO HAVING CANTIDAD<>0 ORDER BY IF(MAEMOV.ESCOMPRA='S',0,1),MAEMOV.PROMEDIO DESC", , True)
+            abrir(tPadre, "SELECT detmov.TIPODOC,maemov.PROMEDIO AS PROMEDIO,SUM(IF(detmov.MOVIMIENTO='E',detmov.CANTIDAD,-detmov.CANTIDAD)) AS CANTIDAD,SUM(IF(detmov.MOVIMIENTO='E',detmov.CANTIDAD,-detmov.CANTIDAD)*SICOSTO) AS MONTO from detmov INNER join maetdc USING(TIPODOC) INNER join maemov ON maetdc.MOVIMIENTO=maemov.MOVIMIENTO WHERE PLU = " & mb.texto(sPLU) & " AND left(FECHA,7) = " & mb.texto(sPeriodo) & " GROUP BY TIPODOC,maemov.PROMEDIO HAVING CANTIDAD<>0 ORDER BY IF(maemov.ESCOMPRA='S',0,1),maemov.PROMEDIO DESC", , True)
 
             nSaldoImporte = 0
             With tPadre
@@ -1054,7 +1076,7 @@ Public Class conexion
             If nContenidoInventario = 0 Then
                 If executeNonQuery("update maeuni set contenido=1 where contenido=0 or contenido is null") Then
                 End If
-                abrir(t, "SELECT SICOSTO,COSTO from detuni INNER join maeuni USING(UNIDAD) WHERE MAEUNI.CONTENIDO = 1 AND PLU = " & mb.texto(sPLU), , True)
+                abrir(t, "SELECT SICOSTO,COSTO from detuni INNER join maeuni USING(UNIDAD) WHERE maeuni.CONTENIDO = 1 AND PLU = " & mb.texto(sPLU), , True)
                 If Not t.eof Then
                     nImporteAnt = mb.Valor(t("sicosto"))
                     If nImporteAnt = 0 Then
@@ -1068,7 +1090,8 @@ Public Class conexion
                     MsgBox("El plu (" & sPLU & "), no existe en el DETUNI con contenido 1. Repórtelo inmediatamante", MsgBoxStyle.Critical)
                     Exit Do
                 End If
-                If executeNonQuery("insert into detuni set plu=" & mb.texto(sPLU) & ",unidad=1") Then
+                If Not executeNonQuery("insert into detuni set plu=" & mb.texto(sPLU) & ",unidad=1") Then
+                    Exit Do
                 End If
             Else
                 If nContenidoInventario < 0 Then
@@ -1085,7 +1108,7 @@ Public Class conexion
         t = Nothing
         tF = Nothing
     End Function
-    Function getUltimoCosto(ByVal sPLU As String, ByVal dFecha As Date, ByVal nTienda As Double, ByVal nBruto As Double, ByVal nDescuento As Double, ByVal nCosto As Double) As Double
+    Function getUltimoCosto(ByVal sPLU As String, ByVal dFecha As Date, ByVal nTienda As Double, ByRef nBruto As Double, ByRef nDescuento As Double, ByRef nCosto As Double) As Double
         Dim tF As New clsDataTable
         Dim t As New clsDataTable
         Dim nValor As Double
@@ -1231,7 +1254,7 @@ Public Class conexion
             Exit Function
         End If
         dFecha2 = DateSerial(1900, 1, 1)
-        abrir(t, "SELECT detmov.PROMEDIO AS CPROMEDIO,detmov.SALDO_VALOR,detmov.TIENDA,detmov.SALDO,detmov.ID,detmov.FECHA,detmov.TIPODOC,detmov.DOCUMENTO,MAEMOV.PROMEDIO AS PROMEDIO,IF(detmov.MOVIMIENTO='E',detmov.CANTIDAD,-detmov.CANTIDAD) AS CANTIDAD,IF(detmov.MOVIMIENTO='E',detmov.CANTIDADUE,-detmov.CANTIDADUE) AS CANTIDADUE,detmov.COSTO,detmov.SICOSTO,detmov.SICOSTOUE,detmov.MOVIMIENTO from detmov INNER join maetdc USING(TIPODOC) INNER join maemov ON MAETDC.MOVIMIENTO=MAEMOV.MOVIMIENTO WHERE PLU = " & mb.texto(sPLU) & " AND FECHA>= " & mb.fecha(dFecha2) & " AND FECHA <= " & mb.fecha(dFecha) & " ORDER BY detmov.FECHA,detmov.MOVIMIENTO,IF(MAEMOV.ESCOMPRA='S',0,1),MAEMOV.PROMEDIO DESC", , True)
+        abrir(t, "SELECT detmov.PROMEDIO AS CPROMEDIO,detmov.SALDO_VALOR,detmov.TIENDA,detmov.SALDO,detmov.ID,detmov.FECHA,detmov.TIPODOC,detmov.DOCUMENTO,maemov.PROMEDIO AS PROMEDIO,IF(detmov.MOVIMIENTO='E',detmov.CANTIDAD,-detmov.CANTIDAD) AS CANTIDAD,IF(detmov.MOVIMIENTO='E',detmov.CANTIDADUE,-detmov.CANTIDADUE) AS CANTIDADUE,detmov.COSTO,detmov.SICOSTO,detmov.SICOSTOUE,detmov.MOVIMIENTO from detmov INNER join maetdc USING(TIPODOC) INNER join maemov ON maetdc.MOVIMIENTO=maemov.MOVIMIENTO WHERE PLU = " & mb.texto(sPLU) & " AND FECHA>= " & mb.fecha(dFecha2) & " AND FECHA <= " & mb.fecha(dFecha) & " ORDER BY detmov.FECHA,detmov.MOVIMIENTO,IF(maemov.ESCOMPRA='S',0,1),maemov.PROMEDIO DESC", , True)
 
         nSaldoImporte = 0
         nFinal = executeScalar("select max(tienda) from maetie")
@@ -1293,6 +1316,7 @@ Public Class conexion
                     If nImportetmp <> 0 Then
                         System.Diagnostics.Debug.Assert(False)
                     End If
+                End If
                     If bActualiza Then
                         If executeNonQuery("update detmov SET PROMEDIO = " & nContenidoInventario & " WHERE ID = " & t("id")) Then
                         End If
@@ -1312,7 +1336,6 @@ Public Class conexion
                         End If
                     End If
 
-                End If
                 nAnterior = nContenidoInventario
                 t.moveNext()
             Loop
@@ -1323,7 +1346,7 @@ Public Class conexion
         End If
         oldCostoPromedio = nContenidoInventario
         If nContenidoInventario = 0 Then
-            abrir(t, "SELECT SICOSTO,COSTO from detuni INNER join maeuni USING(UNIDAD) WHERE MAEUNI.CONTENIDO = 1 AND PLU = " & mb.texto(sPLU), , True)
+            abrir(t, "SELECT SICOSTO,COSTO from detuni INNER join maeuni USING(UNIDAD) WHERE maeuni.CONTENIDO = 1 AND PLU = " & mb.texto(sPLU), , True)
             If Not t.eof Then
                 nImportetmp = mb.Valor(t("sicosto"))
                 If nImportetmp = 0 Then
@@ -1464,9 +1487,9 @@ Public Class conexion
                 End If
             End If
             If InStr(sTabla, ".") = 0 Then
-                abrir(t, "SHOW KEYS from `" & sTabla & "`")
+                abrir(t, "SHOW KEYS from `" & sTabla & "` WHERE Column_name='ID'")
             Else
-                abrir(t, "SHOW KEYS from " & sTabla)
+                abrir(t, "SHOW KEYS from " & sTabla & " WHERE Column_name='ID'")
             End If
 
 
@@ -1507,7 +1530,9 @@ Public Class conexion
 
     End Function
     Function getTipoCampo(ByVal ado As clsDataTable, ByVal sCampo As String) As String
-
+        If ado.Columns.Contains(sCampo) Then
+            Return getTipo(ado.Columns(sCampo).DataType)
+        End If
         MsgBox("Campo (" & sCampo & "), no existe en " & ado.source, MsgBoxStyle.Critical)
         getTipoCampo = ""
     End Function
@@ -1530,11 +1555,19 @@ Public Class conexion
         Return 60
     End Function
 
+    ''' <summary>
+    ''' The central server's database, named by glb.odbccentral, on a copy of this connection.
+    ''' </summary>
+    Function bodega() As conexion
+        bodega = MemberwiseClone()
+        bodega.servidor = mb.getODBC("SERVER", glb.odbccentral) : bodega.base = mb.getODBC("DATABASE", glb.odbccentral) : bodega.puerto = mb.getODBC("PORT", glb.odbccentral)
+        bodega.usuario = mb.getODBC("UID", glb.odbccentral) : bodega.clave = mb.getODBC("PWD", glb.odbccentral)
+    End Function
     Function bodegaExecuteScalar(ByVal sSQL As String) As Double
-        Return 0
+        Return bodega().executeScalar(sSQL)
     End Function
     Function bodegaExisteTabla(ByVal sTabla As String) As Boolean
-        Return True
+        Return bodega().tablaExiste(sTabla)
     End Function
     Function getCombo(ByVal sPrompt As String, ByVal sTitulo As String, ByVal sSQL As String, ByVal sDescripcion As String, Optional ByVal sTipo As String = "N") As String
         Dim t As clsDataTable
@@ -1649,7 +1682,7 @@ Public Class conexion
 
         makeODBC = "DRIVER={" & sDriver & "};PORT=" & sPuerto & ";SERVER=" & sServidor & ";DATABASE=" & sBase & ";UID=" & sUsuario & ";PWD=" & sClave & "; OPTION=3"
     End Function
-    Sub llenarCbo(ByVal cbo As System.Windows.Forms.ComboBox, ByVal sSQL As String, Optional ByVal sCampo As String = "", Optional ByVal sDefault As String = "", Optional ByVal lMaxLen As Integer = 0)
+    Sub llenarCbo(ByVal cbo As System.Windows.Forms.ComboBox, ByVal sSQL As String, Optional ByVal sCampo As String = "", Optional ByVal sDefault As String = "", Optional ByRef lMaxLen As Integer = 0)
         Dim t As New clsDataTable
         Dim n As Integer
         Dim sSeleccionado As String
@@ -1666,8 +1699,8 @@ Public Class conexion
             cbo.Items.Clear()
             Do While Not .eof
                 If sCampo <> "" And sDefault <> "" Then
-                    If .fields(sCampo).Value = sDefault Then
-                        sSeleccionado = .fields(0).Value
+                    If .fields(sCampo) = sDefault Then
+                        sSeleccionado = .fields(0)
                     End If
                 End If
                 If .fields(0).ToString.Length > lMaxLen Then
@@ -1837,7 +1870,6 @@ Public Class conexion
         End If
         If Not tablaExiste(sTable) Then
             showCreateTable = "create table " & tableName
-            showCreateTable = False
             Exit Function
         End If
         abrir(t, "show columns from " & sTable)
@@ -1851,13 +1883,13 @@ Public Class conexion
         End If
         Do While Not t.eof
             If LCase(t.fields(1).ToString) = "timestamp" Then
-                c.Add("`" & t.fields(0).ToString & "` " & t.fields(1).Value & " null")
+                c.Add("`" & t.fields(0).ToString & "` " & t.fields(1) & " null")
             Else
                 c.Add("`" & t.fields(0).ToString & "` " & t.fields(1).ToString)
             End If
             If UCase(t.fields(2).ToString) = "NO" Then
                 c.Add(" NOT NULL")
-                If Not IsDBNull(t.fields("default").ToString) Then
+                If Not IsDBNull(t.fields("default")) Then
                     If InStr(UCase(t.fields("default").ToString), "CURRENT") = 0 And t.fields("default").ToString <> "" Then
                         c.Add(" default " & mb.texto(t.fields("default").ToString))
                     ElseIf t.fields("default").ToString <> "" Then
@@ -1865,7 +1897,7 @@ Public Class conexion
                     End If
                 End If
             Else
-                If IsDBNull(t.fields("default").ToString) Then
+                If IsDBNull(t.fields("default")) Then
                     c.Add(" default NULL")
                 ElseIf InStr(UCase(t.fields("default").ToString), "CURRENT") = 0 Then
                     c.Add(" default " & mb.texto(t.fields("default").ToString))
@@ -2017,6 +2049,8 @@ Public Class conexion
         Dim sKey As String
         sSQL = ""
         sDestino = ""
+        ' A key written without a name is named by the server after its first column, as showCreateTable reads it back.
+        sSQLFuente = System.Text.RegularExpressions.Regex.Replace(sSQLFuente, "(?<!PRIMARY )KEY \(`([^`]*)`", "KEY `$1` (`$1`", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If sSQLFuente = sSQLDestino Then
             Exit Sub
         End If

@@ -22,8 +22,28 @@ Partial Class frmVencidas
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        components = New System.ComponentModel.Container
+        Me.grd = New Libreria.mbGrid()
+        Me.SuspendLayout()
+        '
+        'grd
+        '
+        Me.grd.codigoCol = 0
+        Me.grd.descripcionCol = 0
+        Me.grd.distinct = False
+        Me.grd.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.grd.Name = "grd"
+        Me.grd.TabIndex = 0
+        '
+        'frmVencidas
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(910, 332)
+        Me.Controls.Add(Me.grd)
+        Me.Name = "frmVencidas"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "frmVencidas"
+        Me.ResumeLayout(False)
     End Sub
+    Friend WithEvents grd As Libreria.mbGrid
 End Class

@@ -42,9 +42,11 @@ Public Class celdaCalendario
         MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, _
                          dataGridViewCellStyle)
 
-        ' The cast holds because EditType makes the grid create a CalendarioControlEdicion.
+        ' EditType makes the grid create a CalendarioControlEdicion; Mono edits a text box cell
+        ' through its own text box whatever EditType says, and the date is then typed there.
         Dim ctl As CalendarioControlEdicion = _
-       DirectCast(DataGridView.EditingControl, CalendarioControlEdicion)
+       TryCast(DataGridView.EditingControl, CalendarioControlEdicion)
+        If ctl Is Nothing Then Exit Sub
         'Sets the Value of the User Control with the value of the cell
         ' or the default value when the cell has none
         If Value Is Nothing OrElse IsDBNull(Value) _

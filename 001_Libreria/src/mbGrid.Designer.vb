@@ -158,6 +158,8 @@ Partial Class mbGrid
         '
         'txtBuscar
         '
+        ' Under Mono a toolbar text box is as wide as its text: empty, it can't be seen.
+        Me.txtBuscar.Control.MinimumSize = New System.Drawing.Size(100, 0)
         Me.txtBuscar.Name = "txtBuscar"
         Me.txtBuscar.Size = New System.Drawing.Size(100, 25)
         '

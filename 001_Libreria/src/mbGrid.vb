@@ -120,7 +120,8 @@ Public Class mbGrid
             botGrabar.Visible = True
             botNuevo.Visible = True
             grd.ReadOnly = False
-            grd.AllowUserToAddRows = True
+            ' Mono's grid fails on its own new row (bound through the BindingSource): rows are added with botNuevo.
+            grd.AllowUserToAddRows = False
             grd.AllowUserToDeleteRows = True
         ElseIf modoGrid = mbGrid.modo.esCatalogoSinAgregar Then 'Catalogo
             botBorrar.Visible = False
@@ -140,7 +141,7 @@ Public Class mbGrid
             If grd.CurrentCell Is Nothing Then
                 Return miDataSet.Tables(0).Rows(0).Item(iCol).ToString
             Else
-                Return miDataSet.Tables(0).Rows(grd.CurrentRow.Index).Item(iCol).ToString
+                Return CType(grd.CurrentRow.DataBoundItem, DataRowView).Row.Item(iCol).ToString
             End If
 
         End If
@@ -349,12 +350,16 @@ Public Class mbGrid
     End Sub
 
     Private Sub grd_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles grd.CellValidating
-        If grd.CurrentRow.IsNewRow And grd.IsCurrentCellDirty Then
-            If Not clase.validar(miDataSet, e.RowIndex, e.ColumnIndex, e.FormattedValue) Then
+        ' validar reads the row by its place in the table, which differs from the grid's once sorted or filtered.
+        Dim iFila As Integer = miDataSet.Tables(0).Rows.IndexOf(CType(grd.Rows(e.RowIndex).DataBoundItem, DataRowView).Row)
+        ' Mono's grid never marks the cell dirty while typing: a changed value counts as dirty.
+        Dim bSucio As Boolean = grd.IsCurrentCellDirty Or CStr(e.FormattedValue) <> CStr(grd.Rows(e.RowIndex).Cells(e.ColumnIndex).FormattedValue)
+        If grd.CurrentRow.IsNewRow And bSucio Then
+            If Not clase.validar(miDataSet, iFila, e.ColumnIndex, e.FormattedValue) Then
                 e.Cancel = True
             End If
-        ElseIf grd.IsCurrentCellDirty Then
-            If Not clase.validar(miDataSet, e.RowIndex, e.ColumnIndex, e.FormattedValue) Then
+        ElseIf bSucio Then
+            If Not clase.validar(miDataSet, iFila, e.ColumnIndex, e.FormattedValue) Then
                 e.Cancel = True
             End If
         End If
@@ -689,10 +694,12 @@ Public Class mbGrid
     End Sub
 
     Private Sub botNuevo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles botNuevo.Click
-        If grd.Rows.Count = 0 Then
-            Exit Sub
-        End If
-        grd.CurrentCell = grd.Rows(grd.Rows.Count - 1).Cells.Item(0)
+        Dim r As DataRow = miDataSet.Tables(0).NewRow()
+        miDataSet.Tables(0).Rows.Add(r)
+        ' Once sorted the new row need not be the last one.
+        For Each renglon As DataGridViewRow In grd.Rows
+            If CType(renglon.DataBoundItem, DataRowView).Row Is r Then grd.CurrentCell = renglon.Cells.Item(0)
+        Next
     End Sub
     Sub catalogo(ByVal cla As Object, ByVal m_modo As modo, ByVal sWhere As String, ByVal sHaving As String, ByVal sOrderBy As String)
         Dim grdmaestro As New clsDataTable

@@ -634,6 +634,32 @@ VALUES (1, 'RECIBIDA'),
        (4, 'AVISADA'),
        (5, 'RECOGIDA');
 
+-- The Estado column of the reparaciones_maestro grid: a computed column (tipo Q, mbGrid.colQueryAdd)
+-- holding the status names of the order's items; frmReparaciones filters on it (HAVING). It reads
+-- reparaciones_plu, created here too (same DDL as clsReparacionesPlu.estructura) since the list
+-- opens before the items dialog ever ran.
+CREATE TABLE IF NOT EXISTS `reparaciones_plu` (
+ `id` bigint(20) NOT NULL AUTO_INCREMENT,
+ `reparacion_numero` int(10) DEFAULT '0',
+ `plu` varchar(10) DEFAULT '',
+ `desclarga` varchar(255) DEFAULT '',
+ `entrega_fecha` date DEFAULT '0000-00-00',
+ `reparador` int(4) DEFAULT '0',
+ `recibido_fecha` date DEFAULT '0000-00-00',
+ `asignada_fecha` date DEFAULT '0000-00-00',
+ `reparada_fecha` date DEFAULT '0000-00-00',
+ `avisada_fecha` date DEFAULT '0000-00-00',
+ `recogida_fecha` date DEFAULT '0000-00-00',
+ `reparacion_estado` int(4) DEFAULT '0',
+ `correlativo` int(4) DEFAULT '0',
+ PRIMARY KEY (`id`),
+ UNIQUE KEY (`reparacion_numero`,`plu`,`correlativo`)
+) ENGINE=MyISAM DEFAULT CHARSET=latin1;
+
+INSERT IGNORE INTO `grd_detalle` (`catalogo`, `base`, `tabla`, `campo`, `titulo`, `sololectura`, `tipo`, `orden`, `formula`)
+VALUES ('reparaciones_maestro', '', 'reparaciones_maestro', 'estado', 'Estado', 'S', 'Q', 8,
+        '(select group_concat(descripcion) from reparaciones_plu inner join reparaciones_estado using(reparacion_estado) where reparaciones_plu.reparacion_numero=reparaciones_maestro.reparacion_numero)');
+
 -- ---------------------------------------------------------------------------------------------
 -- reparaciones_arreglos: the repair types chosen for each item (reparacion_numero, correlativo)
 -- of an order. Nothing in the program creates it. Same shape as its siblings' DDL; a type is held

@@ -240,6 +240,7 @@ Public Class clsReparaciones
                         telefono = vTb.Rows(fila).Item("telefono").ToString
                         codvendedor = vTb.Rows(fila).Item("codvendedor").ToString
                         anulada = vTb.Rows(fila).Item("anulada").ToString
+                        fecha = mb.string2Date(vTb.Rows(fila).Item("fecha").ToString)
 
                         If Not cnx.executeNonQuery("update reparaciones_maestro" & getString() & getWhere()) Then
                             Return False
@@ -259,6 +260,7 @@ Public Class clsReparaciones
                         telefono = vTb.Rows(fila).Item("telefono").ToString
                         codvendedor = vTb.Rows(fila).Item("codvendedor").ToString
                         anulada = vTb.Rows(fila).Item("anulada").ToString
+                        fecha = mb.string2Date(vTb.Rows(fila).Item("fecha").ToString)
 
                         If Not cnx.executeNonQuery("insert into reparaciones_maestro" & getString()) Then
                             Return False

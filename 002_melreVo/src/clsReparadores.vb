@@ -241,7 +241,8 @@ Public Class clsReparadores
     ''' </summary>
     Private Function campoExiste(ByVal miDataSet As System.Data.DataSet, ByVal sValor As String, ByVal iFila As Integer, ByVal iCol As Integer) As Boolean
         For fila As Integer = 0 To miDataSet.Tables(0).Rows.Count - 1
-            If sValor.ToUpper.ToString() = miDataSet.Tables(0).Rows(fila).Item(iCol).ToString.ToUpper() And fila <> iFila Then Return (True)
+            ' A row deleted in the grid can't be read, and is still in the table that validar checks next.
+            If miDataSet.Tables(0).Rows(fila).RowState <> DataRowState.Deleted AndAlso sValor.ToUpper.ToString() = miDataSet.Tables(0).Rows(fila).Item(iCol).ToString.ToUpper() And fila <> iFila Then Return (True)
         Next
         Return (False)
     End Function

@@ -74,11 +74,10 @@ Public Class frmReparaciones
 
   Private Sub botNuevo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botNuevo.Click
     If cla.nuevo = True Then
+      ' The number is kept before refrescar, which moves cla to the grid's current row.
+      Dim iNumero As Integer = cla.reparacion_numero
       grd.refrescar()
-      ' productos reads the order number from the current row, so the grid moves to its last row
-      ' first.
-      grd.moveLast()
-      productos()
+      productos(iNumero)
     End If
   End Sub
 
@@ -86,8 +85,9 @@ Public Class frmReparaciones
     Me.Close()
   End Sub
 
-  Private Sub productos()
-    cla.reparacion_numero = grd.columnaValor(grd.columnaTituloPos("reparacion_numero"))
+  Private Sub productos(Optional ByVal iNumero As Integer = 0)
+    If iNumero = 0 Then iNumero = grd.columnaValor(grd.columnaTituloPos("reparacion_numero"))
+    cla.buscar(iNumero)
     ' The items dialog receives this order's voided flag.
     Dim claRep As New clsReparacionesPlu(cnx, cla.anulada)
     claRep.estructura()
