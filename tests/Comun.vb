@@ -7,8 +7,7 @@ Public Module Comun
     Public Function con() As conexion
         If cnx Is Nothing Then
             Dim sPlano As String = IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Comun).Assembly.Location), "../../../002_melreVo/melreVoodbc.txt"))
-            ' Under the test runner Application.ProductName is that of the calling assembly.
-            IO.File.WriteAllText(Application.StartupPath & "\Libreriaodbc.txt", sPlano.Replace("DATABASE=melrevo;", "DATABASE=melrevo_test;"))
+            IO.File.WriteAllText(Application.StartupPath & "\" & Application.ProductName & "odbc.txt", sPlano.Replace("DATABASE=melrevo;", "DATABASE=melrevo_test;"))
             cnx = New conexion
         End If
         Return cnx

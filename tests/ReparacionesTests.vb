@@ -53,8 +53,10 @@ Public Class ReparacionesTests
     End Function
 
     ''' <summary>frmReparaciones built as the menu builds it, on the test's date, with one status option.</summary>
-    Private Function lista(ByVal sOpcion As String, ByVal dFecha As Date) As frmReparaciones
+    Private Function lista(ByVal sOpcion As String, ByVal dFecha As Date, Optional ByVal bMostrar As Boolean = False) As frmReparaciones
         Dim f As New frmReparaciones(conFirmado(), New clsReparaciones(con()))
+        ' Load sets the default range, so a shown form is shown first.
+        If bMostrar Then f.Show()
         CType(f.Controls.Find("fecIni", True)(0), DateTimePicker).Value = dFecha
         CType(f.Controls.Find("fecFin", True)(0), DateTimePicker).Value = dFecha
         CType(f.Controls.Find(sOpcion, True)(0), RadioButton).Checked = True
@@ -168,8 +170,7 @@ Public Class ReparacionesTests
         orden(8851, #8/10/2008#)
         orden(8852, #8/10/2008#)
         orden(8853, #8/10/2008#)
-        Dim f As frmReparaciones = lista("opcTodas", #8/10/2008#)
-        f.Show()
+        Dim f As frmReparaciones = lista("opcTodas", #8/10/2008#, True)
         Dim g As mbGrid = CType(f.Controls.Find("grd", True)(0), mbGrid)
         Dim iCol As Integer = g.columnaTituloPos("reparacion_numero")
         g.grid.Sort(g.grid.Columns(iCol), ListSortDirection.Descending)

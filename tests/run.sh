@@ -10,7 +10,7 @@ mysql -uroot melrevo_test < 001_Libreria/sql/schema.sql
 export MONO_IOMAP=all DISPLAY="${DISPLAY:-:99}" STUBS_SPOOL="$PWD/tests/bin/spool"
 eval "$(bash stubs/cups.sh)"   # a default printer SPOOL for System.Drawing.Printing (CUPS_SERVER)
 set +e
-timeout 1500 mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" tests/bin/Debug/Tests.dll -noshadow -parallel none | tee tests/bin/result.txt
+timeout 1500 mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" tests/bin/Debug/Tests.dll -noshadow -noappdomain -parallel none | tee tests/bin/result.txt
 rc=${PIPESTATUS[0]}
 set -e
 awk '/Total:/ {gsub(",",""); for (i=1;i<=NF;i++) {if ($i=="Total:") t=$(i+1); if ($i=="Failed:") f=$(i+1); if ($i=="Errors:") e=$(i+1)}} END {if (t == "") {print "0 passed, 1 failed"; exit 1} print t-f-e " passed, " f+e " failed"}' tests/bin/result.txt

@@ -72,11 +72,12 @@ Module Ejemplo
         ' validated, unlocked (a dialog asks for an authorisation: user 1, 1234), locked again,
         ' printed with reportes\Formatos\Documento.rpt (a dialog: choose Imprimir), a line deleted
         ' and then the locked document (forced). Earlier runs' documents are removed first.
-        For Each sTabla As String In {"detmov", "maedoc", "detser", "existencias_tienda", "hmaetra", "hdettra"}
-            cnx.executeNonQuery("delete from " & sTabla & " where tienda=2")
+        Dim bHecho As Boolean
+        For Each sTbl As String In {"detmov", "maedoc", "detser", "existencias_tienda", "hmaetra", "hdettra"}
+            bHecho = cnx.executeNonQuery("delete from " & sTbl & " where tienda=2")
         Next
-        cnx.executeNonQuery("delete from detmov where tienda=1 and tipodoc=4")
-        cnx.executeNonQuery("delete from maedoc where tienda=1 and tipodoc=4")
+        bHecho = cnx.executeNonQuery("delete from detmov where tienda=1 and tipodoc=4")
+        bHecho = cnx.executeNonQuery("delete from maedoc where tienda=1 and tipodoc=4")
         cnx.glb.dirrep = "../../../reportes/"
         Dim doc As New clsDocumento(cnx)
         doc.tienda = 2 : doc.tipoDoc = 2
@@ -107,12 +108,12 @@ Module Ejemplo
         doc.tienda = 2 : doc.tipoDoc = 4 : doc.mae.destino = 1
         doc.nuevo()
         doc.det.plu = "1002" : doc.det.movimiento = "S" : doc.det.destino = 1 : doc.det.cantidad = 3 : doc.det.cantidadue = 3
-        cnx.executeNonQuery("replace into existencias_tienda set tienda=2,plu='1002',existencia=10")
+        bHecho = cnx.executeNonQuery("replace into existencias_tienda set tienda=2,plu='1002',existencia=10")
         doc.grabarDetalle()
         Console.WriteLine("Traslado " & doc.documento & " recibido: " & New clsDocumento(cnx).trasladoRecibir(1, 4, doc.documento) & ", en tienda 1: " & cnx.executeString("select concat(plu,' ',movimiento,' ',cantidad) from detmov where tienda=1 and tipodoc=4 and documento=" & mb.texto(doc.documento)))
         ' A POS sale (caja 1, tipo 1, serie A, number 1) of 2 dozen PANTALÓN for 2400, posted as type 3.
-        cnx.executeNonQuery("insert into hmaetra set tienda=2,caja=1,corte=1,tipo=1,serie='A',transac=1")
-        cnx.executeNonQuery("insert into hdettra set tienda=2,corte=1,caja=1,tipo=1,serie='A',transac=1,plu='1001',unidad=2,contenido=12,cantidad=2,total=2400")
+        bHecho = cnx.executeNonQuery("insert into hmaetra set tienda=2,caja=1,corte=1,tipo=1,serie='A',transac=1")
+        bHecho = cnx.executeNonQuery("insert into hdettra set tienda=2,corte=1,caja=1,tipo=1,serie='A',transac=1,plu='1001',unidad=2,contenido=12,cantidad=2,total=2400")
         doc = New clsDocumento(cnx)
         doc.tienda = 2 : doc.tipoDoc = 3 : doc.fecha = cnx.fecha
         doc.mae.caja = 1 : doc.mae.tipo = 1 : doc.mae.serie = "A" : doc.mae.transac = 1
@@ -124,7 +125,7 @@ Module Ejemplo
         doc.nuevo()
         doc.det.plu = "3001" : doc.det.movimiento = "E" : doc.det.cantidad = 2 : doc.det.cantidadue = 2
         doc.grabarDetalle()
-        cnx.executeNonQuery("replace into existencias_tienda set tienda=2,plu='3001',existencia=5")
+        bHecho = cnx.executeNonQuery("replace into existencias_tienda set tienda=2,plu='3001',existencia=5")
         doc = New clsDocumento(cnx)
         doc.tienda = 2 : doc.tipoDoc = 3
         doc.nuevo()

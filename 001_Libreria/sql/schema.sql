@@ -877,3 +877,5 @@ VALUES ('1001', 1, 60, 100, 'Q'), ('1001', 2, 720, 1200, 'Q'), ('1002', 1, 45, 8
        ('2001', 1, 105, 180, 'Q'), ('3001', 1, 900, 1500, 'Q');
 INSERT IGNORE INTO `maefor` (`plu`, `cantidad`) VALUES ('2001', 1);
 INSERT IGNORE INTO `detfor` (`id`, `plu`, `envplu`, `cantidad`, `unidad`, `precio`) VALUES (2001, '2001', '1001', 1, 1, 100), (2002, '2001', '1002', 1, 1, 80);
+-- clsDocumento logs events named up to 25 characters ("existencia bajo el minimo").
+ALTER TABLE `mensajitos_auditoria` MODIFY `mensaje_tipo` varchar(50) NOT NULL DEFAULT '';

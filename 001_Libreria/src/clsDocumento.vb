@@ -372,7 +372,7 @@ Public Class clsDocumento
         While r2.eof = False
 
             'buscando contenido de la unidad
-            r3 = cnx("SELECT maeuni.contenido from maeplu INNER join detuni USING(PLU) INNER join maeuni ON detuni.UNIDAD=MAEUNI.UNIDAD WHERE maeplu.PLU = " & mb.texto(r2("ENVPLU")) & " AND detuni.UNIDAD = " & r2.valor("unidad"))
+            r3 = cnx("SELECT maeuni.contenido from maeplu INNER join detuni USING(PLU) INNER join maeuni ON detuni.UNIDAD=maeuni.UNIDAD WHERE maeplu.PLU = " & mb.texto(r2("ENVPLU")) & " AND detuni.UNIDAD = " & r2.valor("unidad"))
             ' A component without its formula unit stops the check, since its content is needed to
             ' convert the quantity.
             If r3.eof Then
@@ -876,7 +876,7 @@ Public Class clsDocumento
                 maeProd.actualizar()
             End If
 
-            cnx.abrir(r3, "SELECT maeuni.contenido from maeplu INNER join detuni USING(PLU) INNER join maeuni ON detuni.UNIDAD=MAEUNI.UNIDAD WHERE maeplu.PLU = " & mb.texto(r("ENVPLU")) & " AND detuni.UNIDAD = " & r("unidad"), False, False)
+            cnx.abrir(r3, "SELECT maeuni.contenido from maeplu INNER join detuni USING(PLU) INNER join maeuni ON detuni.UNIDAD=maeuni.UNIDAD WHERE maeplu.PLU = " & mb.texto(r("ENVPLU")) & " AND detuni.UNIDAD = " & r("unidad"), False, False)
 
             detProd.tienda = maeORI.tienda
             detProd.tipodoc = maeProd.tipodoc

@@ -382,13 +382,13 @@ Public Class clsMB
         End If
     End Sub
     ''' <summary>
-    ''' Lists each option with its text ("P = Perfecta") under the message and returns the option
+    ''' Lists the options ("P = Perfecta, N = Nestle") under the message and returns the option
     ''' typed, sOmision offered; "" on cancel.
     ''' </summary>
     Function winOpt(ByVal sMensaje As String, ByVal sTextos As String, ByVal sOpciones As String, ByVal sOmision As String) As String
         Dim aTextos() As String = Split(sTextos, ","), aOpciones() As String = Split(sOpciones, ",")
         For i As Integer = 0 To UBound(aOpciones)
-            sMensaje = sMensaje & vbCrLf & aOpciones(i) & " = " & aTextos(i)
+            sMensaje = sMensaje & IIf(i = 0, vbCrLf, ", ") & aOpciones(i) & " = " & aTextos(i)
         Next
         Return UCase(InputBox(sMensaje, "", sOmision, "C"))
     End Function

@@ -69,7 +69,7 @@ Public Class frmImpresionPrevia
 
     Private Sub botImprimir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botImprimir.Click
         iOpcion = opciones.imprimir
-        ' Hide rather than Close keeps the form alive, so the caller can still read Opcion and
+        ' Ending through DialogResult rather than Close keeps the form alive, so the caller can still read Opcion and
         ' impresora once the dialog returns.
         Me.DialogResult = DialogResult.OK
     End Sub
