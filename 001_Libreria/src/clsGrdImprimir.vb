@@ -12,7 +12,6 @@ Public Class clsGrdImprimir
     Private colorTitulo As Color
     Private bPaginar As Boolean
     Private iFila As Integer = 0
-    Private iPagina As Integer = 0
     Public Sub New(ByVal grid As DataGridView, ByVal documento As PrintDocument, ByVal centrar As Boolean, ByVal conTitulo As Boolean, ByVal titulo As String, ByVal fuente As Font, ByVal color As Color, ByVal paginar As Boolean)
         grd = grid
         doc = documento
@@ -53,7 +52,6 @@ Public Class clsGrdImprimir
             Dim r As DataGridViewRow = grd.Rows(iFila)
             If r.Visible And Not r.IsNewRow Then
                 If bPaginar And y + r.Height > m.Height - mg.Bottom Then
-                    iPagina += 1
                     Return True
                 End If
                 x = x0
@@ -67,7 +65,6 @@ Public Class clsGrdImprimir
             iFila += 1
         Loop
         iFila = 0
-        iPagina = 0
         Return False
     End Function
 End Class

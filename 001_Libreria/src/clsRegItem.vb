@@ -18,7 +18,7 @@ Public Class clsRegItem
     ''' </summary>
     Public ReadOnly Property Comillas() As String
         Get
-            If TypeOf Dato Is String OrElse Dato Is Nothing OrElse IsDBNull(Dato) OrElse Not IsNumeric(Dato) Then Return mb.texto(text)
+            If TypeOf Dato Is String OrElse Not IsNumeric(Dato) Then Return mb.texto(text)
             Return CDbl(Dato).ToString(System.Globalization.CultureInfo.InvariantCulture)
         End Get
     End Property
