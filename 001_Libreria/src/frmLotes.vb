@@ -29,7 +29,12 @@ Public Class frmLotes
     End Sub
     Private Sub frmLotes_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = "Lotes de " & plu & " (" & cantidad & ")"
-        grd.DataSource = cnx.tabla("select detfor.envplu, '' as lote, detfor.cantidad*" & mb.Valor(cantidad).ToString(System.Globalization.CultureInfo.InvariantCulture) & " as lote_cantidad from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=" & mb.texto(plu) & " and maeplu.trazabilidad='S'")
+        Dim t As New DataTable
+        Dim da As New MySql.Data.MySqlClient.MySqlDataAdapter("select detfor.envplu, '' as lote, detfor.cantidad*@cantidad as lote_cantidad from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=@plu and maeplu.trazabilidad='S'", cnx.conexionTexto)
+        da.SelectCommand.Parameters.AddWithValue("@cantidad", cantidad)
+        da.SelectCommand.Parameters.AddWithValue("@plu", plu)
+        da.Fill(t)
+        grd.DataSource = t
     End Sub
     Private Sub botOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles botOk.Click
         Dim r As New clsRegistro

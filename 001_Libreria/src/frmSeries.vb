@@ -30,7 +30,10 @@ Public Class frmSeries
         txtSeries.Visible = False
         lstSeries.Visible = True
         lstSeries.Items.Clear()
-        cnx.abrir(r, "select serie from detser where tienda=" & tienda & " and plu=" & mb.texto(plu) & " group by serie having sum(movimiento)>0 order by serie")
+        Dim da As New MySql.Data.MySqlClient.MySqlDataAdapter("select serie from detser where tienda=@tienda and plu=@plu group by serie having sum(movimiento)>0 order by serie", cnx.conexionTexto)
+        da.SelectCommand.Parameters.AddWithValue("@tienda", tienda)
+        da.SelectCommand.Parameters.AddWithValue("@plu", plu)
+        da.Fill(r)
         While r.eof = False
             lstSeries.Items.Add(r("serie"))
             r.moveNext()
