@@ -70,11 +70,15 @@ Public Class DocumentoTests
             Assert.Equal(2L, leido.getCuenta())
             Assert.Equal(8.0, leido.getCantidad())
             Assert.Equal("S", leido.mae.bloqueo)
+            ' Saved again after the read, the empty dates (read back as Date.MinValue) stay empty.
+            Assert.True(leido.grabarMaestro())
+            Assert.Equal("0000-00-00", con().executeString("select cast(facfecha as char) from maedoc where tienda=121"))
 
             ' The user may unlock type 2 (dettdc), so no authorisation is asked.
             sql("replace into dettdc set tipodoc=2,usuario=1201,desbloquear=1")
             Assert.True(leido.bloquear(False))
             Assert.Equal(0.0, valor("select count(*) from detmov where tienda=121 and bloqueo='S'"))
+            Assert.Equal(1.0, valor("select count(*) from mensajitos_auditoria m, maedoc d where d.tienda=121 and m.tienda=121 and m.mensaje_texto like concat('%Fecha.......: ',date_format(d.fecha,'%d/%m/%Y'),'%')"))
             Assert.True(leido.bloquear(True))
             Assert.Equal(2.0, valor("select count(*) from detmov where tienda=121 and bloqueo='S'"))
             Assert.True(leido.bloquear(False))
@@ -278,9 +282,13 @@ Public Class DocumentoTests
     End Sub
 
     <Fact>
-    Public Sub ImpresionConFormulasDiceQueImprimio()
+    Public Sub ImpresionConFormulasImprimeElDocumento()
         Dim sDir As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(DocumentoTests).Assembly.Location), "../../../001_Libreria/example/reportes/Formatos"))
+        Dim sSpool As String = IO.Path.Combine(Environment.GetEnvironmentVariable("STUBS_SPOOL"), "SPOOL.txt")
+        IO.File.Delete(sSpool)
         Dim rep As New clsReporte(con())
         Assert.True(rep.impresionConFormulas(sDir, "Documento", clsReporte.enumVistaPrevia.imprimir, "TIENDA", "121", "TIPODOC", "2", "DOCUMENTO", "'1210000001'"))
+        Dim s As String = IO.File.ReadAllText(sSpool)
+        Assert.Contains("FORMULA TIENDA: 121" & vbCrLf & "FORMULA TIPODOC: 2" & vbCrLf & "FORMULA DOCUMENTO: '1210000001'", s)
     End Sub
 End Class

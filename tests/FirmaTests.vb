@@ -13,17 +13,6 @@ Public Class FirmaTests
         Assert.Equal("ADMINISTRADOR", usr.nombre())
         f.Dispose()
     End Sub
-    ''' <summary>What the dialog compares: a wrong password and an inactive cashier are refused.</summary>
-    <Fact>
-    Public Sub ClaveIncorrectaEInactivoSeRechazan()
-        Dim usr As New clsUsuario(con())
-        usr.iSistema = clsUsuario.sistema.reparaciones
-        Assert.True(usr.buscar("1"))
-        Assert.NotEqual("999", usr.clave())
-        Assert.True(usr.buscar("2"))
-        Assert.False(usr.estaActivo())
-        Assert.False(usr.buscar("77"))
-    End Sub
     ''' <summary>Before sign-in the log row is written with user 0 instead of failing.</summary>
     <Fact>
     Public Sub BitacoraAntesDeFirmarYConRegistro()

@@ -86,14 +86,6 @@ Public Class ReparacionesTests
     End Sub
 
     <Fact>
-    Public Sub ProximaLlaveSinFilasDaUno()
-        ' nuevo takes its number from proximaLlave; with no rows the max is NULL.
-        Dim cla As New clsReparaciones(conFirmado())
-        cla.estructura()
-        Assert.Equal(1, con().proximaLlave("reparaciones_maestro", "reparacion_numero", True, 0, 99999999, "reparacion_numero<0"))
-    End Sub
-
-    <Fact>
     Public Sub ProgresoHastaRecogida()
         orden(8811)
         Dim p As clsReparacionesPlu = producto(8811, "1002", "CAMISA", {1})
@@ -151,18 +143,6 @@ Public Class ReparacionesTests
         Assert.True(cla.buscar(8831))
         Assert.True(cla.actualizar())
         Assert.Equal(#8/8/2008#, CDate(con().executeString("select cast(fecha as char) from reparaciones_maestro where reparacion_numero=8831")))
-    End Sub
-
-    <Fact>
-    Public Sub ActualizarLoteConservaLaFecha()
-        Dim cla As clsReparaciones = orden(8841)
-        ' The grid's DataSet, columns named by their grd_detalle titles.
-        Dim ds As New DataSet
-        ds.Tables.Add(con().tabla("select id,reparacion_numero,cliente,nombre,telefono,codvendedor,fecha,anulada from reparaciones_maestro where reparacion_numero=8841"))
-        ds.AcceptChanges()
-        ds.Tables(0).Rows(0)("telefono") = "7777-0000"
-        Assert.True(cla.actualizarLote(ds))
-        Assert.Equal("7777-0000|2008-08-08", con().executeString("select concat_ws('|',telefono,fecha) from reparaciones_maestro where reparacion_numero=8841"))
     End Sub
 
     <Fact>

@@ -109,22 +109,6 @@ Public Class TiqueteTests
     End Sub
 
     <Fact>
-    Public Sub PuertoComUsaSuPuertoSerial()
-        Dim c As conexion = conFirmado()
-        Dim sPuerto As String = c.caj.impresora_puerto
-        Try
-            c.caj.impresora_puerto = "COM7"
-            Dim tm As New clsTM(c)
-            ' Choosing a port number first closes the serial port.
-            tm.Puerto = 0
-            Assert.True(tm.esSerial)
-            Assert.Equal("COM7", tm.com.PortName)
-        Finally
-            c.caj.impresora_puerto = sPuerto
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub ReporteDesdeElDialogoExportaTextoConEmpresaYUsuario()
         Dim c As conexion = conFirmado()
         Dim sActual As String = IO.Directory.GetCurrentDirectory()

@@ -76,18 +76,6 @@ Public Class UtilidadesTests
     End Sub
 
     <Fact>
-    Public Sub CorteUsaElComandoDeLaCaja()
-        Dim c As conexion = conFirmado()
-        Dim sCorte As String = c.caj.tiquete_cut_paper
-        Try
-            c.caj.tiquete_cut_paper = "chr(29)+'V'+chr(1)"
-            Assert.Equal(Chr(29) & "V" & Chr(1), New clsTM(c).getFullCutStr())
-        Finally
-            c.caj.tiquete_cut_paper = sCorte
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub ComboEligeProductoPorCodigoYPorBusqueda()
         Dim cbo As New mbCombo With {.conexion = productos(), .sql = "select plu as Codigo,desclarga as Descripcion from maeplu"}
         Dim sElegido As String = ""

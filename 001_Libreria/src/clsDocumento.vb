@@ -1163,7 +1163,7 @@ Public Class clsDocumento
 
             sDescr.linea("Documento...: " & mae.documento & mb.htmlBR)
             sDescr.linea("Tipo Docto..: " & cnx.executeString("select descripcion from maetdc where tipodoc=" & mae.tipodoc) & mb.htmlBR)
-            sDescr.linea("Fecha.......: " & Format(mae.fecha, "dd/MM/yyyy") & mb.htmlBR)
+            sDescr.linea("Fecha.......: " & Format(CDate(mae.fecha), "dd/MM/yyyy") & mb.htmlBR)
 
             sDescr.Texto = mb.htmlFont(sDescr.Texto, "Courier New", "1", "black")
 
@@ -1296,7 +1296,7 @@ Public Class clsDocumento
 
         msg.linea("Documento...: " & mae.documento & mb.htmlBR)
         msg.linea("Tipo Docto..: " & cnx.executeString("select descripcion from maetdc where tipodoc=" & mae.tipodoc) & mb.htmlBR)
-        msg.linea("Fecha.......: " & Format(mae.fecha, "dd/MM/yyyy") & mb.htmlBR)
+        msg.linea("Fecha.......: " & Format(CDate(mae.fecha), "dd/MM/yyyy") & mb.htmlBR)
 
         msg.Texto = mb.htmlFont(msg.Texto, "Courier New", "1", "black")
 

@@ -420,7 +420,7 @@ Public Class clsMB
             Return mb.texto("0000-00-00")
         End If
         d = sFecha
-        If d = DateSerial(1900, 1, 1) Then
+        If d = DateSerial(1900, 1, 1) Or d = Date.MinValue Then
             Return mb.texto("0000-00-00")
         End If
         Return mb.texto(Format(d, "yyyy-MM-dd"))

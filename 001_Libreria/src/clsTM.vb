@@ -91,11 +91,10 @@ Public Class clsTM
 
     Public Function getFullCutStr() As String
         ' With no cut command and two rolls, the operator is asked to cut by hand on each
-        ' call. The sequence is still returned. A cut command set in tiquete_cut_paper is used instead.
+        ' call. The sequence is still returned.
         If cnx.caj.tiquete_cut_paper = "" And cnx.caj.tiquete_dos_rollos = "S" Then
             MsgBox("Espere que termine la impresión y luego Corte el tiquete", vbInformation)
         End If
-        If cnx.caj.tiquete_cut_paper <> "" Then Return getValor(cnx.caj.tiquete_cut_paper)
         Return Chr(27) & "c02" & Chr(10) & Chr(27) & "i"
     End Function
     ''' <summary>

@@ -38,7 +38,22 @@ Public Class frmLotes
     End Sub
     Private Sub botOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles botOk.Click
         Dim r As New clsRegistro
-        If Not cnx.executeNonQuery("delete from formula_lote where usuario=" & cnx.usr.codigo & " and tienda=" & tienda & " and tipodoc=" & tipodoc & " and documento=" & mb.texto(documento) & " and plu=" & mb.texto(plu)) Then Exit Sub
+        Dim cn As MySql.Data.MySqlClient.MySqlConnection = cnx.c
+        If cn Is Nothing Then Exit Sub
+        Try
+            Dim cmd As New MySql.Data.MySqlClient.MySqlCommand("delete from formula_lote where usuario=@usuario and tienda=@tienda and tipodoc=@tipodoc and documento=@documento and plu=@plu", cn)
+            cmd.Parameters.AddWithValue("@usuario", cnx.usr.codigo)
+            cmd.Parameters.AddWithValue("@tienda", tienda)
+            cmd.Parameters.AddWithValue("@tipodoc", tipodoc)
+            cmd.Parameters.AddWithValue("@documento", documento)
+            cmd.Parameters.AddWithValue("@plu", plu)
+            cmd.ExecuteNonQuery()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            Exit Sub
+        Finally
+            cn.Close()
+        End Try
         For Each f As DataRow In CType(grd.DataSource, DataTable).Rows
             r.limpiar()
             r.Add("usuario", cnx.usr.codigo)

@@ -5,7 +5,6 @@ Imports Libreria.modLibreria
 ''' </summary>
 Public Class clsEstado
     Private cnx As Libreria.conexion
-    Public eof As Boolean
 
     Public Const grid_catalogo As String = "Estado"
     Public Const grid_tabla As String = "reparaciones_estado"
@@ -38,28 +37,6 @@ Public Class clsEstado
         limpiar()
     End Sub
 
-    Public Function buscar(iEstado As Integer) As Boolean
-        Dim rs As New Libreria.clsDataTable
-        Dim reg As DataRow
-
-        reparacion_estado = iEstado
-
-        rs = cnx.tabla("select * from reparaciones_estado where reparacion_estado=" & reparacion_estado)
-
-        If rs.eof Then
-            limpiar()
-            Return (False)
-        End If
-
-        reg = rs.Rows(0)
-
-        id = reg("id")
-        reparacion_estado = reg(campoCodigo)
-        descripcion = reg(campoDescripcion).ToString()
-
-        Return (True)
-    End Function
-
     Public Function getString() As String
         Dim sql As New Libreria.clsString
 
@@ -81,47 +58,6 @@ Public Class clsEstado
         sql.addCampo(campoCodigo, reparacion_estado, "")
 
         Return (sql.Texto)
-    End Function
-
-    Public Function nuevo() As Boolean
-        Try
-            limpiar()
-
-            reparacion_estado = cnx.proximaLlave(grid_tabla, campoCodigo, True, 0, 9999, "")
-            descripcion = campoCodigo & reparacion_estado
-            If cnx.executeNonQuery("insert into reparaciones_estado" & getString()) = False Then Return (False)
-
-            Return (True)
-        Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Critical)
-            Return (False)
-        End Try
-    End Function
-    Public Function actualizar() As Boolean
-        Try
-            If cnx.executeNonQuery("update reparaciones_estado" & getString() & getWhere()) = False Then Return (False)
-
-            Return (True)
-        Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Critical)
-            Return (False)
-        End Try
-    End Function
-    Public Function eliminar() As Boolean
-        Dim existe As Boolean
-
-        existe = (MsgBox("¿Desea eliminar el registro?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2) = MsgBoxResult.No)
-        If existe Then Return (False)
-
-        Try
-            existe = (cnx.executeNonQuery("delete from reparaciones_estado" & getWhere()) = False)
-            If existe Then Return (False)
-
-            Return (True)
-        Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Critical)
-            Return (False)
-        End Try
     End Function
 
     Public Function actualizarLote(ByVal miDataSet As System.Data.DataSet) As Boolean
