@@ -116,7 +116,26 @@ Public Class CatalogoTests
         Assert.True(rep.validar(ds, 2, 1, "733"))
         Dim tip As New clsTipos(c)
         tip.estructura()
-        Assert.True(tip.validar(dsGrid(clsTipos.grid_catalogo, "reparaciones_tipos", "reparacion_tipo between 1 and 3"), 0, 3, "5"))
+        Dim dsTipos As DataSet = dsGrid(clsTipos.grid_catalogo, "reparaciones_tipos", "reparacion_tipo between 1 and 3")
+        Assert.True(tip.validar(dsTipos, 0, 3, "5"))
+        ' RUEDO (type 1) written again in another case is its own description.
+        Assert.True(tip.validar(dsTipos, 0, 2, "Ruedo"))
+    End Sub
+
+    <Fact>
+    Public Sub EstadoFiltraPorColumnaNumerica()
+        Dim c As conexion = conFirmado()
+        Dim est As New clsEstado(c)
+        est.estructura()
+        Dim f As New frmCatalogo(c, est)
+        f.Show()
+        Dim g As mbGrid = CType(f.Controls.Find("grd", True)(0), mbGrid)
+        Dim barra As ToolStrip = CType(g.Controls.Find("bindingNavigator", True)(0), ToolStrip)
+        barra.Items("cboCols").Text = "reparacion_estado"
+        barra.Items("txtBuscar").Text = "2"
+        barra.Items("botFiltrar").PerformClick()
+        Assert.Equal("ASIGNADA", String.Join(",", From r As DataGridViewRow In g.grid.Rows Select r.Cells(2).Value))
+        f.Close()
     End Sub
 
     <Fact>

@@ -158,4 +158,19 @@ Public Class ReparacionesTests
         Assert.Equal("8853", g.columnaValor(iCol))
         f.Close()
     End Sub
+
+    <Fact>
+    Public Sub FiltrarAMenosFilasQueLaFilaActual()
+        orden(8861, #8/11/2008#)
+        producto(8861, "1001", "PANTALÓN", {1})
+        orden(8862, #8/11/2008#)
+        orden(8863, #8/11/2008#)
+        Dim f As frmReparaciones = lista("opcTodas", #8/11/2008#, True)
+        Dim g As mbGrid = CType(f.Controls.Find("grd", True)(0), mbGrid)
+        g.grid.CurrentCell = g.grid.Rows(2).Cells(g.columnaTituloPos("reparacion_numero"))
+        CType(f.Controls.Find("opcRecibidas", True)(0), RadioButton).Checked = True
+        CType(f.Controls.Find("botFiltrar", True)(0), Button).PerformClick()
+        Assert.Equal("8861", numeros(f))
+        f.Close()
+    End Sub
 End Class

@@ -295,6 +295,8 @@ Public Class mbGrid
         Me.grd.Dock = DockStyle.Fill
         Me.grd.AutoGenerateColumns = False
         Me.grd.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
+        ' The new table may have fewer rows than the current row's position, where Mono's grid throws.
+        bindingSource.Position = 0
         bindingSource.DataSource = miDataSet.Tables(0)
         grd.DataSource = bindingSource
         bindingNavigator.BindingSource = bindingSource
@@ -349,7 +351,14 @@ Public Class mbGrid
         RaiseEvent CellMouseDoubleClick(sender, e)
     End Sub
 
+    ' Under Mono the main window, active again once the refusal's message box closes, validates the cell again:
+    ' the value just refused is refused again without a new message.
+    Private sRechazado As String = ""
     Private Sub grd_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles grd.CellValidating
+        Dim sCelda As String = e.RowIndex & "|" & e.ColumnIndex & "|" & CStr(e.FormattedValue)
+        e.Cancel = (sCelda = sRechazado)
+        If e.Cancel Then Exit Sub
+        sRechazado = ""
         ' validar reads the row by its place in the table, which differs from the grid's once sorted or filtered.
         Dim iFila As Integer = miDataSet.Tables(0).Rows.IndexOf(CType(grd.Rows(e.RowIndex).DataBoundItem, DataRowView).Row)
         ' Mono's grid never marks the cell dirty while typing: a changed value counts as dirty.
@@ -357,10 +366,12 @@ Public Class mbGrid
         If grd.CurrentRow.IsNewRow And bSucio Then
             If Not clase.validar(miDataSet, iFila, e.ColumnIndex, e.FormattedValue) Then
                 e.Cancel = True
+                sRechazado = sCelda
             End If
         ElseIf bSucio Then
             If Not clase.validar(miDataSet, iFila, e.ColumnIndex, e.FormattedValue) Then
                 e.Cancel = True
+                sRechazado = sCelda
             End If
         End If
     End Sub
@@ -530,7 +541,7 @@ Public Class mbGrid
         'Validación 
         Dim sType As String = ""
         sType = miDataSet.Tables(0).Columns(I).DataType.Name.ToLower
-        If sType = "double" Or sType = "integer" Then
+        If sType = "double" Or sType.StartsWith("int") Then
             If Not IsNumeric(txtBuscar.Text) Then
                 Exit Sub
             End If

@@ -359,6 +359,8 @@ Public Class clsReparacionesPlu
         Dim forma As New frmReparacionesPLU(cnx, Me, sAnulada)
         forma.StartPosition = FormStartPosition.CenterScreen
         forma.ShowDialog(midi)
+        ' A dialog is not disposed by closing it; left to the finalizer, Mono's toolbar text boxes fail there.
+        forma.Dispose()
     End Sub
 
     ''' <summary>

@@ -281,7 +281,7 @@ Public Class clsTipos
                     Return (False)
                 End If
 
-                If cnx.executeScalar("select count(*) from reparaciones_tipos where descripcion=" & mb.texto(sValor)) Then
+                If cnx.executeScalar("select count(*) from reparaciones_tipos where reparacion_tipo<>" & mb.texto(miDataSet.Tables(0).Rows(iFila).Item(1).ToString()) & " and descripcion=" & mb.texto(sValor)) Then
                     MsgBox("El descripcion ya existe", MsgBoxStyle.Critical)
                     Return (False)
                 End If
