@@ -18,4 +18,9 @@ Public Module Comun
         cnx.usr.buscar("1")
         Return cnx
     End Function
+    ''' <summary>What the stand-ins spooled for a device so far (stubs/StubsAjustes.vb), "" before anything.</summary>
+    Public Function spool(ByVal sDispositivo As String) As String
+        Dim sArchivo As String = IO.Path.Combine(Environment.GetEnvironmentVariable("STUBS_SPOOL"), sDispositivo & ".txt")
+        Return If(IO.File.Exists(sArchivo), IO.File.ReadAllText(sArchivo, Text.Encoding.GetEncoding(28591)), "")
+    End Function
 End Module

@@ -284,11 +284,10 @@ Public Class DocumentoTests
     <Fact>
     Public Sub ImpresionConFormulasImprimeElDocumento()
         Dim sDir As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(DocumentoTests).Assembly.Location), "../../../001_Libreria/example/reportes/Formatos"))
-        Dim sSpool As String = IO.Path.Combine(Environment.GetEnvironmentVariable("STUBS_SPOOL"), "SPOOL.txt")
-        IO.File.Delete(sSpool)
+        Dim iAntes As Integer = spool("SPOOL").Length
         Dim rep As New clsReporte(con())
         Assert.True(rep.impresionConFormulas(sDir, "Documento", clsReporte.enumVistaPrevia.imprimir, "TIENDA", "121", "TIPODOC", "2", "DOCUMENTO", "'1210000001'"))
-        Dim s As String = IO.File.ReadAllText(sSpool)
+        Dim s As String = spool("SPOOL").Substring(iAntes)
         Assert.Contains("FORMULA TIENDA: 121" & vbCrLf & "FORMULA TIPODOC: 2" & vbCrLf & "FORMULA DOCUMENTO: '1210000001'", s)
     End Sub
 End Class

@@ -6,11 +6,6 @@
 Public Class TiqueteTests
     Private Const CORTE As String = ChrW(27) & "c02" & ChrW(10) & ChrW(27) & "i"
 
-    Private Function spool() As String
-        Dim sArchivo As String = IO.Path.Combine(Environment.GetEnvironmentVariable("STUBS_SPOOL"), "TIQUETE.txt")
-        Return If(IO.File.Exists(sArchivo), IO.File.ReadAllText(sArchivo, Text.Encoding.GetEncoding(28591)), "")
-    End Function
-
     Private Sub sql(ByVal sSQL As String)
         Assert.True(con().executeNonQuery(sSQL))
     End Sub
@@ -69,9 +64,9 @@ Public Class TiqueteTests
 
     <Fact>
     Public Sub ImprimirMandaResumenYUnaBoletaPorPrenda()
-        Dim iAntes As Integer = spool().Length
+        Dim iAntes As Integer = spool("TIQUETE").Length
         imprimir(9901, #9/1/2001#, {"H9 SACO|2026-12-20|1,2,3", "H9 FALDA|2026-12-21|1"})
-        Dim s As String = spool().Substring(iAntes)
+        Dim s As String = spool("TIQUETE").Substring(iAntes)
         Dim sLinea As String = New String("-"c, 40)
         Dim sCabeza As String = "NUMERO..: 9901" & vbCrLf & "CLIENTE.: H9 CLIENTA" & vbCrLf & "VENDEDOR: JULIA MÉNDEZ" & vbCrLf & "RECIBIDA: " & con().fecha() & vbCrLf & sLinea & vbCrLf
         ' Summary: store header, then each item with its repairs joined "A,B y C" and cut at 40.
@@ -86,12 +81,12 @@ Public Class TiqueteTests
 
     <Fact>
     Public Sub ImprimirRehusaPrendaSinArreglo()
-        Dim iAntes As Integer = spool().Length
+        Dim iAntes As Integer = spool("TIQUETE").Length
         Dim tmr As Timer = cerrarMensajes(Nothing)
         imprimir(9902, #9/2/2001#, {"H9 CHAQUETA|2026-12-22|2", "H9 BLUSA|2026-12-22|"})
         tmr.Stop()
         Assert.StartsWith("Existen productos que no tienen asignado que arreglo", CStr(tmr.Tag))
-        Assert.Equal(iAntes, spool().Length)
+        Assert.Equal(iAntes, spool("TIQUETE").Length)
     End Sub
 
     <Fact>
@@ -102,7 +97,7 @@ Public Class TiqueteTests
             c.caj.impresora_puerto = ""
             Dim tm As New clsTM(c)
             tm.imprime("H9 SIN PUERTO")
-            Assert.EndsWith("H9 SIN PUERTO", spool())
+            Assert.EndsWith("H9 SIN PUERTO", spool("TIQUETE"))
         Finally
             c.caj.impresora_puerto = sPuerto
         End Try

@@ -34,11 +34,6 @@ Public Class UtilidadesTests
         Return c
     End Function
 
-    Private Function spool(ByVal sDispositivo As String) As String
-        Dim sArchivo As String = IO.Path.Combine(Environment.GetEnvironmentVariable("STUBS_SPOOL"), sDispositivo & ".txt")
-        Return If(IO.File.Exists(sArchivo), IO.File.ReadAllText(sArchivo, Text.Encoding.GetEncoding(28591)), "")
-    End Function
-
     ''' <summary>Printing goes to the SPOOL printer of stubs/cups.sh (started by tests/run.sh).</summary>
     <Fact>
     Public Sub PaginaPorClsPrinterEnLaPredeterminada()

@@ -366,14 +366,13 @@ Public Class mbGrid
         If grd.CurrentRow.IsNewRow And bSucio Then
             If Not clase.validar(miDataSet, iFila, e.ColumnIndex, e.FormattedValue) Then
                 e.Cancel = True
-                sRechazado = sCelda
             End If
         ElseIf bSucio Then
             If Not clase.validar(miDataSet, iFila, e.ColumnIndex, e.FormattedValue) Then
                 e.Cancel = True
-                sRechazado = sCelda
             End If
         End If
+        If e.Cancel Then sRechazado = sCelda
     End Sub
     Private Sub grd_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles grd.CurrentCellChanged
         Try
