@@ -28,11 +28,15 @@ Public Class LibreriaTests
     <Fact>
     Public Sub MaeUsrBuscaPorNombreYLeePermisos()
         Dim c As conexion = usuarioInventario(1101, False)
-        Dim u As New clsMaeUsr(c)
-        Assert.True(u.buscar("inventario 1101"))
-        Assert.Equal(1101.0, u.usuario)
-        Assert.Equal(1, u.modcosto)
-        Assert.False(u.buscar("1199"))
+        Try
+            Dim u As New clsMaeUsr(c)
+            Assert.True(u.buscar("inventario 1101"))
+            Assert.Equal(1101.0, u.usuario)
+            Assert.Equal(1, u.modcosto)
+            Assert.False(u.buscar("1199"))
+        Finally
+            conFirmado()
+        End Try
     End Sub
 
     <Fact>
