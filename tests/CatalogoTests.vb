@@ -21,9 +21,10 @@ Public Class CatalogoTests
         Return ds
     End Function
 
-    ''' <summary>Two rows added, the first edited, the second deleted, as a user does in the grid.</summary>
+    ''' <summary>Two rows added, the first edited (its code too), the second deleted, as a user does in the grid.</summary>
     Private Sub editar(ByVal ds As DataSet, ByVal sCodigo As String, ByVal sDescripcion As String, ByVal iBase As Integer, ByVal sTexto As String)
         Dim t As DataTable = ds.Tables(0)
+        t.Rows(0)(sCodigo) = iBase + 5
         t.Rows(0)(sDescripcion) = sTexto & " EDITADO"
         t.Rows(1).Delete()
         For i As Integer = 3 To 4
@@ -53,7 +54,7 @@ Public Class CatalogoTests
 
         Assert.True(cla.actualizarLote(ds))
         Assert.False(ds.HasChanges)
-        Assert.Equal("701 SASTRE EDITADO|703 SASTRE NUEVO 3|704 SASTRE NUEVO 4", filas("reparador,nombre", "reparadores", "reparador", 701))
+        Assert.Equal("703 SASTRE NUEVO 3|704 SASTRE NUEVO 4|705 SASTRE EDITADO", filas("reparador,nombre", "reparadores", "reparador", 701))
     End Sub
 
     <Fact>
@@ -69,7 +70,7 @@ Public Class CatalogoTests
         ds.Tables(0).Rows(0)("puntos") = 9
 
         Assert.True(cla.actualizarLote(ds))
-        Assert.Equal("711 TIPO EDITADO 9|713 TIPO NUEVO 3 3|714 TIPO NUEVO 4 4", filas("reparacion_tipo,descripcion,puntos", "reparaciones_tipos", "reparacion_tipo", 711))
+        Assert.Equal("713 TIPO NUEVO 3 3|714 TIPO NUEVO 4 4|715 TIPO EDITADO 9", filas("reparacion_tipo,descripcion,puntos", "reparaciones_tipos", "reparacion_tipo", 711))
     End Sub
 
     <Fact>
@@ -84,7 +85,7 @@ Public Class CatalogoTests
         editar(ds, "reparacion_estado", "descripcion", 720, "ESTADO")
 
         Assert.True(cla.actualizarLote(ds))
-        Assert.Equal("721 ESTADO EDITADO|723 ESTADO NUEVO 3|724 ESTADO NUEVO 4", filas("reparacion_estado,descripcion", "reparaciones_estado", "reparacion_estado", 721))
+        Assert.Equal("723 ESTADO NUEVO 3|724 ESTADO NUEVO 4|725 ESTADO EDITADO", filas("reparacion_estado,descripcion", "reparaciones_estado", "reparacion_estado", 721))
         ' Opening the catalogue again leaves the table as it was: no ALTER re-creates it.
         Dim sAntes As String = c.executeString("select create_time from information_schema.tables where table_schema=database() and table_name='reparaciones_estado'")
         Threading.Thread.Sleep(1100)

@@ -64,6 +64,42 @@ Public Class ReparacionesTests
         Return f
     End Function
 
+    ''' <summary>A grid's DataSet as mbGrid fills it (the grd_detalle titles of these tables are their field names).</summary>
+    Private Function dsGrid(ByVal sSQL As String) As DataSet
+        Dim ds As New DataSet
+        Call New MySql.Data.MySqlClient.MySqlDataAdapter(sSQL, con().c).Fill(ds)
+        Return ds
+    End Function
+
+    ''' <summary>
+    ''' Answers the prompts as a user would while it runs: Yes to a question, OK to an input box, and
+    ''' each product or repair type combo with the next code of aCodigos ("" cancels it).
+    ''' </summary>
+    Private Function responder(ByVal aCodigos As String()) As Timer
+        Dim q As New Queue(Of String)(aCodigos)
+        Dim tmr As New Timer With {.Interval = 200}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f As Form In Application.OpenForms
+                                     If f.Visible AndAlso f.GetType().Name = "MessageBoxForm" Then
+                                         f.DialogResult = DialogResult.Yes
+                                     ElseIf f.Visible AndAlso TypeOf f Is frmInputCombo Then
+                                         Dim sCodigo As String = q.Dequeue()
+                                         f.Controls.Find("txtCodigo", True)(0).Text = sCodigo
+                                         Dim b As Control = f.Controls.Find(If(sCodigo = "", "botCancelar", "botOk"), True)(0)
+                                         b.Enabled = True
+                                         CType(b, Button).PerformClick()
+                                     ElseIf f.Visible AndAlso TypeOf f Is frmInputBox Then
+                                         CType(f.Controls.Find("botOk", True)(0), Button).PerformClick()
+                                     Else
+                                         Continue For
+                                     End If
+                                     Exit For
+                                 Next
+                             End Sub
+        tmr.Start()
+        Return tmr
+    End Function
+
     Private Function numeros(ByVal f As frmReparaciones) As String
         Dim g As mbGrid = CType(f.Controls.Find("grd", True)(0), mbGrid)
         Dim s As String = ""
@@ -172,5 +208,54 @@ Public Class ReparacionesTests
         CType(f.Controls.Find("botFiltrar", True)(0), Button).PerformClick()
         Assert.Equal("8861", numeros(f))
         f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GrabarLoteConNumeroYClaveEditados()
+        Dim cla As clsReparaciones = orden(8841)
+        producto(8841, "1001", "PANTALÓN", {1})
+        sql("delete from reparaciones_maestro where reparacion_numero=8842")
+        ' The order's number, and its item's plu and correlativo, changed in the grids before Grabar.
+        Dim ds As DataSet = dsGrid("select * from reparaciones_maestro where reparacion_numero=8841")
+        ds.Tables(0).Rows(0)("reparacion_numero") = 8842
+        Assert.True(cla.actualizarLote(ds))
+        Dim dsPlu As DataSet = dsGrid("select * from reparaciones_plu where reparacion_numero=8841")
+        dsPlu.Tables(0).Rows(0)("plu") = "1002"
+        dsPlu.Tables(0).Rows(0)("correlativo") = 2
+        Assert.True(New clsReparacionesPlu(con(), "N").actualizarLote(dsPlu))
+        Assert.Equal("8842|2008-08-08", con().executeString("select concat_ws('|',reparacion_numero,fecha) from reparaciones_maestro where id=" & ds.Tables(0).Rows(0)("id")))
+        Assert.Equal("1002|2", con().executeString("select concat_ws('|',plu,correlativo) from reparaciones_plu where reparacion_numero=8841"))
+    End Sub
+
+    <Fact>
+    Public Sub NuevoProductoTrasBorrarUnoYEliminarLaOrden()
+        Dim cla As clsReparaciones = orden(8843)
+        producto(8843, "1001", "PANTALÓN", {1})
+        producto(8843, "1002", "CAMISA", {1})
+        producto(8843, "1003", "VESTIDO", {1})
+        sql("delete from reparaciones_plu where reparacion_numero=8843 and correlativo=2")
+        ' Nuevo: product 1001, the delivery date offered, no repair type, then no more products.
+        Dim tmr As Timer = responder({"1001", "", ""})
+        Dim p As New clsReparacionesPlu(con(), "N")
+        p.reparacion_numero = 8843
+        Assert.True(p.nuevo())
+        Assert.Equal("1,3,4", con().executeString("select group_concat(correlativo order by correlativo) from reparaciones_plu where reparacion_numero=8843"))
+        ' Eliminar, answered Yes, takes the order's items with it.
+        Assert.True(cla.eliminar())
+        tmr.Dispose()
+        Assert.Equal(0, CInt(con().executeScalar("select count(*) from reparaciones_plu where reparacion_numero=8843")))
+    End Sub
+
+    <Fact>
+    Public Sub AnuladaSinProductosNoAbreNuevo()
+        orden(8844)
+        Dim p As New clsReparacionesPlu(con(), "S")
+        p.reparacion_numero = 8844
+        Dim f As New frmReparacionesPLU(con(), p, "S")
+        ' Its first activation, as the window manager raises it.
+        GetType(frmReparacionesPLU).GetMethod("frmReparacionesPLU_Activated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        Assert.False(f.Controls.Find("botNuevo", True)(0).Enabled)
+        Assert.Equal(0, CInt(con().executeScalar("select count(*) from reparaciones_plu where reparacion_numero=8844")))
+        f.Dispose()
     End Sub
 End Class

@@ -68,7 +68,7 @@ Public Class TiqueteTests
         imprimir(9901, #9/1/2001#, {"H9 SACO|2026-12-20|1,2,3", "H9 FALDA|2026-12-21|1"})
         Dim s As String = spool("TIQUETE").Substring(iAntes)
         Dim sLinea As String = New String("-"c, 40)
-        Dim sCabeza As String = "NUMERO..: 9901" & vbCrLf & "CLIENTE.: H9 CLIENTA" & vbCrLf & "VENDEDOR: JULIA MÉNDEZ" & vbCrLf & "RECIBIDA: " & con().fecha() & vbCrLf & sLinea & vbCrLf
+        Dim sCabeza As String = "NUMERO..: 9901" & vbCrLf & "CLIENTE.: H9 CLIENTA" & vbCrLf & "VENDEDOR: JULIA MÉNDEZ" & vbCrLf & "RECIBIDA: " & #9/1/2001# & vbCrLf & sLinea & vbCrLf
         ' Summary: store header, then each item with its repairs joined "A,B y C" and cut at 40.
         Assert.StartsWith(Space(7) & "COMPROBANTE DE REPARACION" & vbCrLf & Space(12) & "Sastrería Melre" & vbCrLf, s)
         Assert.Contains(sCabeza & "No: 1 H9 SACO" & vbCrLf & "ENTREGAR: 20/12/2026 REPARAR: RUEDO,CAMB" & vbCrLf & "IO DE ZIPPER y AJUSTE DE CINTURA" & vbCrLf & vbCrLf & sLinea & vbCrLf & vbCrLf &

@@ -74,12 +74,15 @@ Public Class clsEstado
                 If miDT Is Nothing = False Then
                     For fila = 0 To miDT.Rows.Count - 1
                         limpiar()
+                        ' The row is found by its stored code, so an edited code is saved too.
+                        reparacion_estado = mb.Valor(miDT.Rows(fila).Item(itmCodigo, DataRowVersion.Original).ToString())
+                        Dim sWhere As String = getWhere()
 
                         id = mb.Valor(miDT.Rows(fila).Item(itmID).ToString())
                         reparacion_estado = mb.Valor(miDT.Rows(fila).Item(itmCodigo).ToString())
                         descripcion = miDT.Rows(fila).Item(itmDescripcion).ToString()
 
-                        If cnx.executeNonQuery("update reparaciones_estado" & getString() & getWhere()) = False Then Return (False)
+                        If cnx.executeNonQuery("update reparaciones_estado" & getString() & sWhere) = False Then Return (False)
                     Next
                 End If
             End If

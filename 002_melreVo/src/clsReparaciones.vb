@@ -193,6 +193,7 @@ Public Class clsReparaciones
             End If
 
             Dim r As New clsReparacionesPlu(cnx, anulada)
+            r.reparacion_numero = reparacion_numero
             r.eliminarTodo()
             Return True
         Catch ex As Exception
@@ -233,6 +234,9 @@ Public Class clsReparaciones
                         ' Clearing before each row keeps one row's values from carrying into the
                         ' next. It also reruns the three title lookups for every row.
                         limpiar()
+                        ' The row is found by its stored number, so an edited number is saved too.
+                        reparacion_numero = CInt(mb.Valor(vTb.Rows(fila).Item(itmCodigo, DataRowVersion.Original).ToString))
+                        Dim sWhere As String = getWhere()
                         id = CInt(mb.Valor(vTb.Rows(fila).Item(itmID).ToString))
                         reparacion_numero = CInt(mb.Valor(vTb.Rows(fila).Item(itmCodigo).ToString))
                         cliente = vTb.Rows(fila).Item(itmDescripcion).ToString
@@ -242,7 +246,7 @@ Public Class clsReparaciones
                         anulada = vTb.Rows(fila).Item("anulada").ToString
                         fecha = mb.string2Date(vTb.Rows(fila).Item("fecha").ToString)
 
-                        If Not cnx.executeNonQuery("update reparaciones_maestro" & getString() & getWhere()) Then
+                        If Not cnx.executeNonQuery("update reparaciones_maestro" & getString() & sWhere) Then
                             Return False
                         End If
                     Next

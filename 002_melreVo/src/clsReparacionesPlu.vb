@@ -156,9 +156,9 @@ Public Class clsReparacionesPlu
                 End If
 
                 recibido_fecha = CStr(cnx.fecha())
-                ' The item number is the count of items already under this repair number plus one.
-                ' For example, two existing items give correlativo 3.
-                correlativo = CInt(1 + cnx.executeScalar("select count(*) from reparaciones_plu where reparacion_numero=" & reparacion_numero))
+                ' The item number is the highest one already under this repair number plus one.
+                ' For example, items 1 and 3 give correlativo 4.
+                correlativo = CInt(1 + cnx.executeScalar("select ifnull(max(correlativo),0) from reparaciones_plu where reparacion_numero=" & reparacion_numero))
                 reparacion_estado = 1 ' recibido en tienda
                 If Not cnx.executeNonQuery("insert into reparaciones_plu" & getString()) Then Return False
                 ' Fix types are recorded against the number and correlativo of the item just
@@ -222,6 +222,11 @@ Public Class clsReparacionesPlu
                 If Not tbl Is Nothing Then
                     For i = 0 To tbl.Rows.Count - 1
                         limpiar()
+                        ' The row is found by its stored key, so edited key fields are saved too.
+                        reparacion_numero = CInt(mb.Valor(tbl.Rows(i).Item(itmCodigo, DataRowVersion.Original).ToString))
+                        plu = tbl.Rows(i).Item(campoDescripcion, DataRowVersion.Original).ToString
+                        correlativo = CInt(mb.Valor(tbl.Rows(i).Item(campoCorrelativo, DataRowVersion.Original).ToString))
+                        Dim sWhere As String = getWhere()
                         ' The id and number columns are found by their grid titles from limpiar,
                         ' not by field name, so those titles must match the grid's column names.
                         id = CInt(mb.Valor(tbl.Rows(i).Item(itmID).ToString))
@@ -238,7 +243,7 @@ Public Class clsReparacionesPlu
                         reparacion_estado = CInt(mb.Valor(tbl.Rows(i).Item("reparacion_estado").ToString))
                         correlativo = CInt(mb.Valor(tbl.Rows(i).Item(campoCorrelativo).ToString))
 
-                        If Not cnx.executeNonQuery("update reparaciones_plu" & getString() & getWhere()) Then Return False
+                        If Not cnx.executeNonQuery("update reparaciones_plu" & getString() & sWhere) Then Return False
                     Next
                 End If
             End If

@@ -97,7 +97,8 @@ Public Class frmReparaciones
   End Sub
 
   Private Sub grd_CellMouseDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles grd.CellMouseDoubleClick
-    If grd.currentCell.ColumnIndex > -1 AndAlso grd.currentCell.RowIndex > -1 Then
+    ' Only a double click on a row opens its items, not one on a header.
+    If CType(e, DataGridViewCellMouseEventArgs).RowIndex > -1 Then
       productos()
     End If
   End Sub
@@ -129,8 +130,8 @@ Public Class frmReparaciones
     ls.linea("NUMERO..: " & Me.cla.reparacion_numero)
     ls.linea("CLIENTE.: " & Me.cla.nombre)
     ls.linea("VENDEDOR: " & Me.cla.vendedor)
-    ' Prints the connection date, not a date stored with the order.
-    ls.linea("RECIBIDA: " & cnx.fecha)
+    ' Prints the date stored with the order.
+    ls.linea("RECIBIDA: " & CDate(Me.cla.fecha))
     ls.linea(mb.repeat(cnx.caj.tiquete_ancho, "-"))
     Return ls.Texto
   End Function

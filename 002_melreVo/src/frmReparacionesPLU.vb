@@ -225,7 +225,8 @@ Public Class frmReparacionesPLU
         ' loads in the constructor are ignored.
         If bDataBindingComplete = False Then Exit Sub
         dato = mb.Valor(grd.columnaValor(grd.columnaCampoPos(cnx.base, "reparaciones_plu", "id")))
-        If cla.buscar(dato) = False Then
+        ' A cancelled order with no items still goes on, so its buttons are disabled below.
+        If cla.buscar(dato) = False And sAnulada <> "S" Then
             Exit Sub
         End If
         ' Once any progress date is set, or the order is cancelled ("S"), every button is disabled
