@@ -73,6 +73,13 @@ Public Class LibreriaTests
         Assert.True(caj.buscar("cajero h10"))
         Assert.Equal(110.0, caj.tienda)
         Assert.Equal("N", caj.activo)
+        ' The same number in another store is another cashier, loaded from its own row.
+        sql("replace into maecaj set cajero=1104,nombre='OTRO H10',clave='8',tienda=111,activo='S'")
+        Assert.True(caj.buscar("otro h10"))
+        Assert.Equal(111.0, caj.tienda)
+        Assert.Equal("8", caj.clave)
+        Assert.True(caj.buscar("cajero h10"))
+        Assert.Equal("9", caj.clave)
     End Sub
 
     <Fact>
@@ -81,6 +88,25 @@ Public Class LibreriaTests
         sql("replace into maetie set tienda=110,empresa='EMPRESA H10',nombre='COMERCIAL H10'")
         Assert.Equal("EMPRESA H10", c.glb(110))
         Assert.Equal("COMERCIAL H10", c.glb.tiquete_comercial(110))
+        ' With accounting on and the distribution sales table in its database, it is a distributor.
+        sql("update parametros_globales set activarcontabilidad=1,odbcconta='DATABASE=" & c.base & ";'")
+        Try
+            Assert.True(New clsParametrosGlobales(c, Application.StartupPath & "\" & Application.ProductName & "odbc.txt").esDistribuidora)
+        Finally
+            sql("update parametros_globales set activarcontabilidad=0,odbcconta=''")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConsultasCierranSuConexionYLeenElServerId()
+        Dim c As conexion = con()
+        Dim sCuenta As String = "select count(*) from information_schema.processlist where db=" & mb.texto(c.base)
+        Dim nAntes As Double = c.executeScalar(sCuenta), s As String
+        For i As Integer = 1 To 5
+            s = c.exe("select 1") & c.executeScalar("select 1") & c.executeString("select 'a'") & c.executeDate("select now()")
+        Next
+        Assert.Equal(nAntes, c.executeScalar(sCuenta))
+        Assert.Equal(CInt(c.executeScalar("select @@server_id")), c.serverId)
     End Sub
 
     <Fact>
@@ -115,6 +141,9 @@ Public Class LibreriaTests
         Dim s As String = c.showCreateTable("h10_tabla")
         Assert.Contains("`nombre` varchar(40) default NULL", s)
         Assert.Contains("KEY `nombre` (`nombre`)", s)
+        ' A view keeps the case of its texts.
+        Assert.True(c.tablaCrear("create view H10_VISTA as select 'abc' as texto"))
+        Assert.Equal("abc", c.executeString("select texto from H10_VISTA"))
     End Sub
 
     <Fact>

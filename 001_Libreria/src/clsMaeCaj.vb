@@ -123,7 +123,7 @@ End Sub
 Public Sub llenar()
     Dim dr As DataRow
     Dim dt As New clsDataTable
-    dt = cnx("select * from maecaj where cajero=" & cajero)
+    dt = cnx("select * from maecaj where cajero=" & cajero & " and tienda=" & tienda)
     If dt.eof Then
         Exit Sub
     End If
@@ -199,6 +199,7 @@ Public Function buscar(ByVal sCajero As String) As Boolean
         Return False
     Else
         cajero = CDbl(otabla("cajero"))
+        tienda = CDbl(otabla("tienda"))
         llenar()
         Return True
     End If

@@ -15,7 +15,7 @@ Public Class clsMensajes
         lr.Add("usuario", iUsuario)
 
         'enviando la versión de la aplicacion
-        Select Case LCase(cnx.apl.exeName)
+        Select Case LCase(IO.Path.GetFileNameWithoutExtension(cnx.apl.exeName))
             Case "mbinventario"
                 lr.Add("programa", cnx.apl.exeName & " " & cnx.glb.versionInv)
 

@@ -386,6 +386,7 @@ Public Class clsParametrosGlobales
             i_v = registro("i_v").ToString
             mbgridfont = registro("mbgridfont").ToString
             mbgridfontsize = registro("mbgridfontsize")
+            esDistribuidora = activarcontabilidad AndAlso cnx.tablaExiste(getContaBase & ".rdvd_venta_distribucion")
 
         Catch ex As Exception
             ' The error is only displayed. Callers get no signal, and conectado is not changed.

@@ -242,6 +242,8 @@ Public Class conexion
                 Return True
             Catch ex As Exception
                 Return False
+            Finally
+                If c.Connection IsNot Nothing Then c.Connection.Close()
             End Try
         End Get
     End Property
@@ -259,6 +261,8 @@ Public Class conexion
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Conexion", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
+            Finally
+                If c.Connection IsNot Nothing Then c.Connection.Close()
             End Try
         End Get
     End Property
@@ -271,6 +275,8 @@ Public Class conexion
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Conexion", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return 0
+            Finally
+                If c.Connection IsNot Nothing Then c.Connection.Close()
             End Try
         End Get
     End Property
@@ -285,6 +291,8 @@ Public Class conexion
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Conexion", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return ""
+            Finally
+                If c.Connection IsNot Nothing Then c.Connection.Close()
             End Try
         End Get
     End Property
@@ -300,13 +308,15 @@ Public Class conexion
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Conexion", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return ""
+            Finally
+                If c.Connection IsNot Nothing Then c.Connection.Close()
             End Try
         End Get
     End Property
 
     ReadOnly Property serverId() As Integer
         Get
-            serverId = executeScalar("show variables like 'server_id'")
+            serverId = tabla("show variables like 'server_id'").valor("value")
         End Get
     End Property
 
@@ -321,6 +331,8 @@ Public Class conexion
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Conexion", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return DateSerial(1900, 1, 1)
+            Finally
+                If c.Connection IsNot Nothing Then c.Connection.Close()
             End Try
         End Get
     End Property
@@ -673,6 +685,7 @@ Public Class conexion
             da.Fill(t)
             Dim cmd As New MySqlCommand("drop table if exists " & sTabla & "; create table " & sTabla & " " & sSQL & " limit 0", c)
             cmd.ExecuteNonQuery()
+            cmd.Connection.Close()
             da = New MySqlDataAdapter("select * from " & sTabla, conexionTexto)
             Dim cb As New MySqlCommandBuilder(da)
             da.Update(t)
@@ -1609,7 +1622,7 @@ Public Class conexion
         End If
         t = Nothing
     End Function
-    Function consignacionValidar(ByVal nTienda As Double, ByVal sPLU As String, ByVal sError As String) As Boolean
+    Function consignacionValidar(ByVal nTienda As Double, ByVal sPLU As String, ByRef sError As String) As Boolean
         sError = ""
         consignacionValidar = False
         If Not glb.consignacion_validar Then
@@ -1753,7 +1766,7 @@ Public Class conexion
         If InStr(UCase(sSQL), " VIEW ") <> 0 Then
             sTabla = getTabla(sSQL)
             If InStr(UCase(sSQL), "OR REPLACE") = 0 Then
-                sSQL = Replace(UCase(sSQL), "CREATE ", "CREATE OR REPLACE ")
+                sSQL = Replace(sSQL, "CREATE ", "CREATE OR REPLACE ", , , CompareMethod.Text)
             End If
             If Not executeNonQuery(sSQL) Then
                 Return False
@@ -1843,7 +1856,7 @@ Public Class conexion
         tablaError = False
         On Error Resume Next
         If Not executeNonQuery("select * from " & sTabla & " limit 0") Then
-            Exit Function
+            Return True
         End If
         If 0 <> Err.Number Then
             tablaError = True
