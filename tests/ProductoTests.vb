@@ -26,7 +26,7 @@ Public Class ProductoTests
     <Fact>
     Public Sub ProductoPorPluYEtiquetaConPreciosYMargenes()
         producto("H13A", 100, 200)
-        sql("update detuni set costobon=112,minimo=168 where plu='H13A'")
+        sql("update detuni set costobon=112,minimo=168,dolares=10,dolaresdescuento=1,tasadolar=8 where plu='H13A'")
         sql("insert into detplu set plu='H13A',label='H13-ETQ'")
         Dim c As conexion = con()
         c.usr.iSistema = clsUsuario.sistema.inventario
@@ -40,6 +40,8 @@ Public Class ProductoTests
             Assert.Equal(88.0, p.margenval("Q"), 6)
             Assert.Equal(0.5, p.margenminimo("Q"), 6)
             Assert.Equal(100.0, p.SICostoNeto("Q"), 6)
+            ' 10 dollars less 1 percent at 8.
+            Assert.Equal(79.2, p.costolocal(), 6)
             Assert.Equal("Q", p.moneda())
             p.buscar("H13A", False)
             Assert.Equal("H13A", p.adoQUERY("Código"))

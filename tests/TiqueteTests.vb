@@ -104,6 +104,47 @@ Public Class TiqueteTests
     End Sub
 
     <Fact>
+    Public Sub PuertoSerialQueNoAbreAvisaConElTexto()
+        Dim c As conexion = conFirmado()
+        Dim sPuerto As String = c.caj.impresora_puerto
+        Dim tmr As Timer = cerrarMensajes(Nothing)
+        Try
+            c.caj.impresora_puerto = "COM1"
+            Dim tm As New clsTM(c)
+            tm.Puerto = 9
+            Assert.Equal("COM9", tm.com.PortName)
+            tm.imprime("H3 SERIAL")
+            Assert.StartsWith("Error: ", CStr(tmr.Tag))
+            Assert.EndsWith("imprimiendo: H3 SERIAL", CStr(tmr.Tag))
+        Finally
+            tmr.Stop()
+            c.caj.impresora_puerto = sPuerto
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImpresoraWindowsMandaCadaTiqueteUnaVez()
+        Dim c As conexion = conFirmado()
+        Dim sWindows As String = c.caj.usa_impresora_windows, sImpresora As String = c.caj.tiquete_impresora
+        Dim iAntes As Integer = spool("PDF").Length
+        Try
+            c.caj.usa_impresora_windows = "S"
+            c.caj.tiquete_impresora = "PDF"
+            Dim tm As New clsTM(c)
+            tm.imprime("H3 PRIMERO")
+            tm.Eject(0)
+            tm.imprime("H3 SEGUNDO")
+            tm.Eject(0)
+            Dim s As String = spool("PDF").Substring(iAntes)
+            Assert.Equal(2, Split(s, "H3 PRIMERO").Length)
+            Assert.Contains("H3 SEGUNDO", s)
+        Finally
+            c.caj.usa_impresora_windows = sWindows
+            c.caj.tiquete_impresora = sImpresora
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReporteDesdeElDialogoExportaTextoConEmpresaYUsuario()
         Dim c As conexion = conFirmado()
         Dim sActual As String = IO.Directory.GetCurrentDirectory()

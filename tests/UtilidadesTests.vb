@@ -142,6 +142,8 @@ Public Class UtilidadesTests
         mb.SetVariable("hora", #2:05:09 PM#, "H", sCampos, sValores)
         Assert.Equal("`nombre`,`precio`,`fecha`,`hora`", sCampos)
         Assert.Equal("'O\'Neil',12.5,'2026-03-09','14:05:09'", sValores)
+        Assert.True(mb.esNumero("0012"))
+        Assert.False(mb.esNumero("0A1"))
         Assert.Equal("  centro", mb.centra("centro", 10))
         Assert.Equal("     12.50", mb.Formato(12.5, 8, 2))
         Assert.Equal(#2/29/2028#, mb.getFinalMes(#2/10/2028#))

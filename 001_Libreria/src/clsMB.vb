@@ -39,7 +39,7 @@ Public Class clsMB
         End If
     End Function
     Function esNumero(ByVal sDato As String) As Boolean
-        If InStr(sDato, ".") = 0 And Len(sDato) > 1 And left(sDato, 1) = "0" Then
+        If InStr(sDato, ".") = 0 And Len(sDato) > 1 And left(sDato, 1) = "0" And Not sDato Like "*[!0-9]*" Then
             Return True
         End If
 

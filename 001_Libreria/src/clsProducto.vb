@@ -246,8 +246,8 @@ Public Class clsProducto
         If DolaresTasa() = 0 Then
             Return 0
         End If
-        If dolaresdescuento() = 1 Then
-            Return dolares()
+        If dolaresdescuento() = 0 Then
+            Return dolares() * DolaresTasa()
         Else
             ' dolaresdescuento is a percentage, unlike descuento, which is a fraction. For
             ' example, 10 dollars, 5 and rate 12 give 10 * 0.95 * 12 = 114.

@@ -36,7 +36,7 @@ Public Class clsTM
 
     ''' <summary>
     ''' Closes the serial port first because SerialPort.PortName cannot be changed while open. A
-    ''' value of 0 keeps the current name.
+    ''' value n names the port COMn; 0 keeps the current name.
     ''' </summary>
     Public Property Puerto() As Integer
         Get
@@ -47,7 +47,7 @@ Public Class clsTM
             If usaSerial Then
                 If com.IsOpen Then com.Close()
                 If value <> 0 Then
-                    com.PortName = value
+                    com.PortName = "COM" & value
                 End If
             End If
         End Set
@@ -135,13 +135,14 @@ Public Class clsTM
         Return getValor(cnx.caj.tiquete_inicializar)
     End Function
     ''' <summary>
-    ''' Windows printer: prints the buffer and ends the document. Otherwise feeds iLineas blank
-    ''' lines, cuts and closes the serial port.
+    ''' Windows printer: prints the buffer, ends the document and empties the buffer. Otherwise
+    ''' feeds iLineas blank lines, cuts and closes the serial port.
     ''' </summary>
     Public Sub Eject(ByVal iLineas As Integer)
         If cnx.caj.usa_impresora_windows = "S" Then
             prt.Print(sDoc.Texto)
             prt.EndDoc()
+            sDoc.Clear()
         Else
             imprime(mb.repeat(iLineas, vbCrLf))
             fullCut()
@@ -279,8 +280,8 @@ Public Class clsTM
             Dim Retry As Boolean
 
             ' Retry is local, so each call gets one retry. Parallel repeats the failing
-            ' statement once; serial reopens the port before repeating. A second failure only
-            ' shows a message with the unsent text.
+            ' statement once; serial reopens the port before repeating. A second failure, or a
+            ' port that cannot be reopened, only shows a message with the unsent text.
             On Error GoTo L2
 
             ' Empty text is dropped before any port is opened.
@@ -385,13 +386,23 @@ L2:
                 If com.IsOpen Then
                     com.Close()
                 End If
-                com.Open()
-                Resume
+                If puertoAbrir() Then Resume
             End If
             MsgBox("Error: " & Err.Description & vbCrLf & "imprimiendo: " & sLinea, MsgBoxStyle.Critical)
 
         End If
     End Sub
+    ''' <summary>
+    ''' Reopens the serial port for imprimeBloque's retry; False when it cannot be opened.
+    ''' </summary>
+    Private Function puertoAbrir() As Boolean
+        Try
+            com.Open()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
     Public Sub imprimirLF(ByVal sLinea As String)
         imprime(sLinea & vbCrLf)
     End Sub
