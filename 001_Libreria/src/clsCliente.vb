@@ -1313,7 +1313,7 @@ salir:
             If sAvenida <> "" Then sql.Add(CStr(sAvenida))
         End If
         If nNumero <> "" Then sql.Add("-" & CStr(nNumero))
-        If sSeccion <> "" Then sql.Add("Seccion " & CStr(sSeccion))
+        If sSeccion <> "" Then sql.Add(" Seccion " & CStr(sSeccion))
         If sLote <> "" Then sql.Add(" Lote " & CStr(sLote))
         If sSector <> "" Then sql.Add(" Sector " & CStr(sSector))
         If sManzana <> "" Then sql.Add(" Manzana " & CStr(sManzana))

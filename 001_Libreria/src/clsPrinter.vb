@@ -23,6 +23,7 @@ Public Class clsPrinter
 
             ''Buscar si no hay impresora que tenga como r. m., predeter.
             sImpresora = obSettings.PrinterName
+            MyDoc.Dispose()
 
         Else
             sImpresora = impresoraNombre
@@ -49,10 +50,11 @@ Public Class clsPrinter
     End Sub
 
     Private Sub PrintPageHandler(ByVal sender As Object, ByVal args As PrintPageEventArgs)
-        Dim printFont As Drawing.Font = New Drawing.Font(sFont, iSize)
-        ' The printer Graphics defaults to hundredths of an inch, so 50, 50 places the text half
-        ' an inch from the top-left corner.
-        args.Graphics.DrawString(sTexto, New Drawing.Font(printFont, FontStyle.Regular), Brushes.Black, 50, 50)
+        Using printFont As Drawing.Font = New Drawing.Font(sFont, iSize), fuente As New Drawing.Font(printFont, FontStyle.Regular)
+            ' The printer Graphics defaults to hundredths of an inch, so 50, 50 places the text
+            ' half an inch from the top-left corner.
+            args.Graphics.DrawString(sTexto, fuente, Brushes.Black, 50, 50)
+        End Using
     End Sub
 
 

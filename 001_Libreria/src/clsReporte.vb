@@ -15,7 +15,7 @@ Public Class clsReporte
         Dim sArchivoPDF As String
         Dim sPrinter As String
         Dim MNT As frmImpresionPrevia.opciones
-        sReporte.Trim()
+        sReporte = sReporte.Trim()
         ' The ".rpt" extension is added only when the name lacks it, in any letter case. For
         ' example, "C:\rep" with "ventas" gives "C:\rep\ventas.rpt", and "C:\rep\" with
         ' "ventas.RPT" gives "C:\rep\ventas.RPT".
@@ -127,10 +127,10 @@ Public Class clsReporte
                             End If
                         End If
                         While Not .eof
-                            ' Numeric values are added as integers through CInt. Date fields add
+                            ' Numeric values are added as numbers through CDbl. Date fields add
                             ' no values.
                             If cnx.getTipo(.Columns(sCampo).DataType) = "Numérico" Then
-                                pfl.DefaultValues.Add(CInt(.fields(sCampo)))
+                                pfl.DefaultValues.Add(CDbl(.fields(sCampo)))
                             ElseIf cnx.getTipo(.Columns(sCampo).DataType) = "Fecha" Then
                             Else
                                 pfl.DefaultValues.Add("" & .fields(sCampo))
@@ -174,8 +174,8 @@ Public Class clsReporte
                         ' Create the disk file options and specify name and path for the export.
                         fileOpts = New DiskFileDestinationOptions()
                         ' Exports are written to the program folder, named as the base name plus a
-                        ' yyyyMMddhhmmss stamp, then opened with the associated program.
-                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddhhmmss") & ".xls"
+                        ' yyyyMMddHHmmss stamp, then opened with the associated program.
+                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddHHmmss") & ".xls"
                         'New method to replace the deprecated "ExportOptions.DestinationOptions" property.
                         'See the Upgrading Reports to Crystal Reports 2008 or later Using a Supported Version of Visual Studio topic in this 
                         ' product's documentation.
@@ -197,7 +197,7 @@ Public Class clsReporte
                         exportOpts.ExportDestinationType = ExportDestinationType.DiskFile
                         ' Create the disk file options and specify name and path for the export.
                         fileOpts = New DiskFileDestinationOptions()
-                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddhhmmss") & ".xls"
+                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddHHmmss") & ".xls"
                         'New method to replace the deprecated "ExportOptions.DestinationOptions" property.
                         'See the Upgrading Reports to Crystal Reports 2008 or later Using a Supported Version of Visual Studio topic in this 
                         ' product's documentation.
@@ -225,7 +225,7 @@ Public Class clsReporte
                         exportOpts.ExportDestinationType = ExportDestinationType.DiskFile
                         ' Create the disk file options and specify name and path for the export.
                         fileOpts = New DiskFileDestinationOptions()
-                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddhhmmss") & ".html"
+                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddHHmmss") & ".html"
 
                         'New method to replace the deprecated "ExportOptions.DestinationOptions" property.
                         'See the Upgrading Reports to Crystal Reports 2008 or later Using a Supported Version of Visual Studio topic in this 
@@ -247,7 +247,7 @@ Public Class clsReporte
                         exportOpts.ExportDestinationType = ExportDestinationType.DiskFile
                         ' Create the disk file options and specify name and path for the export.
                         fileOpts = New DiskFileDestinationOptions()
-                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddhhmmss") & ".pdf"
+                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddHHmmss") & ".pdf"
                         'New method to replace the deprecated "ExportOptions.DestinationOptions" property.
                         'See the Upgrading Reports to Crystal Reports 2008 or later Using a Supported Version of Visual Studio topic in this 
                         ' product's documentation.
@@ -268,7 +268,7 @@ Public Class clsReporte
                         exportOpts.ExportDestinationType = ExportDestinationType.DiskFile
                         ' Create the disk file options and specify name and path for the export.
                         fileOpts = New DiskFileDestinationOptions()
-                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddhhmmss") & ".txt"
+                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddHHmmss") & ".txt"
                         'New method to replace the deprecated "ExportOptions.DestinationOptions" property.
                         'See the Upgrading Reports to Crystal Reports 2008 or later Using a Supported Version of Visual Studio topic in this 
                         ' product's documentation.
@@ -290,7 +290,7 @@ Public Class clsReporte
                         exportOpts.ExportDestinationType = ExportDestinationType.DiskFile
                         ' Create the disk file options and specify name and path for the export.
                         fileOpts = New DiskFileDestinationOptions()
-                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddhhmmss") & ".doc"
+                        fileOpts.DiskFileName = cnx.apl.exePath & "\" & sArchivoPDF & Format(cnx.ahora, "yyyyMMddHHmmss") & ".doc"
                         'New method to replace the deprecated "ExportOptions.DestinationOptions" property.
                         'See the Upgrading Reports to Crystal Reports 2008 or later Using a Supported Version of Visual Studio topic in this 
                         ' product's documentation.
