@@ -88,6 +88,7 @@ Public Class ClienteTests
         Assert.Equal(1, cli.getConsulta(cli.getAlias("nit") & "='H11-4'").recordCount)
         Assert.Equal("1100000004", cli.getQuery(cli.getAlias("Cliente") & "='1100000004'")("idcliente"))
         Assert.Equal("ALIAS H11", cli.nombre)
+        Assert.Equal(0.0, cli.dias_credito)
     End Sub
 
     <Fact>

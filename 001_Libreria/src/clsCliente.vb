@@ -606,7 +606,7 @@ Public Class clsCliente
             End If
             adoCTE = cnx(sql.Texto)
         Else
-            adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales from `maecli` where " & sWhere)
+            adoCTE = cnx("select `maecli`.`tarjeta` AS `idcliente`,`maecli`.`nombre` AS `nombre`,`maecli`.`direccion` AS `direccion`,`maecli`.`nit` AS `nit`,codvendedor,telefono,comercial as facturara,email,ruta,listap as lista,limite,disponible,0 as usa_sucursales,0 as dias_credito from `maecli` where " & sWhere)
         End If
         Return adoCTE
     End Function
