@@ -136,7 +136,35 @@ Public Class CatalogoTests
         barra.Items("txtBuscar").Text = "2"
         barra.Items("botFiltrar").PerformClick()
         Assert.Equal("ASIGNADA", String.Join(",", From r As DataGridViewRow In g.grid.Rows Select r.Cells(2).Value))
+        ' A value no row holds leaves the grid empty.
+        barra.Items("txtBuscar").Text = "99"
+        barra.Items("botFiltrar").PerformClick()
+        Assert.Equal(0, g.grid.Rows.Count)
         f.Close()
+    End Sub
+
+    ''' <summary>Guardar Orden of a catalogue grid holding a number column without table, which it passes over.</summary>
+    <Fact>
+    Public Sub GuardarOrdenConColumnaSinTabla()
+        Dim c As conexion = conFirmado()
+        Dim est As New clsEstado(c)
+        est.estructura()
+        Assert.True(c.executeNonQuery("delete from grd_usuario where catalogo=" & mb.texto(clsEstado.grid_catalogo) & " and usuario=" & c.usr.codigo))
+        Dim f As New Form, g As New mbGrid With {.Dock = DockStyle.Fill}
+        f.Controls.Add(g)
+        g.conexion = c
+        g.modoAsignar(mbGrid.modo.esCatalogo)
+        g.clase = est
+        g.colNumeroAdd(c.base, "", "reparacion_estado", "reparacion_estado", "N0")
+        g.colTextoAdd(c.base, "reparaciones_estado", "descripcion", "descripcion")
+        f.Show()
+        g.mostrar("reparaciones_estado", "", "", "")
+        Dim barra As ToolStrip = CType(g.Controls.Find("bindingNavigator", True)(0), ToolStrip)
+        CType(barra.Items("botMostrar"), ToolStripDropDownItem).DropDownItems("mnuGuardarOrden").PerformClick()
+        Assert.Equal("reparaciones_estado.descripcion:1", c.executeString("select group_concat(concat(tabla,'.',campo,':',orden)) from grd_usuario where catalogo=" & mb.texto(clsEstado.grid_catalogo) & " and usuario=" & c.usr.codigo))
+        f.Dispose()
+        ' Opening the catalogue again copies its columns anew.
+        Assert.True(c.executeNonQuery("delete from grd_usuario where catalogo=" & mb.texto(clsEstado.grid_catalogo) & " and usuario=" & c.usr.codigo))
     End Sub
 
     <Fact>

@@ -82,6 +82,9 @@ Public Class UtilidadesTests
         tecla(control(cbo, "txtDescripcion"), "OnKeyDown", New KeyEventArgs(Keys.Enter))
         Assert.Equal("H142|H14 CHALECO", sElegido)
         Assert.Equal("H142", cbo.codigoTexto)
+        ' "=" before a code in the plu column compares the code as it is.
+        Dim sExacto As String = GetType(mbCombo).GetMethod("cuando", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(New mbCombo With {.tabla = "maeplu"}, {"=h141", "plu"})
+        Assert.Equal(1.0, con().executeScalar("select count(*) from maeplu where " & sExacto))
     End Sub
 
     <Fact>
@@ -118,6 +121,35 @@ Public Class UtilidadesTests
         f.Dispose()
     End Sub
 
+    ''' <summary>An mbGrid combo column holds the row's code and lists the names; its editor and a date's take typing.</summary>
+    <Fact>
+    Public Sub GridConColumnaComboYFecha()
+        Dim c As conexion = conFirmado()
+        Assert.True(c.executeNonQuery("delete from reparaciones_plu where reparacion_numero=1401"))
+        Assert.True(c.executeNonQuery("insert into reparaciones_plu set reparacion_numero=1401,plu='H141',correlativo=1,entrega_fecha='2026-03-09',reparacion_estado=3"))
+        Dim f As New Form, g As New mbGrid With {.Dock = DockStyle.Fill}
+        f.Controls.Add(g)
+        g.conexion = c
+        g.modoAsignar(mbGrid.modo.esCatalogoSinAgregar)
+        g.colNumeroAdd(c.base, "reparaciones_plu", "reparacion_numero", "Numero", "N0", True)
+        g.colComboAdd(c.base, "reparaciones_plu", "reparacion_estado", "Estado", "descripcion", "reparacion_estado", "select reparacion_estado,descripcion from reparaciones_estado")
+        g.colFechaAdd(c.base, "reparaciones_plu", "entrega_fecha", "Entrega")
+        f.Show()
+        g.mostrar("reparaciones_plu", "reparacion_numero=1401", "", "")
+        Assert.Equal(3, CInt(g.grid(1, 0).Value))
+        For iCol As Integer = 1 To 2
+            g.grid.CurrentCell = g.grid(iCol, 0)
+            Assert.True(g.grid.BeginEdit(True))
+            If iCol = 1 Then
+                Dim cbo As ComboBox = g.grid.EditingControl
+                Assert.Contains("REPARADA", From o In cbo.Items Select cbo.GetItemText(o))
+            End If
+            tecla(g.grid.EditingControl, "OnKeyPress", New KeyPressEventArgs("1"c))
+            g.grid.CancelEdit()
+        Next
+        f.Dispose()
+    End Sub
+
     <Fact>
     Public Sub DialogosDevuelvenLoIngresado()
         alMostrar(Of frmInputBox)(Sub(f)
@@ -125,6 +157,21 @@ Public Class UtilidadesTests
                                       CType(control(f, "botOk"), Button).PerformClick()
                                   End Sub)
         Assert.Equal("H14 ABCD", mb.InputBox("Nombre", "Prueba", "", "C", "", 20, False, 3, 0))
+        ' A number dialog that permits no blank checks its number box.
+        alMostrar(Of frmInputBox)(Sub(f)
+                                      control(f, "num").Text = "7"
+                                      Dim reloj As New Timer With {.Interval = 200}
+                                      AddHandler reloj.Tick, Sub()
+                                                                 For Each m As Form In Application.OpenForms
+                                                                     If m.GetType().Name = "MessageBoxForm" Then m.Close() : Exit For
+                                                                 Next
+                                                             End Sub
+                                      reloj.Start()
+                                      CType(control(f, "botOk"), Button).PerformClick()
+                                      reloj.Dispose()
+                                      If Not f.ok Then CType(control(f, "botCancelar"), Button).PerformClick()
+                                  End Sub)
+        Assert.Equal(7.0, mb.InputBox("Cantidad", "Prueba", "", "N", "", 0, False, 0, 0))
         Dim c As conexion = productos()
         alMostrar(Of frmInputCombo)(Sub(f)
                                         CType(control(f, "cbo"), mbCombo).codigoBuscar("H142", False)

@@ -81,6 +81,7 @@ Public Class frmConexiones
             End If
             sConexion = aConexion(cbo.SelectedIndex)
         End If
+        cboDataBase.Items.Clear()
         ' An empty profile gets the default local server settings.
         If sConexion = "" Then
             txtServer.Text = "localhost"
@@ -190,7 +191,9 @@ Public Class frmConexiones
         End If
         cbo.Items.RemoveAt(cbo.SelectedIndex)
         ReDim Preserve aConexion(cbo.Items.Count - 1)
-        cbo.SelectedIndex = 0
+        If cbo.Items.Count > 0 Then
+            cbo.SelectedIndex = 0
+        End If
         ' Deletion is saved to the file at once.
         botGrabar.PerformClick()
         cbo.Focus()
@@ -211,10 +214,12 @@ Public Class frmConexiones
         s.Clear()
         ' The visible fields replace the stored string of the selected profile before it is
         ' written.
-        aConexion(cbo.SelectedIndex) = getODBC()
+        If cbo.Items.Count > 0 Then
+            aConexion(cbo.SelectedIndex) = getODBC()
+        End If
         For i = 0 To cbo.Items.Count - 1
             If InStr(UCase(aConexion(i)), "CONEXION") = 0 Then
-                aConexion(i) = "CONEXION=" + mb.getODBC("server", aConexion(i)) + "-" + mb.getODBC("database", aConexion(i))
+                aConexion(i) = "CONEXION=" + mb.getODBC("server", aConexion(i)) + "-" + mb.getODBC("database", aConexion(i)) + ";" + aConexion(i)
             End If
         Next
         ' Sorting reorders aConexion away from cbo, so the file is reloaded below and the profile
@@ -222,7 +227,7 @@ Public Class frmConexiones
         mb.QuickSort(aConexion, -1, -1)
         For i = 0 To cbo.Items.Count - 1
             If InStr(UCase(aConexion(i)), "CONEXION") = 0 Then
-                aConexion(i) = "CONEXION=" + mb.getODBC("server", aConexion(i)) + "-" + mb.getODBC("database", aConexion(i))
+                aConexion(i) = "CONEXION=" + mb.getODBC("server", aConexion(i)) + "-" + mb.getODBC("database", aConexion(i)) + ";" + aConexion(i)
             End If
             s.Add(aConexion(i) + vbCrLf)
         Next

@@ -29,21 +29,26 @@ Public Class frmInputBox
     ''' reported and the dialog stays open. A zero minimo or valorMaximo turns that check off.
     ''' </summary>
     Private Sub botOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles botOk.Click
-        txt.BackColor = System.Drawing.Color.White
-        If txt.Text = "" And bPermiteBlanco = False Then
+        ' The shown input is the one checked: num for numbers, fec for dates, txt otherwise.
+        Dim c As Control = txt
+        If Not txt.Visible Then
+            c = IIf(num.Visible, num, fec)
+        End If
+        c.BackColor = System.Drawing.Color.White
+        If c.Text = "" And bPermiteBlanco = False Then
             MsgBox("No se permite dejar en blanco el campo", MsgBoxStyle.Critical)
-            txt.BackColor = Color.Salmon
-            txt.Focus()
-        ElseIf minimo > 0 And Len(txt.Text) < minimo Then
+            c.BackColor = Color.Salmon
+            c.Focus()
+        ElseIf minimo > 0 And Len(c.Text) < minimo Then
 
             MsgBox("Ingresar como mínimo " & minimo & " caracteres", MsgBoxStyle.Critical)
-            txt.BackColor = Color.Salmon
-            txt.Focus()
-        ElseIf valorMaximo > 0 And mb.Valor(txt.Text) > valorMaximo Then
+            c.BackColor = Color.Salmon
+            c.Focus()
+        ElseIf valorMaximo > 0 And mb.Valor(c.Text) > valorMaximo Then
 
             MsgBox("El valor máximo para este campo es de " & valorMaximo, MsgBoxStyle.Critical)
-            txt.BackColor = Color.Salmon
-            txt.Focus()
+            c.BackColor = Color.Salmon
+            c.Focus()
         Else
             bOK = True
             Me.DialogResult = DialogResult.OK

@@ -182,7 +182,7 @@ Public Class mbCombo
                  ' For the PLU column a leading "=" means an exact match on the rest. For example
                  ' "=123" compares plu to "123".
                  if  Ucase(sCampo) = "PLU" and sBuscar.Substring(0,1) = "=" Then
-                    sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & "=" & modLibreria.mb.textoLike(sBuscar.Substring(1).ToUpper.ToString())
+                    sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & "=" & modLibreria.mb.texto(sBuscar.Substring(1).ToUpper.ToString())
                  Else
                     Dim sOperador As String = ""
                     Dim sValor As String = ""
@@ -469,6 +469,7 @@ Public Class mbCombo
         ' and clears the code.
         if f.grd.registros = 0 then
             RaiseEvent Seleccion("", "")
+            f.Dispose()
             f = Nothing
             Return False
         End If
@@ -478,6 +479,7 @@ Public Class mbCombo
             txtDescripcion.text = f.sDescripcionValor
             RaiseEvent Seleccion(txtCodigo.Text, txtDescripcion.Text)
             f.Close()
+            f.Dispose()
             f = Nothing
             return true 'salio por exito 
         End if
@@ -490,6 +492,7 @@ Public Class mbCombo
         txtDescripcion.text = f.sDescripcionValor
         RaiseEvent Seleccion(txtCodigo.Text, txtDescripcion.Text)
         f.close
+        f.Dispose()
         f = Nothing
         Return True
 
@@ -505,9 +508,9 @@ Public Class mbCombo
 
     Private Sub txtCodigo_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtCodigo.KeyPress
 
-        ' Replacing Enter with chr(0) swallows it. A successful lookup raises Seleccion from
-        ' inside codigoBuscar.
-        if e.KeyChar = ControlChars.Cr then
+        ' Replacing Enter with chr(0) swallows it. As in the description box, a read-only control
+        ' ignores it. A successful lookup raises Seleccion from inside codigoBuscar.
+        if e.KeyChar = ControlChars.Cr and not soloLectura then
             e.KeyChar =  chr(0)
 
             if not codigoBuscar(txtCodigo.Text, false) Then

@@ -176,9 +176,9 @@ Public Class mbGrid
         colComboDg.Name = sBase & "." & sTabla & "." & sCampo
         colComboDg.HeaderText = sTitulo
         colComboDg.DataPropertyName = sTitulo
-        colComboDg.DisplayMember = "departamento"
-        colComboDg.ValueMember = "departamento"
-        colComboDg.DataPropertyName = sCampo
+        colComboDg.DisplayMember = sDisplay
+        colComboDg.ValueMember = sValue
+        colComboDg.DataPropertyName = sTitulo
         Dim data As clsDataTable = cnx(sQuery)
         colComboDg.DataSource = data
         colComboDg.ReadOnly = bReadOnly
@@ -396,11 +396,15 @@ Public Class mbGrid
     End Sub
 
     Private Sub grd_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles grd.EditingControlShowing
-        AddHandler e.Control.KeyPress, AddressOf validar_Keypress
+        ' Only text boxes are checked as they are typed: a combo or date column edits in its own control.
+        If TypeOf e.Control Is TextBox Then
+            AddHandler e.Control.KeyPress, AddressOf validar_Keypress
+        End If
     End Sub
     Private Sub validar_Keypress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim tb As TextBox = CType(sender, TextBox)
-        If grd.Columns(grd.CurrentCell.ColumnIndex).DefaultCellStyle.Format = "" Then
+        ' A date column ("d"), which Mono edits in a text box, holds no count of decimals.
+        If grd.Columns(grd.CurrentCell.ColumnIndex).DefaultCellStyle.Format = "" Or grd.Columns(grd.CurrentCell.ColumnIndex).DefaultCellStyle.Format = "d" Then
             Return
         End If
         Dim maxDecimales As Integer
@@ -556,7 +560,9 @@ Public Class mbGrid
         Else
             MessageBox.Show("Tipo de dato " & miDataSet.Tables(0).Columns(I).DataType.Name.ToLower & ", no reconocido", "Filtrar", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
-        grd.CurrentCell = grd.Item(iColActual, 0)
+        If grd.Rows.Count > 0 Then
+            grd.CurrentCell = grd.Item(iColActual, 0)
+        End If
     End Sub
 
 
@@ -779,6 +785,11 @@ Public Class mbGrid
         For I = 0 To grd.ColumnCount - 1
             Dim s() As String
             s = Split(grd.Columns(I).Name, ".")
+            ' A query column (named by its formula) or a number column without table names no
+            ' base.tabla.campo to keep its order under.
+            If UBound(s) <> 2 Or InStr(grd.Columns(I).Name, " ") > 0 Then
+                Continue For
+            End If
             Dim sBase, sTabla, sCampo As String
             sBase = s(0)
             sTabla = s(1)
@@ -801,6 +812,11 @@ Public Class mbGrid
         For I = 0 To grd.ColumnCount - 1
             Dim s() As String
             s = Split(grd.Columns(I).Name, ".")
+            ' A query column (named by its formula) or a number column without table names no
+            ' base.tabla.campo to keep its order under.
+            If UBound(s) <> 2 Or InStr(grd.Columns(I).Name, " ") > 0 Then
+                Continue For
+            End If
             Dim sBase, sTabla, sCampo As String
             sBase = s(0)
             sTabla = s(1)
