@@ -396,7 +396,7 @@ Public Class mbGrid
     End Sub
 
     Private Sub grd_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles grd.EditingControlShowing
-        ' Only text boxes are checked as they are typed: a combo or date column edits in its own control.
+        ' Only text boxes are checked as they are typed; a combo column edits in a combo box.
         If TypeOf e.Control Is TextBox Then
             AddHandler e.Control.KeyPress, AddressOf validar_Keypress
         End If
