@@ -143,9 +143,9 @@ Public Class CatalogoTests
         f.Close()
     End Sub
 
-    ''' <summary>Guardar Orden of a catalogue grid holding a number column without table, which it passes over.</summary>
+    ''' <summary>Guardar Orden of a catalogue grid passes over a number column without table; a list without catalogue saves nothing.</summary>
     <Fact>
-    Public Sub GuardarOrdenConColumnaSinTabla()
+    Public Sub GuardarOrdenConColumnaSinTablaYSinCatalogo()
         Dim c As conexion = conFirmado()
         Dim est As New clsEstado(c)
         est.estructura()
@@ -162,6 +162,10 @@ Public Class CatalogoTests
         Dim barra As ToolStrip = CType(g.Controls.Find("bindingNavigator", True)(0), ToolStrip)
         CType(barra.Items("botMostrar"), ToolStripDropDownItem).DropDownItems("mnuGuardarOrden").PerformClick()
         Assert.Equal("reparaciones_estado.descripcion:1", c.executeString("select group_concat(concat(tabla,'.',campo,':',orden)) from grd_usuario where catalogo=" & mb.texto(clsEstado.grid_catalogo) & " and usuario=" & c.usr.codigo))
+        ' A list without catalogue class (as frmArreglos') has none to keep the order under.
+        g.clase = Nothing
+        g.modoAsignar(mbGrid.modo.esConsulta)
+        CType(barra.Items("botMostrar"), ToolStripDropDownItem).DropDownItems("mnuGuardarOrden").PerformClick()
         f.Dispose()
         ' Opening the catalogue again copies its columns anew.
         Assert.True(c.executeNonQuery("delete from grd_usuario where catalogo=" & mb.texto(clsEstado.grid_catalogo) & " and usuario=" & c.usr.codigo))

@@ -809,6 +809,10 @@ Public Class mbGrid
         Next
     End Sub
     Private Sub comboConsultaGuardarOrden()
+        ' A list without a catalogue class (clase) has no catalogue to keep its order under.
+        If clase Is Nothing Then
+            Exit Sub
+        End If
         For I = 0 To grd.ColumnCount - 1
             Dim s() As String
             s = Split(grd.Columns(I).Name, ".")
