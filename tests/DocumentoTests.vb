@@ -50,6 +50,18 @@ Public Class DocumentoTests
         Return d.grabarDetalle()
     End Function
 
+    ''' <summary>Closes every message box that shows while it runs, as a user pressing OK.</summary>
+    Private Function cerrarMensajes() As Timer
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.GetType().Name = "MessageBoxForm" Then f.Close() : Exit For
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
     <Fact>
     Public Sub CompraDeDosLineasSeLeeSeBloqueaYSeElimina()
         Try
@@ -71,8 +83,10 @@ Public Class DocumentoTests
             Assert.Equal(8.0, leido.getCantidad())
             Assert.Equal("S", leido.mae.bloqueo)
             ' Saved again after the read, the empty dates (read back as Date.MinValue) stay empty.
+            leido.mae.pedido = "H12-PED" : leido.mae.codprove = "H12-PRV"
             Assert.True(leido.grabarMaestro())
             Assert.Equal("0000-00-00", con().executeString("select cast(facfecha as char) from maedoc where tienda=121"))
+            Assert.Equal("H12-PED H12-PRV", con().executeString("select concat(pedido,' ',codprove) from maedoc where tienda=121"))
 
             ' The user may unlock type 2 (dettdc), so no authorisation is asked.
             sql("replace into dettdc set tipodoc=2,usuario=1201,desbloquear=1")
@@ -103,10 +117,14 @@ Public Class DocumentoTests
             producto("H12R1")
             producto("H12R2")
             producto("H12R")
+            producto("H12R3")
             sql("replace into maefor set plu='H12R',cantidad=1")
-            sql("delete from detfor where plu='H12R'")
+            sql("delete from detfor where plu in ('H12R','H12R1','H12R2')")
             sql("insert into detfor set plu='H12R',envplu='H12R1',cantidad=2,unidad=1,precio=10")
             sql("insert into detfor set plu='H12R',envplu='H12R2',cantidad=1,unidad=1,precio=5")
+            ' Both parts are recipes of H12R3 themselves.
+            sql("insert into detfor set plu='H12R1',envplu='H12R3',cantidad=1,unidad=1")
+            sql("insert into detfor set plu='H12R2',envplu='H12R3',cantidad=1,unidad=1")
             firmar(122)
             Dim d As clsDocumento = documento(122, 2)
             Assert.True(linea(d, "H12R", "E", 3))
@@ -116,6 +134,8 @@ Public Class DocumentoTests
             Assert.Equal(3.0, valor("select sum(cantidad) from detmov where tipodoc=6 and movimiento='S' and plu='H12R'" & sExp))
             Assert.Equal(6.0, valor("select cantidad from detmov where tipodoc=5 and movimiento='E' and plu='H12R1'" & sExp))
             Assert.Equal(3.0, valor("select cantidad from detmov where tipodoc=5 and movimiento='E' and plu='H12R2'" & sExp))
+            ' Each part is exploded in turn into its own H12R3 line: 6 + 3.
+            Assert.Equal(9.0, valor("select sum(cantidad) from detmov where tipodoc=5 and plu='H12R3' and tienda=122 and documento='122000000125'"))
 
             ' Exploding again replaces what was there.
             Assert.True(d.explosion())
@@ -145,6 +165,10 @@ Public Class DocumentoTests
             Assert.True(d.trasladoRecibir(124, 4, "H12-T1"))
             Assert.Equal(4.0, valor("select cantidad from detmov where tienda=124 and tipodoc=4 and documento='H12-T1' and movimiento='E' and plu='H12T1'"))
             Assert.Equal(1.0, valor("select count(*) from maedoc where tienda=124 and tipodoc=4 and documento='H12-T1'"))
+            ' A number no store sent is refused with a message.
+            Using t As Timer = cerrarMensajes()
+                Assert.False(d.trasladoRecibir(124, 4, "H12-T2"))
+            End Using
         Finally
             conFirmado()
         End Try
@@ -154,7 +178,7 @@ Public Class DocumentoTests
     Public Sub VentaPOSSeAplicaComoSalidaConSuEncabezado()
         Try
             producto("H12P1")
-            firmar(125)
+            firmar(125, 126)
             Dim d As New clsDocumento(con())
             d.tienda = 125 : d.tipoDoc = 3 : d.fecha = con().fecha
             sql("delete from hmaetra where tienda=125")
@@ -170,6 +194,12 @@ Public Class DocumentoTests
             Assert.Equal(24.0, valor("select cantidad from detmov" & sDoc & " and movimiento='S' and plu='H12P1'"))
             Assert.Equal(2.0, valor("select cantidadue from detmov" & sDoc))
             Assert.Equal(10.0, valor("select precio from detmov" & sDoc))
+
+            ' Taken from warehouse 126 instead and applied twice, its line is replaced, not doubled.
+            sql("update hdettra set bodega=126 where tienda=125")
+            Assert.True(d.aplicarPOS())
+            Assert.True(d.aplicarPOS())
+            Assert.Equal(1.0, valor("select count(*) from detmov where tienda=126 and tipodoc=3 and documento='1-1-H-1201'"))
         Finally
             conFirmado()
         End Try
@@ -242,6 +272,36 @@ Public Class DocumentoTests
     End Sub
 
     <Fact>
+    Public Sub SalidaSinExistenciaSeRechaza()
+        Try
+            producto("H12X1")
+            producto("H12X2")
+            producto("H12XS")
+            producto("H12X")
+            sql("replace into detuni set plu='H12X2',unidad=2,costo=120,precio=240,moneda='Q'")
+            sql("delete from detfor where plu in ('H12X','H12XS')")
+            sql("insert into detfor set plu='H12X',envplu='H12XS',cantidad=1,unidad=1")
+            sql("insert into detfor set plu='H12XS',envplu='H12X2',cantidad=1,unidad=2")
+            firmar(127)
+            sql("replace into existencias_tienda set tienda=127,plu='H12X1',existencia=0")
+            sql("replace into existencias_tienda set tienda=127,plu='H12X2',existencia=5")
+            Dim s As clsDocumento = documento(127, 3)
+            ' An exit of 3 already saved took the stock to 0; a new line of 2 finds none.
+            s.det.plu = "H12X1" : s.det.movimiento = "S" : s.det.unidad = 1 : s.det.cantidad = 3 : s.det.cantidadue = 3
+            s.det.documento = s.documento : s.det.fecha = s.mae.fecha
+            Assert.True(s.det.insertar())
+            Using t As Timer = cerrarMensajes()
+                Assert.False(linea(s, "H12X1", "S", 2))
+                ' One H12X takes one H12XS, which takes a dozen H12X2 where 5 are in stock.
+                Assert.False(linea(s, "H12X", "S", 1))
+            End Using
+            Assert.Equal(1.0, valor("select count(*) from detmov where tienda=127"))
+        Finally
+            conFirmado()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CostoEnEurosNoUsaLaFormulaDelDolar()
         producto("H12E1", ",iva=12")
         sql("update detuni set moneda='E' where plu='H12E1'")
@@ -252,6 +312,12 @@ Public Class DocumentoTests
         Assert.Equal(95.256, det.calcCostoBruto(), 6)
         Assert.Equal(85.05, det.calcSiCosto(), 6)
         Assert.Equal(0.0, det.dolares)
+        ' The catalogue unit gives the same.
+        Dim uni As New clsDetUni(con())
+        uni.plu = "H12E1" : uni.moneda = "E"
+        uni.euros = 10 : uni.eurosdescuento = 0.1 : uni.tasaeuros = 9 : uni.gastospor = 0.05
+        Assert.Equal(95.256, uni.calcCostoBruto(), 6)
+        Assert.Equal(85.05, uni.calcSiCosto(), 6)
     End Sub
 
     <Fact>
@@ -259,9 +325,10 @@ Public Class DocumentoTests
         Try
             producto("H12K1")
             producto("H12K", ",consigna='S'")
-            sql("replace into maefor set plu='H12K',cantidad=1")
+            ' 4 parts make 2 of the recipe.
+            sql("replace into maefor set plu='H12K',cantidad=2")
             sql("delete from detfor where plu='H12K'")
-            sql("insert into detfor set plu='H12K',envplu='H12K1',cantidad=2,unidad=1,precio=10")
+            sql("insert into detfor set plu='H12K',envplu='H12K1',cantidad=4,unidad=1,precio=10")
             firmar(128, 129)
             Dim d As clsDocumento = documento(128, 3)
             sql("insert ignore into maetie set tienda=128,nombre='H12 TIENDA',descripcion='H12 TIENDA'")
@@ -275,7 +342,8 @@ Public Class DocumentoTests
             ' The store receives the 6 parts from its consignment warehouse 129.
             Assert.Equal(6.0, valor("select cantidad from detmov where tienda=128 and tipodoc=4 and movimiento='E' and plu='H12K1'"))
             Assert.Equal(1.0, valor("select contenido from detmov where tienda=128 and tipodoc=4 and plu='H12K1'"))
-            Assert.True(valor("select count(*) from detmov where tienda=129 and tipodoc=4 and movimiento='S' and plu='H12K1' and cantidad=6") > 0)
+            Assert.Equal(1.0, valor("select count(*) from detmov where tienda=129 and tipodoc=4 and movimiento='S' and plu='H12K1' and cantidad=6"))
+            Assert.Equal(1.0, valor("select count(*) from detmov where tienda=129 and tipodoc=4 and plu='H12K1'"))
         Finally
             conFirmado()
         End Try

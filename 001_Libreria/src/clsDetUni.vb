@@ -211,7 +211,7 @@ Public Class clsDetUni
         Dim n As Double
         If moneda = "E" Then
             n = euros * (1 - eurosdescuento) * tasaeuros
-            n = dolares * (1 - dolaresdescuento) * tasadolar * (1 + gastospor)
+            n = n * (1 + gastospor)
         ElseIf moneda = "D" Then
             n = dolares * (1 - dolaresdescuento) * tasadolar * (1 + gastospor)
         Else
@@ -223,7 +223,7 @@ Public Class clsDetUni
         Dim neto As Double
         If moneda = "E" Then
             neto = euros * (1 - eurosdescuento) * tasaeuros
-            neto = dolares * (1 - dolaresdescuento) * tasadolar * (1 + gastospor)
+            neto = neto * (1 + gastospor)
         ElseIf moneda = "D" Then
             neto = dolares * (1 - dolaresdescuento) * tasadolar * (1 + gastospor)
         Else

@@ -406,9 +406,9 @@ Public Class clsDocumento
                     End If
                 End If
             End If
-            ' Nested recipes are walked with the component's converted quantity. This call's
-            ' result does not change what the outer call returns.
-            validarExplosion(iTienda, r2("ENVPLU"), nCantidadFinalPosible)
+            ' Nested recipes are walked with the component's converted quantity. A failure there
+            ' fails the whole check.
+            If validarExplosion(iTienda, r2("ENVPLU"), nCantidadFinalPosible) = False Then Return False
             r2.moveNext()
         End While
 
@@ -602,7 +602,8 @@ Public Class clsDocumento
             If cnx.glb.activarexistencias And cnx.esFormula(det.plu) = False Then
                 Dim nCantimov As Double
                 If det.id = 0 Then
-                    nCantimov = cnx.executeScalar("select cantidad from detmov where " & det.getdocumento)
+                    ' A new line is inserted beside any saved one, so it has taken nothing yet.
+                    nCantimov = 0
                 Else
                     nCantimov = cnx.executeScalar("select cantidad from detmov where id=" & det.id)
                 End If
@@ -922,8 +923,10 @@ Public Class clsDocumento
             detProd.explosion_documento = detORI.documento
             detProd.explosion_correl = detORI.correl
             ' This removes the earlier component line for the same source correl before the new
-            ' one is inserted.
+            ' one is inserted. Each component line takes its own correl, so the lines exploded
+            ' from it are not taken for another component's.
             cnx.detmovEliminar("select * from detmov where " & detProd.getdocumento & " and explosion_correl=" & detProd.explosion_correl)
+            detProd.correl = 0
             detProd.insertar()
 
             ' A component that is itself a recipe is exploded again, with this component line as
@@ -1758,8 +1761,9 @@ Public Class clsDocumento
             det2.SERVER_ID = cnx.serverId
             det2.insertar()
         Else
-            ' For recipes, the components are transferred instead of the product. Each
-            ' warehouse-side line is passed back in so that nested recipes are expanded too.
+            ' For recipes, the components are transferred instead of the product. A warehouse-side
+            ' line of a component that is itself a recipe is passed back in so that it is expanded
+            ' too.
             nFactorFormula = cnx.factorFormula(detORI.plu)
 
             If (cnx.executeString("select count(*) from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=" & mb.texto(detORI.plu) & " and maeplu.trazabilidad='S'") = 0) = True Then
@@ -1834,8 +1838,8 @@ Public Class clsDocumento
                 det1.movimiento = IIf(detORI.movimiento = "E", "S", "E")
                 det1.unidad = r("unidad")
                 det1.contenido = cnx.getUnidadContenido(r("unidad"))
-                det1.cantidad = (detORI.cantidad * r("cantidad"))
-                det1.cantidadue = (detORI.cantidadue * r("cantidad"))
+                det1.cantidad = (detORI.cantidad * r("cantidad")) / nFactorFormula * det1.contenido
+                det1.cantidadue = (detORI.cantidad * r("cantidad")) / nFactorFormula
                 det1.precio = 0
                 det1.precioue = 0
                 det1.bloqueo = "S"
@@ -1901,7 +1905,7 @@ Public Class clsDocumento
                 det2.SERVER_ID = cnx.serverId
                 det2.insertar()
 
-                Me.consignacionDetalle(mae2, det2)
+                If cnx.esFormula(det2.plu) Then Me.consignacionDetalle(mae2, det2)
                 r.moveNext()
             End While
         End If
@@ -2019,6 +2023,10 @@ Public Class clsDocumento
         End If
 
         r = cnx("select tienda,tipodoc,documento,fecha,movimiento,cantidad,cantidadue,correl,plu,destino from detmov where  destino=" & iDestino & " and tienda<>" & iDestino & " and tipodoc=" & iTipoDoc & " and documento=" & mb.texto(sDocumento))
+        If r.eof Then
+            MsgBox("No existe el traslado", MsgBoxStyle.Critical)
+            Return False
+        End If
         ' Store, type, number and date come from the first row and are shared by header and lines.
         tienda = r("destino")
         tipoDoc = r("tipodoc")

@@ -69,7 +69,7 @@ Public Class clsMaeDoc
     ''' <summary>
     ''' Builds the " set col=value, ..." clause shared by insertar and actualizar, which gives
     ''' MySQL's INSERT ... SET form. Every item ends with a comma except the last. A column added
-    ''' after cierre_documento needs the comma moved so the SQL stays valid.
+    ''' after codprove needs the comma moved so the SQL stays valid.
     ''' </summary>
     Public Function getString() As String
         Dim sql As New clsString
@@ -144,7 +144,9 @@ Public Class clsMaeDoc
         sql.Add("server_id=" & mb.texto(SERVER_ID) & ",")
         sql.Add("recibido=" & mb.texto(recibido) & ",")
         sql.Add("cierre_tipodoc=" & mb.texto(cierre_tipodoc) & ",")
-        sql.Add("cierre_documento=" & mb.texto(cierre_documento))
+        sql.Add("cierre_documento=" & mb.texto(cierre_documento) & ",")
+        sql.Add("pedido=" & mb.texto(pedido) & ",")
+        sql.Add("codprove=" & mb.texto(codprove))
         Return sql.Texto
     End Function
     ''' <summary>
