@@ -16,7 +16,7 @@ Public Class CatalogoTests
             dt.moveNext()
         End While
         Dim ds As New DataSet
-        Dim da As New MySqlDataAdapter("select " & sCampos & " from " & sTabla & " where " & sWhere & " order by id", con().c)
+        Dim da As New MySqlDataAdapter("select " & sCampos & " from " & sTabla & " where " & sWhere & " order by id", con().conexionTexto)
         da.Fill(ds)
         Return ds
     End Function

@@ -67,7 +67,7 @@ Public Class ReparacionesTests
     ''' <summary>A grid's DataSet as mbGrid fills it (the grd_detalle titles of these tables are their field names).</summary>
     Private Function dsGrid(ByVal sSQL As String) As DataSet
         Dim ds As New DataSet
-        Call New MySql.Data.MySqlClient.MySqlDataAdapter(sSQL, con().c).Fill(ds)
+        Call New MySql.Data.MySqlClient.MySqlDataAdapter(sSQL, con().conexionTexto).Fill(ds)
         Return ds
     End Function
 

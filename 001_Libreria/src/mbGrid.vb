@@ -260,7 +260,7 @@ Public Class mbGrid
 
 
             Try
-                da = New MySqlDataAdapter(sSQL1, cnx.c)
+                da = New MySqlDataAdapter(sSQL1, cnx.conexionTexto)
                 da.Fill(miDataSet)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Error en Consulta", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -785,7 +785,7 @@ Public Class mbGrid
         For I = 0 To grd.ColumnCount - 1
             Dim s() As String
             s = Split(grd.Columns(I).Name, ".")
-            ' A query column (named by its formula) or a number column without table names no
+            ' A query column (named by its formula) or a number column without table names has no
             ' base.tabla.campo to keep its order under.
             If UBound(s) <> 2 Or InStr(grd.Columns(I).Name, " ") > 0 Then
                 Continue For
@@ -816,7 +816,7 @@ Public Class mbGrid
         For I = 0 To grd.ColumnCount - 1
             Dim s() As String
             s = Split(grd.Columns(I).Name, ".")
-            ' A query column (named by its formula) or a number column without table names no
+            ' A query column (named by its formula) or a number column without table names has no
             ' base.tabla.campo to keep its order under.
             If UBound(s) <> 2 Or InStr(grd.Columns(I).Name, " ") > 0 Then
                 Continue For
