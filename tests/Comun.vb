@@ -18,6 +18,17 @@ Public Module Comun
         cnx.usr.buscar("1")
         Return cnx
     End Function
+    ''' <summary>Closes every message box that shows while it runs, as a user pressing OK.</summary>
+    Public Function cerrarMensajes() As Timer
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.GetType().Name = "MessageBoxForm" Then f.Close() : Exit For
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
     ''' <summary>What the stand-ins spooled for a device so far (stubs/StubsAjustes.vb), "" before anything.</summary>
     Public Function spool(ByVal sDispositivo As String) As String
         Dim sArchivo As String = IO.Path.Combine(Environment.GetEnvironmentVariable("STUBS_SPOOL"), sDispositivo & ".txt")

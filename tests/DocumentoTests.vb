@@ -50,18 +50,6 @@ Public Class DocumentoTests
         Return d.grabarDetalle()
     End Function
 
-    ''' <summary>Closes every message box that shows while it runs, as a user pressing OK.</summary>
-    Private Function cerrarMensajes() As Timer
-        Dim t As New Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms
-                                   If f.GetType().Name = "MessageBoxForm" Then f.Close() : Exit For
-                               Next
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     <Fact>
     Public Sub CompraDeDosLineasSeLeeSeBloqueaYSeElimina()
         Try

@@ -160,13 +160,7 @@ Public Class UtilidadesTests
         ' A number dialog that permits no blank checks its number box.
         alMostrar(Of frmInputBox)(Sub(f)
                                       control(f, "num").Text = "7"
-                                      Dim reloj As New Timer With {.Interval = 200}
-                                      AddHandler reloj.Tick, Sub()
-                                                                 For Each m As Form In Application.OpenForms
-                                                                     If m.GetType().Name = "MessageBoxForm" Then m.Close() : Exit For
-                                                                 Next
-                                                             End Sub
-                                      reloj.Start()
+                                      Dim reloj As Timer = cerrarMensajes()
                                       CType(control(f, "botOk"), Button).PerformClick()
                                       reloj.Dispose()
                                       If Not f.ok Then CType(control(f, "botCancelar"), Button).PerformClick()
