@@ -18,16 +18,26 @@ Public Module Comun
         cnx.usr.buscar("1")
         Return cnx
     End Function
-    ''' <summary>Closes every message box that shows while it runs, as a user pressing OK.</summary>
-    Public Function cerrarMensajes() As Timer
-        Dim t As New Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms
-                                   If f.GetType().Name = "MessageBoxForm" Then f.Close() : Exit For
-                               Next
-                           End Sub
-        t.Start()
-        Return t
+    ''' <summary>
+    ''' Closes every message box that shows while it runs, keeping the last text, and hands a shown
+    ''' frmImpresionPrevia to enElDialogo.
+    ''' </summary>
+    Public Function cerrarMensajes(Optional ByVal enElDialogo As Action(Of Form) = Nothing) As Timer
+        Dim tmr As New Timer With {.Interval = 200}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f As Form In Application.OpenForms
+                                     If f.GetType().Name = "MessageBoxForm" Then
+                                         tmr.Tag = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+                                         f.Close()
+                                         Exit For
+                                     ElseIf enElDialogo IsNot Nothing AndAlso TypeOf f Is frmImpresionPrevia AndAlso f.Visible Then
+                                         enElDialogo(f)
+                                         Exit For
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+        Return tmr
     End Function
     ''' <summary>What the stand-ins spooled for a device so far (stubs/StubsAjustes.vb), "" before anything.</summary>
     Public Function spool(ByVal sDispositivo As String) As String

@@ -11,28 +11,6 @@ Public Class TiqueteTests
     End Sub
 
     ''' <summary>
-    ''' Closes every message box that shows while it runs, keeping the last text, and hands a shown
-    ''' frmImpresionPrevia to enElDialogo.
-    ''' </summary>
-    Private Function cerrarMensajes(ByVal enElDialogo As Action(Of Form)) As Timer
-        Dim tmr As New Timer With {.Interval = 200}
-        AddHandler tmr.Tick, Sub()
-                                 For Each f As Form In Application.OpenForms
-                                     If f.GetType().Name = "MessageBoxForm" Then
-                                         tmr.Tag = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
-                                         f.Close()
-                                         Exit For
-                                     ElseIf enElDialogo IsNot Nothing AndAlso TypeOf f Is frmImpresionPrevia AndAlso f.Visible Then
-                                         enElDialogo(f)
-                                         Exit For
-                                     End If
-                                 Next
-                             End Sub
-        tmr.Start()
-        Return tmr
-    End Function
-
-    ''' <summary>
     ''' An order dated dFecha with the given items (correlativo, description, delivery, repair
     ''' types), listed in frmReparaciones filtered to that day; then Imprimir's tiquete.
     ''' </summary>
