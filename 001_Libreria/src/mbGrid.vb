@@ -403,12 +403,13 @@ Public Class mbGrid
     End Sub
     Private Sub validar_Keypress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim tb As TextBox = CType(sender, TextBox)
+        Dim sFormato As String = grd.Columns(grd.CurrentCell.ColumnIndex).DefaultCellStyle.Format
         ' A date column ("d"), which Mono edits in a text box, holds no count of decimals.
-        If grd.Columns(grd.CurrentCell.ColumnIndex).DefaultCellStyle.Format = "" Or grd.Columns(grd.CurrentCell.ColumnIndex).DefaultCellStyle.Format = "d" Then
+        If sFormato = "" Or sFormato = "d" Then
             Return
         End If
         Dim maxDecimales As Integer
-        maxDecimales = CType(grd.Columns(grd.CurrentCell.ColumnIndex).DefaultCellStyle.Format.Substring(1), Integer)
+        maxDecimales = CType(sFormato.Substring(1), Integer)
 
         Dim nDecimales As Integer = 0
         Dim tecla = e.KeyChar
