@@ -9,11 +9,11 @@ Public Class clsMB
     End Function
     Function addSlashes(ByVal val As String) As String
         Dim sStr As String
-        Dim iAscii As Long
+        Dim iPos As Long
 
         Dim sRes As String = ""
-        For iAscii = 1 To Len(val)
-            sStr = Mid$(val, iAscii, 1)
+        For iPos = 1 To Len(val)
+            sStr = Mid$(val, iPos, 1)
             If sStr = "'" Then
                 sRes = sRes & "\'"
             ElseIf sStr = """" Then
@@ -46,9 +46,9 @@ Public Class clsMB
         If Len(sDato) = 0 Then
             esNumero = False
         ElseIf left(sDato, 1) = "-" Then
-            esNumero = Not CBool(Mid(sDato, 2) Like "*[!0-9]*")
+            esNumero = Not Mid(sDato, 2) Like "*[!0-9]*"
         Else
-            esNumero = CBool(Len(sDato) > 0) And Not CBool(sDato Like "*[!0-9]*")
+            esNumero = Len(sDato) > 0 And Not sDato Like "*[!0-9]*"
         End If
     End Function
     Function repeat(ByVal iVeces As Integer, ByRef sDato As String) As String
@@ -331,10 +331,7 @@ Public Class clsMB
         Return iDias
     End Function
     Function SQLTexto(ByVal sSQL As String) As String
-        Dim s As String
-
-        s = addSlashes(sSQL)
-        Return "'" & s & "'"
+        Return "'" & addSlashes(sSQL) & "'"
     End Function
     Sub SetVariable(ByVal sNombre As String, ByVal vValor As Object, ByVal sTipo As String, ByRef sCampos As String, ByRef sValores As String)
         If Not sCampos = "" Then

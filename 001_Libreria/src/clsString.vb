@@ -53,7 +53,7 @@ Public Class clsString
 
     Public Sub addCampo(ByVal campo As String, ByVal valor As String, Optional ByVal separador As String = ",")
         ' Appends "campo=" with the value passed through mb.texto, then the separator. The
-        ' separator is also left after the last pair, for example "a=x,b=y," when the default
+        ' separator is also left after the last pair, for example "a='x',b='y'," when the default
         ' comma is used.
         Texto = Texto & campo & "=" & mb.texto(valor) & separador
     End Sub

@@ -237,8 +237,7 @@ Public Class conexion
             c = New MySql.Data.MySqlClient.MySqlCommand(sSQL, Me.c)
             Try
 
-                Dim n As Integer
-                n = c.ExecuteNonQuery()
+                c.ExecuteNonQuery()
                 Return True
             Catch ex As Exception
                 Return False
@@ -300,11 +299,9 @@ Public Class conexion
     ReadOnly Property executeString(ByVal sSQL As String) As String
         Get
             Dim c As MySql.Data.MySqlClient.MySqlCommand
-            Dim l As String
             c = New MySql.Data.MySqlClient.MySqlCommand(sSQL, Me.c)
             Try
-                l = c.ExecuteScalar()
-                Return l
+                Return c.ExecuteScalar()
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Conexion", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return ""
@@ -323,11 +320,9 @@ Public Class conexion
     ReadOnly Property executeDate(ByVal sSQL As String) As Date
         Get
             Dim c As MySql.Data.MySqlClient.MySqlCommand
-            Dim l As Date
             c = New MySql.Data.MySqlClient.MySqlCommand(sSQL, Me.c)
             Try
-                l = c.ExecuteScalar()
-                Return l
+                Return c.ExecuteScalar()
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Conexion", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return DateSerial(1900, 1, 1)
@@ -545,7 +540,7 @@ Public Class conexion
     Function getExistenciaPLU(ByVal nTienda As Double, ByVal sPLU As String, ByVal dFecha As Date, ByVal bUsaConsignacion As Boolean) As Double
         Dim t As New clsDataTable
         Dim nExis As Double
-        Dim nExistConsig As Double
+        Dim nBodegaConsignacion As Double
         Dim dUltFisico As Date
         Dim dUltCierre As Date
 
@@ -578,19 +573,19 @@ Public Class conexion
             nExis = Math.Round(mb.Valor(t.fields("SALDO" & nTienda).ToString) - nExis, 6)
         End If
         If bUsaConsignacion Then
-            nExistConsig = consignacionBodega(nTienda)
-            If nExistConsig > 0 Then
+            nBodegaConsignacion = consignacionBodega(nTienda)
+            If nBodegaConsignacion > 0 Then
                 If dFecha = fecha() Then
                     If Not glb.existencias_enlinea Then
-                        abrir(t, "select existencia as saldo from existencias_tienda where tienda=" & nExistConsig & " and plu=" & mb.texto(sPLU))
+                        abrir(t, "select existencia as saldo from existencias_tienda where tienda=" & nBodegaConsignacion & " and plu=" & mb.texto(sPLU))
                     Else
-                        abrir(t, "SELECT SUM(IF(MOVIMIENTO='E',CANTIDAD,-CANTIDAD)) as saldo from detmov WHERE TIENDA = " & nExistConsig & " AND PLU = " & mb.texto(sPLU) & " AND FECHA <= " & mb.fecha(dFecha))
+                        abrir(t, "SELECT SUM(IF(MOVIMIENTO='E',CANTIDAD,-CANTIDAD)) as saldo from detmov WHERE TIENDA = " & nBodegaConsignacion & " AND PLU = " & mb.texto(sPLU) & " AND FECHA <= " & mb.fecha(dFecha))
                     End If
                 Else
-                    abrir(t, "SELECT SUM(IF(MOVIMIENTO='E',CANTIDAD,-CANTIDAD)) AS SALDO from detmov WHERE TIENDA = " & nExistConsig & " AND PLU = " & mb.texto(sPLU) & " AND FECHA <= " & mb.fecha(dFecha))
+                    abrir(t, "SELECT SUM(IF(MOVIMIENTO='E',CANTIDAD,-CANTIDAD)) AS SALDO from detmov WHERE TIENDA = " & nBodegaConsignacion & " AND PLU = " & mb.texto(sPLU) & " AND FECHA <= " & mb.fecha(dFecha))
                 End If
                 If t.eof Then
-                    If executeNonQuery("INSERT into existencias_tienda (tienda,PLU,existencia) VALUES(" & nExistConsig & "," & mb.texto(sPLU) & ",0)") Then
+                    If executeNonQuery("INSERT into existencias_tienda (tienda,PLU,existencia) VALUES(" & nBodegaConsignacion & "," & mb.texto(sPLU) & ",0)") Then
                     End If
                 Else
                     nExis = nExis + mb.Valor(t.Item("saldo"))
@@ -966,12 +961,12 @@ Public Class conexion
         Dim tPadre As New clsDataTable
         Dim tF As New clsDataTable
         Dim nValor As Double
-        Dim nCantidadFormula As Double
+        Dim nCostoComponente As Double
         Dim nCostoMateriaPrima As Double
         Dim nPadre As Double
         Dim nCosto As Double
         Dim nCantidad As Double
-        Dim nContenidoInventario As Double
+        Dim nCostoInventario As Double
         Dim nCantidadInventario As Double
         Dim sPeriodoInventario As String
         Dim aMonto() As Double
@@ -997,20 +992,20 @@ Public Class conexion
 
         If Not glb.costopromedio Then
             dFecha = mb.getFinalMes(DateSerial(mb.Valor(Left(sPeriodo, 4)), mb.Valor(Mid(sPeriodo, 6, 2)), 1))
-            getCostoPromedio = getUltimoCosto(sPLU, dFecha, 0, nValor, nCosto, nContenidoInventario)
+            getCostoPromedio = getUltimoCosto(sPLU, dFecha, 0, nValor, nCosto, nCostoInventario)
             Exit Function
         End If
 
         nSuma = 0
         nCostoMateriaPrima = 0
-        nContenidoInventario = 0
+        nCostoInventario = 0
         abrir(tF, "SELECT * from detfor WHERE PLU = " & mb.texto(sPLU), , True)
 
         If Not tF.eof Then
             Do While Not tF.eof
                 If mb.Valor(tF("Porcentaje")) <> 0 Then
-                    nCantidadFormula = getCostoPromedio(tF.Item("ENVPLU"), sPeriodo)
-                    nCostoMateriaPrima = nCostoMateriaPrima + (tF("Porcentaje") * nCantidadFormula) / 100
+                    nCostoComponente = getCostoPromedio(tF.Item("ENVPLU"), sPeriodo)
+                    nCostoMateriaPrima = nCostoMateriaPrima + (tF("Porcentaje") * nCostoComponente) / 100
                 Else
                     nCostoMateriaPrima = nCostoMateriaPrima + tF("cantidad") * getCostoPromedio(tF.Item("ENVPLU"), sPeriodo)
                 End If
@@ -1023,7 +1018,7 @@ Public Class conexion
 
         abrir(t, "select plu,sum(final_cantidad) as cantidad,max(final_costo) as promedio from inventario_final where periodo=" & mb.texto(sPeriodo) & " and inventario_final.plu=" & mb.texto(sPLU) & " group by inventario_final.plu")
         If Not t.eof Then
-            nContenidoInventario = t("promedio")
+            nCostoInventario = t("promedio")
         Else
             If Mid(sPeriodo, 6, 2) = "01" Then
                 sp = mb.Valor(Left(sPeriodo, 4)) - 1 & "-12"
@@ -1034,19 +1029,18 @@ Public Class conexion
             If t.eof Then
                 nAnio = mb.Valor(Left(sp, 4))
                 nMes = mb.Valor(Mid(sp, 6, 2))
-                nValor = 1
-                dFecha = mb.getFinalMes(DateSerial(nAnio, nMes, nValor))
+                dFecha = mb.getFinalMes(DateSerial(nAnio, nMes, 1))
 
-                nContenidoInventario = oldCostoPromedio(sPLU, dFecha, 0, 1, False)
+                nCostoInventario = oldCostoPromedio(sPLU, dFecha, 0, 1, False)
                 nCantidadInventario = executeScalar("select sum(if(movimiento='E',cantidad,-cantidad)) from detmov where plu=" & mb.texto(sPLU) & " and fecha<=" & mb.fecha(dFecha))
-                nImporteAnt = nContenidoInventario * nCantidadInventario
+                nImporteAnt = nCostoInventario * nCantidadInventario
                 If nCantidadInventario = 0 Then
-                    nContenidoInventario = 0
+                    nCostoInventario = 0
                 End If
             Else
-                nContenidoInventario = t("promedio")
+                nCostoInventario = t("promedio")
                 nCantidadInventario = t("cantidad")
-                nImporteAnt = nCantidadInventario * nContenidoInventario
+                nImporteAnt = nCantidadInventario * nCostoInventario
             End If
             If nImporteAnt < 0 Then
                 nImporteAnt = 0
@@ -1063,20 +1057,20 @@ Public Class conexion
                         nSaldoImporte = nImportetmp
                         If nCantidadInventario + nCantidad <> 0 Then
                             If nCantidad = 0 Then
-                                nContenidoInventario = ((nContenidoInventario * nCantidadInventario) + IIf(.Item("movimiento") = "E", nImportetmp, -nImportetmp)) / nCantidadInventario
+                                nCostoInventario = ((nCostoInventario * nCantidadInventario) + IIf(.Item("movimiento") = "E", nImportetmp, -nImportetmp)) / nCantidadInventario
                             Else
-                                nContenidoInventario = ((nContenidoInventario * nCantidadInventario) + (nImportetmp * nCantidad)) / (nCantidadInventario + nCantidad)
+                                nCostoInventario = ((nCostoInventario * nCantidadInventario) + (nImportetmp * nCantidad)) / (nCantidadInventario + nCantidad)
                             End If
                         Else
                             If nCantidad = 0 And nImportetmp <> 0 Then
-                                nContenidoInventario = IIf(.Item("movimiento") = "E", nImportetmp, -nImportetmp)
+                                nCostoInventario = IIf(.Item("movimiento") = "E", nImportetmp, -nImportetmp)
                             Else
-                                nContenidoInventario = 0
+                                nCostoInventario = 0
                             End If
                         End If
                     End If
                     nCantidadInventario = nCantidadInventario + mb.Valor(.Item("cantidad"))
-                    nImporteAnt = nImporteAnt + (mb.Valor(.Item("cantidad")) * nContenidoInventario)
+                    nImporteAnt = nImporteAnt + (mb.Valor(.Item("cantidad")) * nCostoInventario)
                     If nImporteAnt < 0 Then
                         nImporteAnt = 0
                     End If
@@ -1085,8 +1079,8 @@ Public Class conexion
             End With
         End If
         Do
-            getCostoPromedio = nContenidoInventario
-            If nContenidoInventario = 0 Then
+            getCostoPromedio = nCostoInventario
+            If nCostoInventario = 0 Then
                 If executeNonQuery("update maeuni set contenido=1 where contenido=0 or contenido is null") Then
                 End If
                 abrir(t, "SELECT SICOSTO,COSTO from detuni INNER join maeuni USING(UNIDAD) WHERE maeuni.CONTENIDO = 1 AND PLU = " & mb.texto(sPLU), , True)
@@ -1107,10 +1101,10 @@ Public Class conexion
                     Exit Do
                 End If
             Else
-                If nContenidoInventario < 0 Then
-                    nContenidoInventario = nSaldoImporte
-                    getCostoPromedio = nContenidoInventario
-                    If nContenidoInventario < 0 Then
+                If nCostoInventario < 0 Then
+                    nCostoInventario = nSaldoImporte
+                    getCostoPromedio = nCostoInventario
+                    If nCostoInventario < 0 Then
                         MsgBox("El plu (" & sPLU & "), ha generado un costo promedio negativo. Repórtelo inmediatamante", MsgBoxStyle.Critical)
                     End If
                 End If
@@ -1129,7 +1123,6 @@ Public Class conexion
         abrir(tF, "SELECT * from detfor WHERE PLU = " & mb.texto(sPLU))
         Dim nImporteTmp As Double
         Dim nCostoCompra As Double
-        Dim nTenth As Double
         Dim nCostoTMP As Double = 0
         If Not tF.eof Then
             Do While Not tF.eof
@@ -1216,14 +1209,14 @@ Public Class conexion
         Dim tPadre As New clsDataTable
         Dim tF As New clsDataTable
         Dim nValor As Double
-        Dim nCantidadFormula As Double
+        Dim nCostoComponente As Double
         Dim nCostoMateriaPrima As Double, nFechaAnt As Date
         Dim nTienTMP As Integer, nExisTMP As Double, nExisAcumulado As Double
         Dim nPadre As Double, nCantidadPadre As Double, nImportePadre As Double
-        Dim nCosto As Double, nCantidad As Double, nContenidoInventario As Double, nCantidadInventario As Double
+        Dim nCosto As Double, nCantidad As Double, nCostoInventario As Double, nCantidadInventario As Double
         Dim sPeriodo As String
-        Dim aMonto() As Double
-        Dim aCantidad() As Double
+        Dim aSaldo() As Double
+        Dim aSaldoValor() As Double
         Dim i As Integer
         Dim nMes As Integer
         Dim nAnio As Integer
@@ -1236,13 +1229,12 @@ Public Class conexion
         Dim nCantAnterior As Double
         Dim nSaldoImporte As Double
         Dim nSaldoCantidad As Double
-        Dim nCostoTMP As Double
         Dim nFinal As Integer
         Dim nValorTMP As Integer
         Dim nSuma As Double
 
         If iCalculaCosto = 0 Or Not glb.costopromedio Then
-            oldCostoPromedio = getUltimoCosto(sPLU, dFecha, nTienda, nValor, nCosto, nContenidoInventario)
+            oldCostoPromedio = getUltimoCosto(sPLU, dFecha, nTienda, nValor, nCosto, nCostoInventario)
 
             Exit Function
         End If
@@ -1250,14 +1242,14 @@ Public Class conexion
 
         nSuma = 0
         nCostoMateriaPrima = 0
-        nContenidoInventario = 0
+        nCostoInventario = 0
         abrir(tF, "SELECT * from detfor WHERE PLU = " & mb.texto(sPLU))
 
         If Not tF.eof Then
             Do While Not tF.eof
                 If mb.Valor(tF("Porcentaje")) <> 0 Then
-                    nCantidadFormula = getCostoPromedio(tF.Item("ENVPLU"), mb.getPeriodo(dFecha))
-                    nCostoMateriaPrima = nCostoMateriaPrima + (tF("Porcentaje") * nCantidadFormula) / 100
+                    nCostoComponente = getCostoPromedio(tF.Item("ENVPLU"), mb.getPeriodo(dFecha))
+                    nCostoMateriaPrima = nCostoMateriaPrima + (tF("Porcentaje") * nCostoComponente) / 100
                 Else
                     nCostoMateriaPrima = nCostoMateriaPrima + tF("cantidad") * getCostoPromedio(tF.Item("ENVPLU"), mb.getPeriodo(dFecha))
                 End If
@@ -1271,19 +1263,18 @@ Public Class conexion
 
         nSaldoImporte = 0
         nFinal = executeScalar("select max(tienda) from maetie")
-        ReDim aMonto(nFinal)
-        ReDim aCantidad(nFinal)
+        ReDim aSaldo(nFinal)
+        ReDim aSaldoValor(nFinal)
         For i = 1 To nFinal
-            aMonto(i) = 0
-            aCantidad(i) = 0
+            aSaldo(i) = 0
+            aSaldoValor(i) = 0
         Next
         With t
             Do While Not t.eof
                 If t.Item("TipoDoc") = 1 And Not t.Item("sicosto") = 0 And "" & t.Item("promedio") = "S" Then
-                    nCostoTMP = t.Item("sicosto")
-                    nContenidoInventario = nCostoTMP
+                    nCostoInventario = t.Item("sicosto")
                     nCantidadInventario = nCantidadInventario + mb.Valor(t("cantidad"))
-                    nImporteAnt = nCantidadInventario * nContenidoInventario
+                    nImporteAnt = nCantidadInventario * nCostoInventario
                 Else
                     If "" & t.Item("promedio") = "S" Then
                         nCantidad = mb.Valor(t.Item("cantidad"))
@@ -1294,35 +1285,35 @@ Public Class conexion
                         End If
                         If nCantidadInventario + nCantidad <> 0 Then
                             If nCantidad = 0 Then
-                                nContenidoInventario = ((nContenidoInventario * nCantidadInventario) + IIf(t("movimiento") = "E", nImportetmp, -nImportetmp)) / nCantidadInventario
+                                nCostoInventario = ((nCostoInventario * nCantidadInventario) + IIf(t("movimiento") = "E", nImportetmp, -nImportetmp)) / nCantidadInventario
                             Else
                                 If nCantidadInventario + nCantidad > 0 Then
-                                    nContenidoInventario = ((nContenidoInventario * nCantidadInventario) + (nImportetmp * nCantidad)) / (nCantidadInventario + nCantidad)
+                                    nCostoInventario = ((nCostoInventario * nCantidadInventario) + (nImportetmp * nCantidad)) / (nCantidadInventario + nCantidad)
                                 Else
                                     If nImportetmp > 0 Then
-                                        nContenidoInventario = nImportetmp
+                                        nCostoInventario = nImportetmp
                                     End If
                                 End If
                             End If
                         Else
                             If nCantidad = 0 And nImportetmp <> 0 Then
-                                nContenidoInventario = nImportetmp
+                                nCostoInventario = nImportetmp
                             End If
                         End If
                     End If
                     nCantidadInventario = nCantidadInventario + mb.Valor(t("cantidad"))
                     If nCantidadInventario > 0 Then
-                        nImporteAnt = nImporteAnt + (mb.Valor(t("cantidad")) * nContenidoInventario)
+                        nImporteAnt = nImporteAnt + (mb.Valor(t("cantidad")) * nCostoInventario)
                     Else
                         nImporteAnt = 0
                         nCantidadInventario = 0
                     End If
                 End If
-                aMonto(t.Item("Tienda")) = aMonto(t.Item("Tienda")) + t.Item("cantidad")
-                nImportetmp = Math.Round(aCantidad(t.Item("Tienda")) + (t("cantidad") * nContenidoInventario), 4)
-                If aMonto(t.Item("Tienda")) = 0 And nImportetmp <> 0 Then
-                    nValor = -(aCantidad(t.Item("Tienda")) / mb.Valor(t("cantidad")))
-                    nImportetmp = Math.Round(aCantidad(t.Item("Tienda")) + (mb.Valor(t("cantidad")) * nValor), 2)
+                aSaldo(t.Item("Tienda")) = aSaldo(t.Item("Tienda")) + t.Item("cantidad")
+                nImportetmp = Math.Round(aSaldoValor(t.Item("Tienda")) + (t("cantidad") * nCostoInventario), 4)
+                If aSaldo(t.Item("Tienda")) = 0 And nImportetmp <> 0 Then
+                    nValor = -(aSaldoValor(t.Item("Tienda")) / mb.Valor(t("cantidad")))
+                    nImportetmp = Math.Round(aSaldoValor(t.Item("Tienda")) + (mb.Valor(t("cantidad")) * nValor), 2)
                     If nImportetmp < 0 Then
                         nImportetmp = 0
                     End If
@@ -1330,35 +1321,35 @@ Public Class conexion
                         System.Diagnostics.Debug.Assert(False)
                     End If
                 End If
-                    If bActualiza Then
-                        If executeNonQuery("update detmov SET PROMEDIO = " & nContenidoInventario & " WHERE ID = " & t("id")) Then
-                        End If
-                        aCantidad(t.Item("Tienda")) = 0
-                    Else
-                        aCantidad(t.Item("Tienda")) = aMonto(t.Item("Tienda")) * nContenidoInventario
-                        If aCantidad(t.Item("Tienda")) < 0 Then
-                            aCantidad(t.Item("Tienda")) = 0
-                        End If
+                If bActualiza Then
+                    If executeNonQuery("update detmov SET PROMEDIO = " & nCostoInventario & " WHERE ID = " & t("id")) Then
                     End If
-                    If t("saldo") <> aMonto(t.Item("Tienda")) Or Math.Round(mb.Valor(t.Item("saldo_valor")), 8) <> Math.Round(aCantidad(t.Item("Tienda")), 8) Then
-                        If executeNonQuery("update detmov SET SALDO=" & aMonto(t.Item("Tienda")) & ",SALDO_VALOR=" & aCantidad(t.Item("Tienda")) & " WHERE ID=" & t("id")) Then
-                        End If
+                    aSaldoValor(t.Item("Tienda")) = 0
+                Else
+                    aSaldoValor(t.Item("Tienda")) = aSaldo(t.Item("Tienda")) * nCostoInventario
+                    If aSaldoValor(t.Item("Tienda")) < 0 Then
+                        aSaldoValor(t.Item("Tienda")) = 0
                     End If
-                    If bActualiza Then
-                        If executeNonQuery("update detmov SET PROMEDIO = " & nContenidoInventario & " WHERE ID = " & t("id")) Then
-                        End If
+                End If
+                If t("saldo") <> aSaldo(t.Item("Tienda")) Or Math.Round(mb.Valor(t.Item("saldo_valor")), 8) <> Math.Round(aSaldoValor(t.Item("Tienda")), 8) Then
+                    If executeNonQuery("update detmov SET SALDO=" & aSaldo(t.Item("Tienda")) & ",SALDO_VALOR=" & aSaldoValor(t.Item("Tienda")) & " WHERE ID=" & t("id")) Then
                     End If
+                End If
+                If bActualiza Then
+                    If executeNonQuery("update detmov SET PROMEDIO = " & nCostoInventario & " WHERE ID = " & t("id")) Then
+                    End If
+                End If
 
-                nAnterior = nContenidoInventario
+                nAnterior = nCostoInventario
                 t.moveNext()
             Loop
         End With
 
-        If nContenidoInventario < 0 Then
+        If nCostoInventario < 0 Then
             Debug.Assert(False)
         End If
-        oldCostoPromedio = nContenidoInventario
-        If nContenidoInventario = 0 Then
+        oldCostoPromedio = nCostoInventario
+        If nCostoInventario = 0 Then
             abrir(t, "SELECT SICOSTO,COSTO from detuni INNER join maeuni USING(UNIDAD) WHERE maeuni.CONTENIDO = 1 AND PLU = " & mb.texto(sPLU), , True)
             If Not t.eof Then
                 nImportetmp = mb.Valor(t("sicosto"))
@@ -1370,7 +1361,7 @@ Public Class conexion
                 MsgBox("El plu (" & sPLU & "), no existe en el DETUNI con contenido 1. Repórtelo inmediatamante", MsgBoxStyle.Critical)
             End If
         Else
-            If nContenidoInventario < 0 Then
+            If nCostoInventario < 0 Then
                 Debug.Assert(False)
             End If
         End If
@@ -1412,7 +1403,7 @@ Public Class conexion
     Function ReplaceRegistro(ByVal sTabla As String, ByVal sWhere As String, ByVal bUnico As Boolean, ByVal sMsgError As String, ByVal ParamArray aCampos() As String) As Boolean
         Dim ado As New clsDataTable
         Dim dFecha As Date
-        Dim nFecha As Integer
+        Dim i As Integer
 
         ReplaceRegistro = False
         If sWhere = "" Then
@@ -1426,9 +1417,9 @@ Public Class conexion
         sCampos = ""
         sValor = ""
         Dim oValor As Object
-        For nFecha = 0 To UBound(aCampos) Step 2
-            sCampo = aCampos(nFecha)
-            oValor = aCampos(nFecha + 1)
+        For i = 0 To UBound(aCampos) Step 2
+            sCampo = aCampos(i)
+            oValor = aCampos(i + 1)
             If ado.eof Then
                 If getTipoCampo(ado, sCampo) = "Numérico" Then
                     mb.SetVariable(sCampo, oValor, "N", sCampos, sValor)
@@ -1480,10 +1471,10 @@ Public Class conexion
     Function crearID(ByVal sTabla As String) As Boolean
 
         Dim t As New clsDataTable
-        Dim tabla As clsProgreso
+        Dim pro As clsProgreso
 
         Do
-            tabla = New clsProgreso
+            pro = New clsProgreso
             If InStr(sTabla, ".") = 0 Then
                 abrir(t, "SHOW FIELDS from `" & sTabla & "` LIKE 'ID'")
             Else
@@ -1557,7 +1548,7 @@ Public Class conexion
             If System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count = 0 Then
                 slip = True
             Else
-                If CStr(t("imprime_slip")) = "S" Then
+                If t("imprime_slip") = "S" Then
                     slip = True
                 End If
             End If
