@@ -64,8 +64,8 @@ Public Class clsDocumento
 
     ''' <summary>
     ''' Saves the header after validarMaestro and returns False only when that validation fails. The
-    ''' header is always written locked (bloqueo "S"). The creation or last-change user, date and
-    ''' time are taken from the server.
+    ''' header is always written locked (bloqueo "S"). The creation or last-change date and time
+    ''' are taken from the server, and the user is the signed-in one.
     ''' </summary>
     Public Function grabarMaestro() As Boolean
         Dim bRes As Boolean = False
@@ -395,7 +395,7 @@ Public Class clsDocumento
             ' is on globally, and only when it is not switched off for this object.
             If det.movimiento = "S" Then
                 If cnx.glb.activarexistencias And noValidarExistencias = False Then
-                    nExistencia = cnx.getExistencia(mb.Valor(iTienda), r2("ENVPLU"), cnx.fecha, False)
+                    nExistencia = cnx.getExistencia(iTienda, r2("ENVPLU"), cnx.fecha, False)
                     ' For an exit line already saved, the sum for its id is negative, which lowers
                     ' the requirement by what that line already took. A new line has id 0, which
                     ' matches no saved row.
@@ -763,9 +763,9 @@ Public Class clsDocumento
             bTrazabilidad = True
         End If
         If (cnx.executeString("select count(*) from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=" & mb.texto(detORI.plu) & " and maeplu.trazabilidad='S'") = 0) = False Then
-            Dim frm2 As New frmLotes(cnx)
+            Dim frm As New frmLotes(cnx)
 
-            With frm2
+            With frm
                 .tienda = maeORI.tienda
                 .tipodoc = maeORI.tipodoc
                 .documento = maeORI.documento
@@ -774,11 +774,11 @@ Public Class clsDocumento
                 .ShowDialog()
                 If .Ok = False Then
                     .Close()
-                    frm2 = Nothing
+                    frm = Nothing
                     Exit Function
                 End If
                 .Close()
-                frm2 = Nothing
+                frm = Nothing
             End With
         End If
 
@@ -1226,7 +1226,7 @@ Public Class clsDocumento
     ''' </summary>
     Public Function eliminar(Optional ByVal bPreguntar = True, Optional ByVal bForzar = False) As Boolean
         Dim msg As New clsString
-        Dim bRes As Boolean = False, nTipoExistencias As Integer
+        Dim bRes As Boolean = False, nTipoConsignacion As Integer
 
 
         If mae.existe = False Then
@@ -1259,27 +1259,27 @@ Public Class clsDocumento
 
         ' This is the store's consignment warehouse. A value of 0 means none, and transfer lines
         ' are left alone.
-        Dim nTienda As Double = cnx.consignacionBodega(mae.tienda)
+        Dim nBodega As Double = cnx.consignacionBodega(mae.tienda)
 
         ' This must resolve the same transfer type as consignacion(), so the transfer lines it
         ' wrote are found.
-        nTipoExistencias = cnx.executeScalar("select tipodoc from maetdc where consignacion_traslado='S'")
-        If nTipoExistencias = 0 Then nTipoExistencias = 4
+        nTipoConsignacion = cnx.executeScalar("select tipodoc from maetdc where consignacion_traslado='S'")
+        If nTipoConsignacion = 0 Then nTipoConsignacion = 4
 
-        If nTienda <> 0 Then
-            cnx.detmovEliminar("select * from detmov where tienda=" & mae.tienda & " and tipodoc=" & nTipoExistencias & " and documento=" & mb.texto(mae.documento))
-            cnx.detmovEliminar("select * from detmov where tienda=" & nTienda & " and tipodoc=" & nTipoExistencias & " and documento=" & mb.texto(mae.documento))
+        If nBodega <> 0 Then
+            cnx.detmovEliminar("select * from detmov where tienda=" & mae.tienda & " and tipodoc=" & nTipoConsignacion & " and documento=" & mb.texto(mae.documento))
+            cnx.detmovEliminar("select * from detmov where tienda=" & nBodega & " and tipodoc=" & nTipoConsignacion & " and documento=" & mb.texto(mae.documento))
 
-            cnx.detmovEliminar("select * from detmov where tienda=" & nTienda & " and tipodoc=" & cnx.getExplosionEntrada() & " and documento=" & mb.texto(mae.documento))
-            cnx.detmovEliminar("select * from detmov where tienda=" & nTienda & " and tipodoc=" & cnx.getExplosionSalida() & " and documento=" & mb.texto(mae.documento))
+            cnx.detmovEliminar("select * from detmov where tienda=" & nBodega & " and tipodoc=" & cnx.getExplosionEntrada() & " and documento=" & mb.texto(mae.documento))
+            cnx.detmovEliminar("select * from detmov where tienda=" & nBodega & " and tipodoc=" & cnx.getExplosionSalida() & " and documento=" & mb.texto(mae.documento))
 
             ' These are plain DELETEs, so these rows get no serial cleanup and no cascade through
             ' explosion links.
-            If cnx.executeNonQuery("delete from detmov where tienda=" & nTienda & " and tipodoc=" & nTipoExistencias & " and documento=" & mb.texto(mae.documento & mae.tipodoc)) = True Then
+            If cnx.executeNonQuery("delete from detmov where tienda=" & nBodega & " and tipodoc=" & nTipoConsignacion & " and documento=" & mb.texto(mae.documento & mae.tipodoc)) = True Then
             End If
-            If cnx.executeNonQuery("delete from detmov where tienda=" & nTienda & " and tipodoc=" & cnx.getExplosionEntrada() & " and documento=" & mb.texto(mae.documento & mae.tipodoc)) = True Then
+            If cnx.executeNonQuery("delete from detmov where tienda=" & nBodega & " and tipodoc=" & cnx.getExplosionEntrada() & " and documento=" & mb.texto(mae.documento & mae.tipodoc)) = True Then
             End If
-            If cnx.executeNonQuery("delete from detmov where tienda=" & nTienda & " and tipodoc=" & cnx.getExplosionSalida() & " and documento=" & mb.texto(mae.documento & mae.tipodoc)) = True Then
+            If cnx.executeNonQuery("delete from detmov where tienda=" & nBodega & " and tipodoc=" & cnx.getExplosionSalida() & " and documento=" & mb.texto(mae.documento & mae.tipodoc)) = True Then
             End If
         End If
 
@@ -1374,7 +1374,7 @@ Public Class clsDocumento
         If cnx.slip = True Then
 
         Else
-            If rep.impresionConFormulas(cnx.glb.dirrep & "Formatos", sBaseFile, 0, "TIENDA", mae.tienda, "TIPODOC", mae.tipodoc, "DOCUMENTO", mb.texto(mae.documento)) = False Then
+            If rep.impresionConFormulas(cnx.glb.dirrep & "Formatos", sBaseFile, clsReporte.enumVistaPrevia.Preguntar, "TIENDA", mae.tienda, "TIPODOC", mae.tipodoc, "DOCUMENTO", mb.texto(mae.documento)) = False Then
                 Exit Function
             End If
 
@@ -1635,9 +1635,9 @@ Public Class clsDocumento
                 bTrazabilidad = True
             End If
             If bTrazabilidad = True Then
-                Dim frm2 As New frmLotes(cnx)
+                Dim frm As New frmLotes(cnx)
 
-                With frm2
+                With frm
                     .tienda = maeORI.tienda
                     .tipodoc = maeORI.tipodoc
                     .documento = maeORI.documento
@@ -1646,11 +1646,11 @@ Public Class clsDocumento
                     .ShowDialog()
                     If .Ok = False Then
                         .Close()
-                        frm2 = Nothing
+                        frm = Nothing
                         Exit Function
                     End If
                     .Close()
-                    frm2 = Nothing
+                    frm = Nothing
                 End With
             End If
 
@@ -1772,9 +1772,9 @@ Public Class clsDocumento
                 bTrazabilidad = True
             End If
             If (cnx.executeString("select count(*) from detfor inner join maeplu on detfor.envplu=maeplu.plu where detfor.plu=" & mb.texto(detORI.plu) & " and maeplu.trazabilidad='S'") = 0) = False Then
-                Dim frm2 As New frmLotes(cnx)
+                Dim frm As New frmLotes(cnx)
 
-                With frm2
+                With frm
                     .tienda = maeORI.tienda
                     .tipodoc = maeORI.tipodoc
                     .documento = maeORI.documento
@@ -1783,11 +1783,11 @@ Public Class clsDocumento
                     .ShowDialog()
                     If .Ok = False Then
                         .Close()
-                        frm2 = Nothing
+                        frm = Nothing
                         Exit Function
                     End If
                     .Close()
-                    frm2 = Nothing
+                    frm = Nothing
                 End With
             End If
 
