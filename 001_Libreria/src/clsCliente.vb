@@ -30,11 +30,11 @@ Public Class clsCliente
     Public Sub buscar(ByVal sIDCliente As String, Optional ByVal bRevisarDuplicados As Boolean = True)
         'permite obtener informacion del cliente , indica a que ruta esta asociado, su lista de precios,
         '   vendedor asignado, direccion, Telefono, correo electronico,facturara a, etc.
-        Dim sNom As String
+        Dim sCodigo As String
         Dim sNIT As String
-        Dim b As Boolean
+        Dim bDuplicados As Boolean
         Dim sql As New clsString
-        sNom = ""
+        sCodigo = ""
         idCliente = sIDCliente
         If cnx.glb.activarcontabilidad Then
             If cnx.glb.esDistribuidora Then
@@ -113,22 +113,22 @@ Public Class clsCliente
                 ' code, such as one client with several client classifications, are not duplicates
                 ' and skip the prompt.
                 If adoCTE.recordCount > 1 And bRevisarDuplicados Then
-                    b = False
+                    bDuplicados = False
                     adoCTE.moveFirst()
                     Do While Not adoCTE.eof
-                        If sNom = "" Then
-                            sNom = adoCTE("idCliente")
+                        If sCodigo = "" Then
+                            sCodigo = adoCTE("idCliente")
                             sNIT = adoCTE("nit")
                         Else
-                            If sNom <> adoCTE("idCliente") Then
-                                b = True
+                            If sCodigo <> adoCTE("idCliente") Then
+                                bDuplicados = True
                                 Exit Do
                             End If
                         End If
                         adoCTE.moveNext()
                     Loop
                     adoCTE.moveFirst()
-                    If b Then
+                    If bDuplicados Then
                         ' The candidate rows are copied into a table suffixed with the user's
                         ' code, so the combo can list them and users on other stations get their
                         ' own table.
@@ -147,7 +147,7 @@ Public Class clsCliente
                             adoCTE = cnx("select * from vclientes where idcliente=" & mb.texto(idCliente))
                         End If
                     Else
-                        idCliente = sNom
+                        idCliente = sCodigo
                         adoCTE = cnx("select * from vclientes where idcliente=" & mb.texto(idCliente))
                     End If
                 End If
@@ -1255,8 +1255,8 @@ Public Class clsCliente
         End If
         If newCodigo <> "" Then
             ' Add prompts for the classification and inserts with the cash register's default
-            ' limit. The two updates then set the fixed list, limit and days in both tables,
-            ' because which table buscar reads depends on esDistribuidora.
+            ' limit. The two updates then set the fixed list and limit in both tables, and the
+            ' credit days in grudirectorio, because which table buscar reads depends on esDistribuidora.
             Add(newCodigo)
             If cnx.executeNonQuery("update " & cnx.glb.getContaBase & ".grudirectorio           set lista_precios=" & lista & ",limite_cr_cxc=" & limite & ",dias_cr_cxc=" & dias & " where codgrupo=" & mb.texto(cnx.glb.codgrupo) & " and coddirectorio=" & mb.texto(newCodigo)) Then
             End If
@@ -1299,42 +1299,42 @@ salir:
     ''' street "12", number "34", zone "1", municipality "X" gives "5 Avenida A 12-34 Zona 1 ,X".
     ''' </summary>
     Public Function direccionConstruir(ByVal bAvenida As Boolean, ByVal nAvenida As String, ByVal sAvenida As String, ByVal nCalle As String, ByVal sCalle As String, ByVal nNumero As String, ByVal sSeccion As String, ByVal sLote As String, ByVal sSector As String, ByVal sManzana As String, ByVal sModulo As String, ByVal nDiagonal As String, ByVal nZona As String, ByVal sColonia As String, ByVal sMercado As String, ByVal sLocal As String, ByVal sMercadoSector As String, ByVal sMunicipio As String, ByVal sCanton As String) As String
-        Dim sql As New clsString
-        sql.Clear()
+        Dim sDireccion As New clsString
+        sDireccion.Clear()
         If bAvenida Then
-            If mb.Valor(nAvenida) <> 0 Then sql.Add(CStr(nAvenida) & " Avenida ")
-            If sAvenida <> "" Then sql.Add(CStr(sAvenida) & " ")
-            If mb.Valor(nCalle) <> 0 Then sql.Add(CStr(nCalle))
-            If sCalle <> "" Then sql.Add(CStr(sCalle) & "-")
+            If mb.Valor(nAvenida) <> 0 Then sDireccion.Add(nAvenida & " Avenida ")
+            If sAvenida <> "" Then sDireccion.Add(sAvenida & " ")
+            If mb.Valor(nCalle) <> 0 Then sDireccion.Add(nCalle)
+            If sCalle <> "" Then sDireccion.Add(sCalle & "-")
         Else
-            If nCalle <> "" Then sql.Add(CStr(nCalle) & " Calle ")
-            If sCalle <> "" Then sql.Add(CStr(sCalle) & " ")
-            If nAvenida <> "" Then sql.Add(CStr(nAvenida))
-            If sAvenida <> "" Then sql.Add(CStr(sAvenida))
+            If nCalle <> "" Then sDireccion.Add(nCalle & " Calle ")
+            If sCalle <> "" Then sDireccion.Add(sCalle & " ")
+            If nAvenida <> "" Then sDireccion.Add(nAvenida)
+            If sAvenida <> "" Then sDireccion.Add(sAvenida)
         End If
-        If nNumero <> "" Then sql.Add("-" & CStr(nNumero))
-        If sSeccion <> "" Then sql.Add(" Seccion " & CStr(sSeccion))
-        If sLote <> "" Then sql.Add(" Lote " & CStr(sLote))
-        If sSector <> "" Then sql.Add(" Sector " & CStr(sSector))
-        If sManzana <> "" Then sql.Add(" Manzana " & CStr(sManzana))
-        If sModulo <> "" Then sql.Add(" Modulo " & CStr(sModulo))
-        If nDiagonal <> "" Then sql.Add(" Diagonal " & CStr(nDiagonal))
-        If mb.Valor(nZona) <> 0 Then sql.Add(" Zona " & CStr(nZona))
+        If nNumero <> "" Then sDireccion.Add("-" & nNumero)
+        If sSeccion <> "" Then sDireccion.Add(" Seccion " & sSeccion)
+        If sLote <> "" Then sDireccion.Add(" Lote " & sLote)
+        If sSector <> "" Then sDireccion.Add(" Sector " & sSector)
+        If sManzana <> "" Then sDireccion.Add(" Manzana " & sManzana)
+        If sModulo <> "" Then sDireccion.Add(" Modulo " & sModulo)
+        If nDiagonal <> "" Then sDireccion.Add(" Diagonal " & nDiagonal)
+        If mb.Valor(nZona) <> 0 Then sDireccion.Add(" Zona " & nZona)
         ' The comma is left out when the neighbourhood is the first part of the address.
         If sColonia <> "" Then
-            If Trim(sql.Texto) = "" Then
-                sql.Add(CStr(sColonia))
+            If Trim(sDireccion.Texto) = "" Then
+                sDireccion.Add(sColonia)
             Else
-                sql.Add(", " & CStr(sColonia))
+                sDireccion.Add(", " & sColonia)
             End If
         End If
-        If sMercado <> "" Then sql.Add(" Mercado " & CStr(sMercado))
-        If sLocal <> "" Then sql.Add(" Local " & CStr(sLocal))
-        If sMercadoSector <> "" Then sql.Add(" Sector " & CStr(sMercadoSector))
+        If sMercado <> "" Then sDireccion.Add(" Mercado " & sMercado)
+        If sLocal <> "" Then sDireccion.Add(" Local " & sLocal)
+        If sMercadoSector <> "" Then sDireccion.Add(" Sector " & sMercadoSector)
         ' The municipality is always appended, even when empty.
-        sql.Add(" ," & CStr(sMunicipio))
-        If sCanton <> "" Then sql.Add(", Canton " & CStr(sCanton))
-        direccionConstruir = Trim(sql.Texto)
+        sDireccion.Add(" ," & sMunicipio)
+        If sCanton <> "" Then sDireccion.Add(", Canton " & sCanton)
+        direccionConstruir = Trim(sDireccion.Texto)
     End Function
     ''' <summary>
     ''' Passes the credit limit from limite() along with the group and client code.

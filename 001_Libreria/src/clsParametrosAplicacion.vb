@@ -23,9 +23,7 @@ Public Class clsParametrosAplicacion
 
     Public ReadOnly Property exeName() As String
         Get
-            Dim strDestinoName As String = Nothing
             Dim strDestinoFullName As String = Nothing
-            Dim rutaInstalacionEXE As String = Nothing
 
             Dim len As Integer
             Dim strArr() As String = Nothing, elem As String = Nothing
@@ -50,13 +48,9 @@ Public Class clsParametrosAplicacion
 
     Public ReadOnly Property exePath() As String
         Get
-            Dim strDestinoName As String = Nothing
             Dim strDestinoFullName As String = Nothing
-            Dim rutaInstalacionEXE As String = Nothing
 
             Dim len As Integer
-            Dim strArr() As String = Nothing, elem As String = Nothing
-            Dim Ch As Char
 
             len = Application.ExecutablePath.LastIndexOf(IO.Path.DirectorySeparatorChar)
 
@@ -69,7 +63,7 @@ Public Class clsParametrosAplicacion
 
     Public ReadOnly Property versionEXE() As String
         Get
-            Return System.Windows.Forms.Application.ProductVersion.ToString()
+            Return System.Windows.Forms.Application.ProductVersion
         End Get
     End Property
 

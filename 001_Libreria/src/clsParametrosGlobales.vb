@@ -172,7 +172,7 @@ Public Class clsParametrosGlobales
 
     ''' <summary>
     ''' Sets the values used when parametros_globales is missing or unreadable. Most are False or
-    ''' empty. The exceptions are activarexistencias, activarcalculos and consignacion_validar
+    ''' empty. Among the exceptions are activarexistencias, activarcalculos and consignacion_validar
     ''' (True), maxtiendas 3, docdigitos 10, iva 12, porcentaje_gastos 100, engine MyISAM and the
     ''' grid font.
     ''' </summary>

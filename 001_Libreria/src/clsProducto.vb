@@ -55,25 +55,25 @@ Public Class clsProducto
                 End If
                 cnx.ReplaceRegistro("detuni", "PLU=" & mb.texto(sPLU) & " AND UNIDAD = " & unidad, False, "", _
                                     "Plu", sPLU, _
-                                    "Tipo", CStr(3), _
+                                    "Tipo", "3", _
                                     "Unidad", unidad, _
-                                    "fob", CStr(0), _
-                                    "COSTO", CStr(0), _
-                                    "descuento", CStr(0), _
-                                    "PRECIO", CStr(0), _
-                                    "Tienda", CStr(0), _
-                                    "costobon", CStr(0), _
-                                    "MINIMO", CStr(0), _
-                                    "sicosto", CStr(0), _
-                                    "euros", CStr(0), _
-                                    "dolares", CStr(0), _
-                                    "tasaeuros", CStr(0), _
-                                    "tasadolar", CStr(0), _
-                                    "GASTOSPOR", CStr(0), _
-                                    "gastosval", CStr(0), _
-                                    "margen", CStr(0), _
-                                    "precioiva", CStr(0), _
-                                    "MARGENMINIMO", CStr(0), _
+                                    "fob", "0", _
+                                    "COSTO", "0", _
+                                    "descuento", "0", _
+                                    "PRECIO", "0", _
+                                    "Tienda", "0", _
+                                    "costobon", "0", _
+                                    "MINIMO", "0", _
+                                    "sicosto", "0", _
+                                    "euros", "0", _
+                                    "dolares", "0", _
+                                    "tasaeuros", "0", _
+                                    "tasadolar", "0", _
+                                    "GASTOSPOR", "0", _
+                                    "gastosval", "0", _
+                                    "margen", "0", _
+                                    "precioiva", "0", _
+                                    "MARGENMINIMO", "0", _
                                     "Moneda", "")
             Loop
             ' Always returns True, so callers learn nothing about whether maeplu was found.
@@ -307,10 +307,10 @@ Public Class clsProducto
             ' Users of tipo 3 keep the first select built; all others rebuild it on every search.
             If cnx.usr.tipo = 3 Then
                 If sSelect = "" Then
-                    getSelectProductos(sSelect, sFrom, sWhere, sOrder, sTitulo, kFuncion, CBool(IIf(cnx.usr.codigo() = 0, False, True)))
+                    getSelectProductos(sSelect, sFrom, sWhere, sOrder, sTitulo, kFuncion, cnx.usr.codigo() <> 0)
                 End If
             Else
-                getSelectProductos(sSelect, sFrom, sWhere, sOrder, sTitulo, kFuncion, CBool(IIf(cnx.usr.codigo() = 0, False, True)))
+                getSelectProductos(sSelect, sFrom, sWhere, sOrder, sTitulo, kFuncion, cnx.usr.codigo() <> 0)
             End If
             ' The appended "and" needs sWhere to already hold a WHERE clause.
             cnx.abrir(adoQUERY, sSelect & sFrom & sWhere & " and maeplu.plu=" & mb.texto(sCodigo), False, False)
