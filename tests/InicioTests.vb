@@ -24,7 +24,7 @@ Public Class InicioTests
         f.ODBCFile = sArchivo
         f.Show()
         CType(f.Controls.Find("cbo", True)(0), ComboBox).SelectedIndex = 1
-        GetType(frmConexiones).GetMethod("botGrabar_Click1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
+        GetType(frmConexiones).GetMethod("botGrabar_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
         Assert.Contains("CONEXION=srv1-base1;DRIVER={MySQL ODBC 3.51 Driver};SERVER=srv1;DATABASE=base1;UID=usr1;PWD=clave1;PORT=3307", mb.deCrypt(mb.file2String(sArchivo)))
         f.Close()
 

@@ -14,7 +14,7 @@ Public Class clsReporte
         Dim sArchivo As String
         Dim sArchivoPDF As String
         Dim sPrinter As String
-        Dim MNT As frmImpresionPrevia.opciones
+        Dim iOpcion As frmImpresionPrevia.opciones
         sReporte = sReporte.Trim()
         ' The ".rpt" extension is added only when the name lacks it, in any letter case. For
         ' example, "C:\rep" with "ventas" gives "C:\rep\ventas.rpt", and "C:\rep\" with
@@ -55,17 +55,17 @@ Public Class clsReporte
                 .Directorio = sDir
                 .reporte = sReporte
                 .ShowDialog()
-                MNT = .Opcion
+                iOpcion = .Opcion
                 sPrinter = .impresora
                 .Close()
-                If MNT = frmImpresionPrevia.opciones.salir Then Exit Function
+                If iOpcion = frmImpresionPrevia.opciones.salir Then Exit Function
             End With
         Else
             If opcion = enumVistaPrevia.imprimir Then
-                MNT = frmImpresionPrevia.opciones.imprimir
+                iOpcion = frmImpresionPrevia.opciones.imprimir
             Else
                 If opcion = enumVistaPrevia.VistaPrevia Then
-                    MNT = frmImpresionPrevia.opciones.vistaprevia
+                    iOpcion = frmImpresionPrevia.opciones.vistaprevia
                 Else
                     MsgBox("Opción no válida", MsgBoxStyle.Critical)
                 End If
@@ -145,7 +145,7 @@ Public Class clsReporte
             ' the caller.
             Try
                 'Tipo de salida
-                Select Case MNT
+                Select Case iOpcion
                     Case frmImpresionPrevia.opciones.imprimir
                         ' One copy, not collated. Page range 0 to 0 prints every page.
                         .PrintToPrinter(1, False, 0, 0)
@@ -320,9 +320,9 @@ Public Class clsReporte
         ' Values are written into the formula as Crystal syntax. A number without double quotes
         ' goes in as-is, as does any value containing "DATE" in any case, and any value starting
         ' with a single quote. Everything else is passed through mb.texto.
-        Dim bValore As Boolean = mb.esNumero(sVal) And (sVal.ToString.IndexOf(""""c) = -1)
+        Dim bEsNumero As Boolean = mb.esNumero(sVal) And (sVal.ToString.IndexOf(""""c) = -1)
         'obtener datos de los string que representan datos
-        If bValore Then
+        If bEsNumero Then
             fml.Text = sVal & vbLf & vbCr
         Else
             If InStr(UCase(sVal), "DATE") Then

@@ -107,8 +107,7 @@ Public Class clsTM
         Dim param As String = Replace(sTexto, "'", """")
         param = Replace(param, "chr", "char")
         param = Replace(param, "+", ",")
-        Dim sValor As String = cnx.executeByte("select concat(" & param & ") as x")
-        Return sValor
+        Return cnx.executeByte("select concat(" & param & ") as x")
     End Function
     Public Sub wait()
         imprime(getWait() & vbCrLf)
@@ -262,9 +261,7 @@ Public Class clsTM
         End If
     End Sub
     Public Sub imprime(ByVal sLinea As String)
-        Dim sCopia As String = sLinea
         imprimeBloque(sLinea)
-        sLinea = sCopia
     End Sub
 
     Private Sub paraleloEscribir(ByVal sTexto As String)
@@ -282,7 +279,7 @@ Public Class clsTM
             ' Retry is local, so each call gets one retry. Parallel repeats the failing
             ' statement once; serial reopens the port before repeating. A second failure, or a
             ' port that cannot be reopened, only shows a message with the unsent text.
-            On Error GoTo L2
+            On Error GoTo errorImprimir
 
             ' Empty text is dropped before any port is opened.
             If sLinea = "" Then Exit Sub
@@ -335,16 +332,16 @@ Public Class clsTM
                 End If
             ElseIf usaParalelo Then
                 Dim iPosicion As Integer
-                Dim painfo As Boolean
+                Dim bBufferLleno As Boolean
                 Dim sTemp As String = mb.getTokenAncho(sLinea, cnx.caj.tiquete_buffer)
-                Dim nombre As String
+                Dim sParte As String
                 iPosicion = 0
-                painfo = False
+                bBufferLleno = False
                 Do While sTemp <> ""
                     If Len(sTemp) = cnx.caj.tiquete_buffer Then
-                        painfo = True
+                        bBufferLleno = True
                     Else
-                        painfo = False
+                        bBufferLleno = False
                     End If
                     ' A chunk with a CR anywhere but its first or last position is cut before
                     ' its last CR, and the rest goes back to the front of sLinea. With buffer
@@ -358,16 +355,16 @@ Public Class clsTM
                     ElseIf iPosicion = 1 Then
                         'No hace nada se cerrard el add bloque
                     Else
-                        nombre = Left(sTemp, iPosicion - 1)
+                        sParte = Left(sTemp, iPosicion - 1)
                         If Left(sLinea, 1) = vbLf Then
                             sLinea = Mid(sTemp, iPosicion) + sLinea
                         Else
                             sLinea = Mid(sTemp, iPosicion) + sLinea
                         End If
-                        sTemp = nombre
+                        sTemp = sParte
                     End If
                     paraleloEscribir(sTemp)
-                    If painfo Then
+                    If bBufferLleno Then
                         If Len(sTemp) > 10 Then
                         End If
                     End If
@@ -376,7 +373,7 @@ Public Class clsTM
             End If
 
             Exit Sub
-L2:
+errorImprimir:
             If Not Retry And usaParalelo Then
                 Retry = True
                 Resume
@@ -416,7 +413,7 @@ L2:
     Public Sub cerrarPuerto()
         Dim sCadena As New clsString
         Dim sDetalle As String
-        On Error GoTo L0
+        On Error GoTo errorCerrar
 
         If usaSerial Then
             If com.IsOpen Then
@@ -425,7 +422,7 @@ L2:
         End If
 
         Exit Sub
-L0:
+errorCerrar:
 
         ' Yes repeats the statement that failed; No leaves the port as it is.
         If MsgBox("Error:" & vbCrLf & Err.Description & vbCrLf & "Linea:" & Erl() & vbCrLf & sDetalle & vbCrLf & "¿Desea reintentar?", vbQuestion + vbYesNo) = vbYes Then

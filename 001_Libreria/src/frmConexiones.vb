@@ -18,24 +18,24 @@ Public Class frmConexiones
     End Property
     Private Sub llenar()
         Dim i As Integer
-        Dim sForm As String = ""
+        Dim sTexto As String = ""
         Dim sConexion As String
         If Not mb.File(sArchivoODBC, False) Then
         Else
-            sForm = mb.file2String(sArchivoODBC)
+            sTexto = mb.file2String(sArchivoODBC)
         End If
         ' A file without the word DRIVER is taken as encrypted and decrypted; a readable one is
         ' encrypted and written back, so a plain-text file is stored encrypted after the first
         ' load.
-        If InStr(UCase(sForm), "DRIVER") = 0 And Len(Trim(sForm)) Then
-            sForm = mb.deCrypt(sForm)
-        ElseIf Len(Trim(sForm)) Then
-            mb.string2File(sArchivoODBC, mb.crypt(sForm))
+        If InStr(UCase(sTexto), "DRIVER") = 0 And Len(Trim(sTexto)) Then
+            sTexto = mb.deCrypt(sTexto)
+        ElseIf Len(Trim(sTexto)) Then
+            mb.string2File(sArchivoODBC, mb.crypt(sTexto))
         End If
         cbo.Items.Clear()
-        ' The loop ends only once getToken has consumed sForm; each line becomes one profile.
-        Do While sForm <> ""
-            sConexion = mb.getToken(sForm, vbCrLf, True)
+        ' The loop ends only once getToken has consumed sTexto; each line becomes one profile.
+        Do While sTexto <> ""
+            sConexion = mb.getToken(sTexto, vbCrLf, True)
             cbo.Items.Add(mb.getODBC("conexion", sConexion))
             ' aConexion runs parallel to cbo.Items: entry i holds the full connection string for
             ' list item i, and every add, delete or sort has to keep them aligned.
@@ -208,7 +208,7 @@ Public Class frmConexiones
                ";SERVER=" + txtServer.Text + ";DATABASE=" + cboDataBase.Text + _
                ";UID=" + txtUsuario.Text + ";PWD=" + txtPassword.Text + ";OPTION=3"
     End Function
-    Private Sub botGrabar_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles botGrabar.Click
+    Private Sub botGrabar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles botGrabar.Click
         Dim s As New clsString
         Dim i As Integer
         s.Clear()

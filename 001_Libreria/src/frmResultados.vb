@@ -16,8 +16,8 @@ Public Class frmResultados
     End Sub
 
     ''' <summary>
-    ''' Keeps the chosen code and description, then hides rather than closes so the caller can still
-    ''' read both fields.
+    ''' Keeps the chosen code and description, then ends the dialog through DialogResult, which keeps
+    ''' the form alive so the caller can still read both fields.
     ''' </summary>
     Private Sub grd_Seleccion(ByVal sCodigo As String, ByVal sDescripcion As String) Handles grd.Seleccion
         sCodigoValor = sCodigo

@@ -143,7 +143,7 @@ Public Class mbCombo
     private sub txtDescripcion_KeyDown(sender As Object, e As KeyEventArgs ) handles txtDescripcion.KeyDown
         ' Only Enter acts, and only when the control is editable. Suppressing the key keeps the
         ' Enter from reaching the text box.
-        if  e.KeyValue = 13 and  not soloLectura  then
+        if  e.KeyValue = Keys.Enter and  not soloLectura  then
             e.SuppressKeyPress = True
             if not buscar() then
                txtDescripcion.BackColor = Color.Coral
@@ -165,7 +165,7 @@ Public Class mbCombo
     Private Function cuando(sBuscar As String, sCampo as string) As String
         Dim sCriterio1 As String = ""
         Dim sFiltro As String = ""
-        Dim sCampoActual As String = ""
+        Dim sTermino As String = ""
         Dim iPosi As Integer = 0
         Dim chrOperadores() As Char = "=<>".ToCharArray()
 
@@ -174,7 +174,7 @@ Public Class mbCombo
            sCriterio1 = sCriterio1 & iif(sCriterio = "","","(" &  sCriterio & ")")
         Else
            If sBuscar.Length < 2 Then
-              sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sBuscar.ToUpper.ToString())
+              sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sBuscar.ToUpper)
            Else
               ' Only the first two characters are checked for an operator. "A=" passes this test,
               ' fails operadorSeparar and ends up as a plain LIKE on the whole text.
@@ -182,16 +182,16 @@ Public Class mbCombo
                  ' For the PLU column a leading "=" means an exact match on the rest. For example
                  ' "=123" compares plu to "123".
                  if  Ucase(sCampo) = "PLU" and sBuscar.Substring(0,1) = "=" Then
-                    sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & "=" & modLibreria.mb.texto(sBuscar.Substring(1).ToUpper.ToString())
+                    sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & "=" & modLibreria.mb.texto(sBuscar.Substring(1).ToUpper)
                  Else
                     Dim sOperador As String = ""
                     Dim sValor As String = ""
-                    If operadorSeparar(sBuscar.ToUpper.ToString(), sOperador, sValor) Then
+                    If operadorSeparar(sBuscar.ToUpper, sOperador, sValor) Then
                        ' This is the only branch that leaves out the table prefix when sTabla is
                        ' empty.
                        sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & iif(sTabla = "","",sTabla & ".")  &  sCampo & sOperador & valorComparar(sValor)
                     Else
-                       sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sBuscar.ToUpper.ToString())
+                       sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sBuscar.ToUpper)
                     End If
                  End if
               Else
@@ -204,23 +204,23 @@ Public Class mbCombo
                         sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") 
                         Do while sFiltro <> ""
                            If iPosi = -1   Then
-                               sCampoActual = sFiltro
+                               sTermino = sFiltro
                                sFiltro =""
                            Else
-                             sCampoActual = sFiltro.Substring(0,iPosi)
+                             sTermino = sFiltro.Substring(0,iPosi)
                              sFiltro = sFiltro.Substring(iPosi + 1)
                            End if
                            ' The first term is joined without AND. It is found by the clause being
                            ' empty or still ending in the criterio prefix.
                            If sCriterio1 = "" Or sCriterio1.EndsWith(") and ") Then
-                               sCriterio1 = sCriterio1 & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sCampoActual.ToUpper)
+                               sCriterio1 = sCriterio1 & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sTermino.ToUpper)
                            Else
-                               sCriterio1 = sCriterio1 & " AND " & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sCampoActual.ToUpper.ToString())
+                               sCriterio1 = sCriterio1 & " AND " & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sTermino.ToUpper)
                            End if
                            iPosi = sFiltro.indexOf("+")
                         Loop
                   Else
-                      sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sBuscar.ToUpper.ToString())
+                      sCriterio1 = iif(sCriterio = "","","(" &  sCriterio & ") and ") & sTabla & "."  &  sCampo & " LIKE " & modLibreria.mb.textoLike(sBuscar.ToUpper)
                   end if
               End if
            End If
@@ -262,80 +262,80 @@ Public Class mbCombo
     ''' </summary>
     Public Function codigoBuscar(Byval sBuscar As String, Byval bSinEvento As Boolean) As Boolean
         Dim sCampoCodigoAlias As String = ""
-        Dim sTablaTemp As String = ""
+        Dim sCampoCodigo As String = ""
         Dim sCampoDescripcion As String = ""
         Dim sConsulta As String = ""
-        Dim sFromA As String = ""
-        Dim sSelectA As String = ""
+        Dim sOrderBy As String = ""
+        Dim sHaving As String = ""
         Dim dtTemp As clsDataTable
         Dim sTodos As String
         Dim sDescripcion As String
-        Dim sTablaU As String
-        Dim sCampoCodigo As String
+        Dim sGroupBy As String
+        Dim sFrom As String
         Dim sAliasCampo As String
         Dim sCamposTemp As String
-        Dim sNumeroLimite As String
         Dim sWhere As String
-        Dim sAlias As String
+        Dim sLimit As String
+        Dim sTablaCampo As String
 
         if sSQL = "" Then
             Select Case sTabla 
                 case "maeplu"
-                   sTablaTemp = "plu"
+                   sCampoCodigo = "plu"
                    sCampoDescripcion ="desclarga"
                    sConsulta = "select plu,desclarga from maeplu where plu=" & modLibreria.mb.texto(sBuscar) & If(sCriterio = "","", " and " & sCriterio)
                 Case "maetie"
-                   sTablaTemp = "tienda"
+                   sCampoCodigo = "tienda"
                    sCampoDescripcion ="descripcion"
                    sConsulta = "select tienda,descripcion from maetie where tienda=" & modLibreria.mb.texto(sBuscar)  & If(sCriterio = "","", " and " & sCriterio)
                 Case "maecli"
-                   sTablaTemp = "tarjeta"
+                   sCampoCodigo = "tarjeta"
                    sCampoDescripcion ="nombre"
                    sConsulta = "select tarjeta,nombre from maecli where tarjeta=" & modLibreria.mb.texto(sBuscar) & If(sCriterio = "","", " and " & sCriterio)
                 Case "vclientes"
-                   sTablaTemp = "idcliente"
+                   sCampoCodigo = "idcliente"
                    sCampoDescripcion ="nombre"
                    sConsulta = "select idcliente,nombre from vclientes where idcliente=" & modLibreria.mb.texto(sBuscar) & If(sCriterio = "","", " and " & sCriterio)
                 Case Else
                    Return False
             End Select
-            sCampoCodigoAlias = sTablaTemp
+            sCampoCodigoAlias = sCampoCodigo
         Else
            sTodos = ""
-           sCampoCodigo = ""
-           sNumeroLimite = ""
-           sTablaU = ""
-           sSelectA = ""
-           sFromA = ""
+           sFrom = ""
            sWhere = ""
-           If Not modLibreria.mb.tokenSplitSelectQuery(sSQL,sTodos,sCampoCodigo,sNumeroLimite, sTablaU, sSelectA, sFromA, sWhere) Then
+           sGroupBy = ""
+           sHaving = ""
+           sOrderBy = ""
+           sLimit = ""
+           If Not modLibreria.mb.tokenSplitSelectQuery(sSQL,sTodos,sFrom,sWhere, sGroupBy, sHaving, sOrderBy, sLimit) Then
                return False
            End if
            ' Works on a copy so that sTodos stays whole for the SELECT list.
            sCamposTemp = sTodos
 
-           sAlias = ""
+           sTablaCampo = ""
            sAliasCampo = ""
 
-           Call modLibreria.mb.tokenPrimerCampo(sCamposTemp, sAlias, sTablaTemp, sAliasCampo)
+           Call modLibreria.mb.tokenPrimerCampo(sCamposTemp, sTablaCampo, sCampoCodigo, sAliasCampo)
            if sAliasCampo <> "" then
               sCampoCodigoAlias = sAliasCampo 
            else
-              sCampoCodigoAlias = sTablaTemp 
+              sCampoCodigoAlias = sCampoCodigo 
            end if
-           Call modLibreria.mb.tokenPrimerCampo(sCamposTemp, sAlias, sCampoDescripcion, sAliasCampo)
+           Call modLibreria.mb.tokenPrimerCampo(sCamposTemp, sTablaCampo, sCampoDescripcion, sAliasCampo)
            if sAliasCampo <> "" then
               sCampoDescripcion = sAliasCampo 
            end if
 
            ' For maeplu, entries of up to 13 characters also match the label column, which buscar
            ' shows as the barcode.
-           if sCampoCodigo.ToLower = "maeplu" and sBuscar.Length <= 13 then
-              sConsulta = "select " & sTodos & " from " & sCampoCodigo & " " & " where (label=" & modLibreria.mb.texto(sBuscar) & " or " & sTablaTemp & "=" & modLibreria.mb.texto(sBuscar) & ")" _
-                            & iif(sNumeroLimite = "","", " And " & sNumeroLimite)
+           if sFrom.ToLower = "maeplu" and sBuscar.Length <= 13 then
+              sConsulta = "select " & sTodos & " from " & sFrom & " " & " where (label=" & modLibreria.mb.texto(sBuscar) & " or " & sCampoCodigo & "=" & modLibreria.mb.texto(sBuscar) & ")" _
+                            & iif(sWhere = "","", " And " & sWhere)
            Else
-              sConsulta = "select " & sTodos & " from " & sCampoCodigo & " " & " where " & sTablaTemp & "=" & modLibreria.mb.texto(sBuscar)  _
-                 & iif(sNumeroLimite = "","", " and " & sNumeroLimite)
+              sConsulta = "select " & sTodos & " from " & sFrom & " " & " where " & sCampoCodigo & "=" & modLibreria.mb.texto(sBuscar)  _
+                 & iif(sWhere = "","", " and " & sWhere)
            End if
         End if
 
@@ -373,12 +373,11 @@ Public Class mbCombo
     Private Function buscar() As Boolean
         Dim f As frmResultados
         Dim sTablaTemp As String = ""
-        Dim sFrom As String = ""
-        Dim sTodos As String = ""
+        Dim sOrderBy As String = ""
+        Dim sWhere As String = ""
         Dim sCampo As String = ""
-        Dim sTablaU As String = ""
-        Dim sWHERE As String = ""
-        Dim sAuxiliar As String = ""
+        Dim sHaving As String = ""
+        Dim sGroupBy As String = ""
         Dim sSelect As String = ""
         Dim sNumeroLimite As String = ""
         Dim sTabla2 As String = ""
@@ -400,30 +399,29 @@ Public Class mbCombo
 
          sTablaTemp = ""
          sSelect = ""
-         sTodos = ""
-         sAuxiliar = ""
-         sWHERE = ""
-         sFrom = ""
+         sWhere = ""
+         sGroupBy = ""
+         sHaving = ""
+         sOrderBy = ""
          sNumeroLimite = ""
 
          f.grd.conexion = cnx
          If sSQL = "" Then
              sTablaTemp = sTabla
-             sTablaU = sTabla
-             Select Case sTablaU
+             Select Case sTabla
                 Case "maeplu" 
                     f.grd.colTextoAdd(cnx.base,"maeplu", "plu", "Codigo", False, True)
                     f.grd.colTextoAdd(cnx.base,"maeplu", "desclarga", "Descripcion", False, True)
                     f.grd.colTextoAdd(cnx.base,"maeplu", "label", "Codigo de Barra", False, True)
                     dim dt As clsDataTable
-                    Dim sCampos  as string= ""
+                    Dim sTitulo  as string= ""
                     dt  =  new clsDataTable
                     ' Adds one stock column per available store, in store order. The header is
                     ' corta, or the first 10 characters of descripcion when corta is empty.
                     cnx.abrir(dt,"select * from maetie where disponible=1 order by tienda", False, False)
                     do while not dt.eof 
-                        sCampos = iif( "" & dt("corta") = "", modLibreria.mb.left(dt("descripcion"),10), dt("corta"))
-                        f.grd.colQueryAdd("(select existencia from existencias_tienda where tienda=" & dt("Tienda") & " and existencias_tienda.plu=maeplu.plu)", sCampos, True)
+                        sTitulo = iif( "" & dt("corta") = "", modLibreria.mb.left(dt("descripcion"),10), dt("corta"))
+                        f.grd.colQueryAdd("(select existencia from existencias_tienda where tienda=" & dt("Tienda") & " and existencias_tienda.plu=maeplu.plu)", sTitulo, True)
                         dt.moveNext 
                     loop
                     f.grd.mostrar("maeplu", cuando(txtDescripcion.text,"desclarga"), "", "")
@@ -442,7 +440,7 @@ Public Class mbCombo
                     f.grd.mostrar("vclientes", cuando(txtDescripcion.text,"nombre"), "", "")
             End Select
         Else
-            if Not modLibreria.mb.tokenSplitSelectQuery(sSQL,sSelect,sTablaTemp,sTodos,sAuxiliar,sWHERE,sFrom,sNumeroLimite) then Return false
+            if Not modLibreria.mb.tokenSplitSelectQuery(sSQL,sSelect,sTablaTemp,sWhere,sGroupBy,sHaving,sOrderBy,sNumeroLimite) then Return false
 
             sTabla2 = ""
             sCampo = ""
@@ -460,9 +458,9 @@ Public Class mbCombo
             ' These overwrite criterio and sTabla with the parsed values. They persist into later
             ' searches, and sTabla is set without the lower-casing or label changes the tabla
             ' property does.
-            criterio = sTodos
+            criterio = sWhere
             sTabla = sTabla2
-            f.grd.mostrar(sTablaTemp, cuando(txtDescripcion.Text,sCampo), "", sFrom)
+            f.grd.mostrar(sTablaTemp, cuando(txtDescripcion.Text,sCampo), "", sOrderBy)
         End if
 
         ' With no rows, listeners get empty strings, and the Enter handler then colours the box

@@ -178,7 +178,6 @@ Public Class mbGrid
         colComboDg.DataPropertyName = sTitulo
         colComboDg.DisplayMember = sDisplay
         colComboDg.ValueMember = sValue
-        colComboDg.DataPropertyName = sTitulo
         Dim data As clsDataTable = cnx(sQuery)
         colComboDg.DataSource = data
         colComboDg.ReadOnly = bReadOnly
@@ -458,10 +457,10 @@ Public Class mbGrid
     Private Sub buscar(ByVal iTipo As Integer)
         'buscar 0-primero,1-siguiente,2-anteior
         Dim iFin As Integer = 0, iIni As Integer = 0, iInc As Integer = 1, iCol As Integer = 0, iFila As Integer = 0
-        Dim sColNombre As String = ""
+        Dim sValor As String = ""
         iIni = 0
         iCol = cboCols.SelectedIndex
-        sColNombre = ""
+        sValor = ""
 
         If iCol < 0 Then
             Exit Sub
@@ -500,8 +499,8 @@ Public Class mbGrid
             iFin = 0
         End If
         For iFila = iIni To iFin Step iInc
-            sColNombre = grd(iCol, iFila).FormattedValue.ToString
-            If sColNombre.ToUpper.Contains(txtBuscar.Text.ToUpper) Then 'se encontro
+            sValor = grd(iCol, iFila).FormattedValue.ToString
+            If sValor.ToUpper.Contains(txtBuscar.Text.ToUpper) Then 'se encontro
                 grd.CurrentCell = grd.Item(iCol, iFila)
                 grd.CurrentCell.Selected = True
                 Exit For
@@ -630,7 +629,7 @@ Public Class mbGrid
 
             'Enviar Titulos
             For I = 1 To NC
-                XLS.Cells(1, I) = ElGrid.Columns(I - 1).HeaderText.ToString
+                XLS.Cells(1, I) = ElGrid.Columns(I - 1).HeaderText
             Next
             pb.Maximum = ElGrid.Rows.Count
             'Enviar Datos
@@ -731,8 +730,8 @@ Public Class mbGrid
                 Return
             End If
             Me.Text = grdmaestro("descripcion")
-            Dim retval As Integer
-            retval = 0
+            Dim iSufijo As Integer
+            iSufijo = 0
             Dim SQL As String = "select d.*,(select count(*) from grd_usuario where catalogo=d.catalogo and base=d.base and tabla=d.tabla and campo=d.campo and usuario=" & cnx.usr.codigo & ") as existe from grd_detalle as d where catalogo=" & mb.texto(cla.grid_catalogo) & " having(existe = 0)"
             dtDetalle = cnx(SQL)
             While Not dtDetalle.eof
@@ -743,16 +742,16 @@ Public Class mbGrid
             Dim tituloDet As clsDataTable
             Dim dt As New clsDataTable
             dt = cnx("select titulo,count(*) as cuenta from grd_detalle where catalogo=" & mb.texto(cla.grid_catalogo) & " group by titulo having cuenta>1")
-            retval = 0
+            iSufijo = 0
             While Not dt.eof
                 tituloDet = cnx("select id,titulo from grd_detalle where catalogo=" & mb.texto(cla.grid_catalogo) & " and titulo=" & mb.texto(dt("titulo")))
-                retval = 0
+                iSufijo = 0
                 While Not tituloDet.eof
-                    If retval > 0 Then
-                        If Not cnx.executeNonQuery("update grd_detalle set titulo=" & mb.texto(tituloDet("titulo") & retval) & " where id=" & tituloDet("id")) Then
+                    If iSufijo > 0 Then
+                        If Not cnx.executeNonQuery("update grd_detalle set titulo=" & mb.texto(tituloDet("titulo") & iSufijo) & " where id=" & tituloDet("id")) Then
                         End If
                     End If
-                    retval += 1
+                    iSufijo += 1
                     tituloDet.moveNext()
                 End While
                 dt.moveNext()

@@ -56,9 +56,9 @@ Public Class TextBoxText
     End Sub
     Private Sub TextBoxText_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles MyBase.KeyPress
         If m_returnIgualTab Then
-            ' Enter (char 13) becomes a Tab keystroke, which moves focus on; the Enter itself is
+            ' Enter becomes a Tab keystroke, which moves focus on; the Enter itself is
             ' not marked handled.
-            If e.KeyChar = Convert.ToChar(13) Then
+            If e.KeyChar = ControlChars.Cr Then
                  SendKeys.Send("{TAB}")
             End If
         End If
