@@ -94,8 +94,7 @@ Public Class CatalogoTests
     End Sub
 
     ''' <summary>
-    ''' validar as the grid calls it while typing, on the paths that accept the value: each refusal
-    ''' shows a MsgBox, which blocks under the runner, so the refusals were checked in the UI run.
+    ''' validar as the grid calls it while typing, on the paths that accept the value.
     ''' </summary>
     <Fact>
     Public Sub ValidarAceptaConFilaNuevaYFilaBorrada()

@@ -311,7 +311,7 @@ Public Class clsReparacionesPlu
         Dim i As Integer
 
         For i = 0 To miDataSet.Tables(0).Rows.Count - 1
-            If sValor.ToUpper.ToString = CStr(miDataSet.Tables(0).Rows(i).Item(iCol).ToString.ToUpper) And Not i = iFila Then Return True
+            If sValor.ToUpper.ToString = miDataSet.Tables(0).Rows(i).Item(iCol).ToString.ToUpper And Not i = iFila Then Return True
         Next
         Return False
     End Function

@@ -137,16 +137,16 @@ Public Class clsReparadores
         End Try
     End Function
     Public Function eliminar() As Boolean
-        Dim existe As Boolean
+        Dim bSalir As Boolean
 
         ' DefaultButton2 makes No the default answer, so pressing Enter does not delete. Answering
         ' No returns False without touching the database.
-        existe = (MsgBox("¿Desea eliminar el registro?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2) = MsgBoxResult.No)
-        If existe Then Return (False)
+        bSalir = (MsgBox("¿Desea eliminar el registro?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2) = MsgBoxResult.No)
+        If bSalir Then Return (False)
 
         Try
-            existe = (cnx.executeNonQuery("delete from reparadores" & getWhere()) = False)
-            If existe Then Return (False)
+            bSalir = (cnx.executeNonQuery("delete from reparadores" & getWhere()) = False)
+            If bSalir Then Return (False)
 
             Return (True)
         Catch ex As Exception
@@ -206,7 +206,7 @@ Public Class clsReparadores
                 End If
             End If
 
-            ' saliminar -----------------------------------------------------------------------------------
+            ' Eliminaciones -----------------------------------------------------------------------------------
             If miDataSet.HasChanges(DataRowState.Deleted) Then
                 miDT = miDataSet.Tables(0).GetChanges(DataRowState.Deleted)
 

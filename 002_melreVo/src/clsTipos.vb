@@ -138,16 +138,16 @@ Public Class clsTipos
         End Try
     End Function
     Public Function eliminar() As Boolean
-        Dim existe As Boolean
+        Dim bSalir As Boolean
 
         ' DefaultButton2 makes No the default answer. Answering No returns False without touching
         ' the database.
-        existe = (MsgBox("¿Desea eliminar el registro?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2) = MsgBoxResult.No)
-        If existe Then Return (False)
+        bSalir = (MsgBox("¿Desea eliminar el registro?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2) = MsgBoxResult.No)
+        If bSalir Then Return (False)
 
         Try
-            existe = (cnx.executeNonQuery("delete from reparaciones_tipos" & getWhere()) = False)
-            If existe Then Return (False)
+            bSalir = (cnx.executeNonQuery("delete from reparaciones_tipos" & getWhere()) = False)
+            If bSalir Then Return (False)
 
             Return (True)
         Catch ex As Exception
@@ -209,7 +209,7 @@ Public Class clsTipos
                 End If
             End If
 
-            ' saliminar -----------------------------------------------------------------------------------
+            ' Eliminaciones -----------------------------------------------------------------------------------
             If miDataSet.HasChanges(DataRowState.Deleted) Then
                 miDT = miDataSet.Tables(0).GetChanges(DataRowState.Deleted)
 

@@ -33,7 +33,7 @@ Public Class frmMenu
         ' Sign-in is only offered when the connection succeeded; otherwise this window closes
         ' without prompting, once Load has returned (Mono cannot close a main form inside Load).
         If con.conexionOk Then
-            Login()
+            login()
         Else
             Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
         End If
@@ -57,9 +57,9 @@ Public Class frmMenu
         estado.mostrar(Me)
     End Sub
     Private Sub mnuTipos_Click(sender As System.Object, e As System.EventArgs) Handles mnuTipos.Click
-        Dim estado As New clsTipos(con)
-        estado.estructura()
-        estado.mostrar(Me)
+        Dim tipos As New clsTipos(con)
+        tipos.estructura()
+        tipos.mostrar(Me)
     End Sub
     Private Sub repReparaciones_Click(sender As System.Object, e As System.EventArgs) Handles repReparaciones.Click
         Dim reporte As New clsReporte(con)
@@ -80,7 +80,7 @@ Public Class frmMenu
         menuOff()
         status()
         If con.usr.login(clsUsuario.sistema.reparaciones) Then menuOn()
-        Status()
+        status()
     End Sub
     ''' <summary>
     ''' Firmar and Salida are never disabled here, so the user can still retry sign-in or exit.

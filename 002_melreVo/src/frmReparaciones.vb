@@ -59,12 +59,12 @@ Public Class frmReparaciones
 
   End Sub
 
-  Private Sub frmCatalogo_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+  Private Sub frmReparaciones_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
     ' Saves the form settings that obtenerParametros restores on Load.
     mb.forma.guardarParametros(Me)
   End Sub
 
-  Private Sub frmCatalogo_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+  Private Sub frmReparaciones_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     mb.forma.obtenerParametros(Me)
     ' The default range runs from the start of the connection date's month to that date.
     fecIni.Value = mb.getInicioMes(cnx.fecha)

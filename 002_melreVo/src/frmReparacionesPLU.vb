@@ -48,12 +48,12 @@ Public Class frmReparacionesPLU
         End If
 
         ' getCombo returns 0 when no tailor is chosen.
-        Dim ics As Integer = cnx.getCombo("Ingrese el Sastre", "Reparaciones", "select reparador as Codigo,Nombre from reparadores", "Sastres", "N")
-        If ics = 0 Then
+        Dim iReparador As Integer = cnx.getCombo("Ingrese el Sastre", "Reparaciones", "select reparador as Codigo,Nombre from reparadores", "Sastres", "N")
+        If iReparador = 0 Then
             MsgBox("Cancelado por el usuario", MsgBoxStyle.Critical)
             Exit Sub
         Else
-            cla.reparador = ics
+            cla.reparador = iReparador
         End If
 
         ' Any date on or before 1900-01-01 counts as unset. The received date is asked for only
@@ -101,7 +101,7 @@ Public Class frmReparacionesPLU
         ' The status codes follow the workflow: 2 assigned, 3 repaired, 4 notified, 5 picked up.
         ' Each button sets its own code regardless of the current one.
         cla.reparacion_estado = 2
-        cla.reparador = ics
+        cla.reparador = iReparador
         cla.actualizar()
         grd.refrescar()
     End Sub
@@ -232,10 +232,10 @@ Public Class frmReparacionesPLU
         ' Once any progress date is set, or the order is cancelled ("S"), every button is disabled
         ' first; the steps below then re-enable only those whose date is still "0001-01-01". Nuevo
         ' is never re-enabled here.
-        If CStr(cla.asignada_fecha) <> "0001-01-01" Or _
-            CStr(cla.avisada_fecha) <> "0001-01-01" Or _
-            CStr(cla.recogida_fecha) <> "0001-01-01" Or _
-            CStr(cla.reparada_fecha) <> "0001-01-01" Or sAnulada = "S" Then
+        If cla.asignada_fecha <> "0001-01-01" Or _
+            cla.avisada_fecha <> "0001-01-01" Or _
+            cla.recogida_fecha <> "0001-01-01" Or _
+            cla.reparada_fecha <> "0001-01-01" Or sAnulada = "S" Then
             botArreglos.Enabled = False
             botAsignacion.Enabled = False
             botAvisada.Enabled = False
@@ -246,22 +246,22 @@ Public Class frmReparacionesPLU
         ' A cancelled order keeps every button disabled.
         If sAnulada = "S" Then Exit Sub
 
-        If CStr(cla.asignada_fecha) = "0001-01-01" Then
+        If cla.asignada_fecha = "0001-01-01" Then
             botAsignacion.Enabled = True
         End If
-        If CStr(cla.avisada_fecha) = "0001-01-01" Then
+        If cla.avisada_fecha = "0001-01-01" Then
             botAvisada.Enabled = True
         End If
-        If CStr(cla.recogida_fecha) = "0001-01-01" Then
+        If cla.recogida_fecha = "0001-01-01" Then
             botRecogida.Enabled = True
         End If
-        If CStr(cla.reparada_fecha) = "0001-01-01" Then
+        If cla.reparada_fecha = "0001-01-01" Then
             botReparada.Enabled = True
         End If
 
         ' Arreglos can be edited only while the item is not yet repaired and has no alterations
         ' recorded.
-        If CStr(cla.reparada_fecha) = "0001-01-01" And cnx.executeScalar("select count(*) from reparaciones_arreglos where reparacion_numero=" & cla.reparacion_numero & _
+        If cla.reparada_fecha = "0001-01-01" And cnx.executeScalar("select count(*) from reparaciones_arreglos where reparacion_numero=" & cla.reparacion_numero & _
                              " and correlativo=" & cla.correlativo) = 0 Then
             botArreglos.Enabled = True
         End If
