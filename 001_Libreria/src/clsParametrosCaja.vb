@@ -284,7 +284,7 @@ Public Class clsParametrosCaja
         usa_correlativo_separado = "N"
         usa_impresora_windows = "N"
         impresora_puerto = ""
-        ' These defaults are "S", so they are in effect on a computer that has no row.
+        ' The "S" defaults below are in effect on a computer that has no row.
         usa_venta_perdida = "S"
         tiquete_time_out = 2
         tiquete_eject = 8
